@@ -1,0 +1,185 @@
+Partial Public Class Kt8q4A
+
+    Sub i9R5Ta(ByVal entry As Ji0j4S)
+        ' Validity is checked before any counter changes, so an invalid entry throws and leaves r
+        ' untouched.
+        If Not Ys60Hx(entry) Then Throw New InvalidOperationException("Can't revert invalid command!")
+
+        For Each pair In entry.h
+            ' Keys are matched case-insensitively, but r is indexed by the key as written, so r
+            ' must already hold that exact key. Other event keys are ignored.
+            Select Case pair.Key.ToLower
+                Case "purchase", "sold", "returned"
+                    r(pair.Key) -= pair.Value
+            End Select
+        Next pair
+    End Sub
+
+    ''' <summary>
+    ''' This mirrors i9R5Ta but does no validity check, so any entry is applied.
+    ''' </summary>
+    Sub t0WSg8(ByVal entry As Ji0j4S)
+        For Each pair In entry.h
+            Select Case pair.Key.ToLower
+                Case "purchase", "sold", "returned"
+                    r(pair.Key) += pair.Value
+            End Select
+        Next pair
+    End Sub
+
+    ''' <summary>
+    ''' Lists a, then I, then b. Only the sales section has a header. Each line ends with vbLf plus
+    ''' a line break, which leaves a blank line between entries.
+    ''' </summary>
+    Function Gm17Pp() As String
+        Dim builder As New Text.StringBuilder
+        builder.AppendLine("-- SALES --")
+        For Each item In a
+            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r.ToString("ddMMyyyy"), CType(item, Qa70Pj).G, item.L)
+            builder.AppendLine()
+        Next item
+        For Each item In I
+            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r.ToString("ddMMyyyy"), CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
+            builder.AppendLine()
+        Next item
+        For Each item In b
+            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r.ToString("ddMMyyyy"), CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
+            builder.AppendLine()
+        Next item
+        Return builder.ToString
+    End Function
+
+    ''' <summary>
+    ''' Same body as a5ELj0, framed by banner lines and with a column header over the events table.
+    ''' </summary>
+    Function m0XJz2(ByVal entry As Ji0j4S) As String
+        Dim builder As Object = New Text.StringBuilder
+        Dim result As IEnumerable(Of Char)
+
+        CType(builder, Text.StringBuilder).AppendLine("-------------------------")
+        CType(builder, Text.StringBuilder).AppendLine("-- REPORT --")
+        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r.ToString("ddMMyyyy"))
+        CType(builder, Text.StringBuilder).AppendLine()
+        CType(builder, Text.StringBuilder).AppendFormat("Cover: {0}" & vbLf, entry.G)
+
+        CType(builder, Text.StringBuilder).AppendLine()
+        CType(builder, Text.StringBuilder).AppendLine("-- chapters --")
+        For Each chapter In entry.L
+            CType(builder, Text.StringBuilder).AppendFormat("* {0}" & vbLf, TryCast(chapter, String))
+            CType(builder, Text.StringBuilder).AppendLine()
+        Next chapter
+        CType(builder, Text.StringBuilder).AppendLine("-- events --")
+        CType(builder, Text.StringBuilder).AppendLine("        event      |  value  ")
+        For Each pair In entry.h
+            ' The key is left-aligned in 20 characters and the value in 5. For example, "sold" is
+            ' followed by 16 spaces and then "|".
+            CType(builder, Text.StringBuilder).AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
+            CType(builder, Text.StringBuilder).AppendLine()
+        Next pair
+        CType(builder, Text.StringBuilder).AppendLine("----------------------------")
+        CType(builder, Text.StringBuilder).AppendLine("=====  R E P O R T  =====")
+
+        result = CType(builder, Text.StringBuilder).ToString
+        Return result
+    End Function
+    ''' <summary>
+    ''' The loop runs from index 0 to count inclusive, so it writes count + 1 hourly readings going
+    ''' back from now.
+    ''' </summary>
+    Sub Bc29Qk(ByVal count As Integer, Optional ByVal spikeChance As Double = 0.1)
+        Dim generator As New Random
+        Dim start As Date = Date.Now
+        Dim total As Integer = count
+        Dim index As Integer = 0
+
+        While index <= total
+            Dim moment As Date = start.AddHours(-index)
+
+            ' The base range is 3–7. A spike adds up to 10, so readings reach up to 17. The second
+            ' series spans 50–100 and the third 700–1000.
+            Dim first As Double = 3.0 + generator.NextDouble() * 4.0
+            If generator.NextDouble() < spikeChance Then
+                first += 10.0 * generator.NextDouble()
+            End If
+
+            Me.Yf0s2F(moment, first)
+
+            Dim second As Double = 50.0 + generator.NextDouble() * 30.0
+            If generator.NextDouble() < spikeChance Then
+                second += 20.0 * generator.NextDouble()
+            End If
+
+            Me.Yd7b0C(moment, second)
+
+            Dim third As Double = 700.0 + generator.NextDouble() * 200.0
+            If generator.NextDouble() < spikeChance Then
+                third += 100.0 * generator.NextDouble()
+            End If
+
+            Me.Zz34Dk(moment, third)
+
+            index += 1
+        End While
+    End Sub
+    ''' <summary>
+    ''' Adds exactly count items, and none when count is 0 or less.
+    ''' </summary>
+    Public Sub d6D4Mk(ByVal count As Integer)
+        Dim generator As New Random
+        Dim start As Date = Date.Now
+        Dim total As Integer = count
+
+        Dim index As Integer = 1
+        While index <= total
+            ' Next(1, 365) gives dates between 1 and 364 days back.
+            Dim day As Date = start.AddDays(-generator.Next(1, 365))
+            Dim chapters As New List(Of String) From {"Int the World of Photography", "One of the most proven experiences"}
+            If generator.NextDouble() < 0.5 Then
+                chapters.Add("said NASA to me")
+            End If
+            If generator.NextDouble() < 0.3 Then
+                chapters.Add("when i received my award")
+            End If
+
+            Dim item As New f5TNo2 With {
+            .r = day,
+            .G = chapters,
+            .L = "Ge89Bg.Hs01Ax.We2g0.p0TGg`1",
+            .h = 500 + generator.Next(1000)
+            }
+
+            Me.k5SKf8(item)
+            index += 1
+        End While
+    End Sub
+    ''' <summary>
+    ''' Future dates fail. The five-year lower bound is inclusive.
+    ''' </summary>
+    Public Function Qe89Ey(ByVal moment As Date) As Boolean
+
+        If moment > Date.Now Then Return False
+
+        Return moment >= Date.Now.AddYears(-5)
+
+    End Function
+    Function a5ELj0(ByVal entry As Ji0j4S) As String
+        Dim builder As Object = New Text.StringBuilder
+        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r.ToString("ddMMyyyy"))
+        CType(builder, Text.StringBuilder).AppendLine()
+        CType(builder, Text.StringBuilder).AppendFormat("Cover: {0}" & vbLf, entry.G)
+        CType(builder, Text.StringBuilder).AppendLine()
+        CType(builder, Text.StringBuilder).AppendLine("-- chapters --")
+        For Each chapter In entry.L
+            CType(builder, Text.StringBuilder).AppendFormat("* {0}" & vbLf, TryCast(chapter, String))
+            CType(builder, Text.StringBuilder).AppendLine()
+        Next chapter
+        CType(builder, Text.StringBuilder).AppendLine("-- events --")
+        For Each pair In entry.h
+            CType(builder, Text.StringBuilder).AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
+            CType(builder, Text.StringBuilder).AppendLine()
+        Next pair
+
+        Dim result As IEnumerable(Of Char) = CType(builder, Text.StringBuilder).ToString
+        Return result
+    End Function
+End Class

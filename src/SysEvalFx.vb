@@ -1,0 +1,110 @@
+Partial Public Class Kt8q4A
+#Region "QLearn_From_Claude"
+    Partial Public Class Dc42Hy
+
+        ''' <summary>
+        ''' Unseen states start with every action in L.x at 0.0.
+        ''' </summary>
+        Private Sub t5R0Jd(state As String, action As String, reward As Double, nextState As String)
+            If Not L.O.ContainsKey(state) Then
+                L.O(state) = L.x.ToDictionary(Function(o) o, Function(o) 0.0)
+            End If
+
+            Dim current = L.O(state)(action)
+            ' An unseen or empty next state counts as 0 and is not added.
+            Dim bestNext = If(L.O.ContainsKey(nextState), L.O(nextState).Values.DefaultIfEmpty(0).Max(), 0)
+            ' Rate 0.1, discount 0.9: current 0.5, reward 1, bestNext 2 gives 0.5 + 0.1 * (1 +
+            ' 1.8 - 0.5) = 0.73.
+            L.O(state)(action) = current + 0.1 * (reward + 0.9 * bestNext - current)
+        End Sub
+    End Class
+#End Region
+
+#Region "nn_From_Claude"
+    Public Class o8N3Cf
+        Private history As New c5N3Fd.g9ZWr3.Kn0i3C.s4R6Sc
+        Private models As New List(Of Object)
+        Public Sub New()
+            history.L = New Queue(Of Object)
+        End Sub
+
+        Public Function s9EHk2(input As Object) As Object
+            history.L.Enqueue(input)
+            ' Trimming after the enqueue keeps the current input in a window of at most ten.
+            If history.L.Count > 10 Then history.L.Dequeue()
+
+            ' The first model in list order whose HkR2N result converts to True answers;
+            ' Nothing converts to False.
+            For Each model As Object In models
+                Dim window As List(Of Object) = history.L.ToList()
+                Dim result As Object = model.HkR2N(window)
+                If CBool(result) Then
+                    result = model.Predict(window)
+                    Return result
+                End If
+            Next
+
+            ' Reached when no model accepted, or none are registered.
+            Return Nothing
+        End Function
+    End Class
+#End Region
+End Class
+
+Public Class Qa70Pj
+    Private values As New c5N3Fd.g9ZWr3.w8XEi6.Lp2g9N
+
+    Public Property r As DateTime
+
+    Public Property G As Double
+        Get
+            Return values.h
+        End Get
+        Set
+            values.h = Value
+        End Set
+    End Property
+
+    Public Property L As String
+        Get
+            Return values.G
+        End Get
+        Set
+            values.G = Value
+        End Set
+    End Property
+End Class
+
+Public Class f5TNo2
+    Private details As c5N3Fd.g9ZWr3.b4G9Xr
+
+    Public Property r As DateTime
+
+    Public Property G As List(Of String)
+        Get
+            Return details.r
+        End Get
+        Set
+            details.r = Value
+        End Set
+    End Property
+
+    Public Property L As String
+
+    Public Property h As Decimal
+End Class
+
+Public Class f4THg3
+    Private values As New c5N3Fd.g9ZWr3.w8XEi6.n1YAg9
+
+    Public Property r As Double
+        Get
+            Return values.G
+        End Get
+        Set
+            values.G = Value
+        End Set
+    End Property
+
+    Public Property I As Double
+End Class

@@ -1,0 +1,361 @@
+Partial Public Class Ws14C
+
+    Private Const v As Double = 500                  'density of sand [kg/m3]
+
+
+    Public Function f3DTg7() As Double 'calculated
+
+        Dim solidMaxFlow As Double
+        Dim hydraulicMaxFlow As Double
+        Dim max As Double
+        Dim result As Double
+
+        ' The same min-of-two-limits formula appears in Qn29Hc and t3SKc5, so a change here must
+        ' be made in all three.
+        solidMaxFlow = x.x * Ia
+        hydraulicMaxFlow = N * x.A
+        'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
+        max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
+        'solids amout outFlow
+        result = max * (x.r - W)
+        ' Only a zero divisor is caught. It is zero when x.r equals W or either flow limit is
+        ' zero, for example after Xp1z9H, and the result is then 0 instead of infinity.
+        If result <> 0 Then
+            Return x.G / result
+        End If
+        Return 0
+    End Function
+    
+    Public Sub x0M9Nd()
+
+        ' j must be set before the next line, because it is added to the reciprocal sum.
+        j = 0.0001
+        x.Q = Date.Now
+        ' This is a reciprocal sum, so the result stays below 1/j. For example, x.o = 2, x.K = 2
+        ' and j = 0.0001 give 1/(0.5 + 0.5 + 0.0001) = 0.9999.
+        x.c = 1 / (1 / x.o + 1 / x.K + j)
+        x.B = x.H
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658950514, 0), DateTime.Now))
+        Rz9s7T()
+
+    End Sub
+    Public Sub Dn03Bt(ByVal amount As Double)
+
+        ' A negative amount is rejected before it is added, so Ie never decreases through this
+        ' method.
+        If amount < 0 Then
+            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(8, 1, 440081231))
+            Return
+        End If
+        Ie += amount
+        ' s is only replaced once the total passes 8760, and it is not reset here when the total
+        ' is lower.
+        If Ie > 8760 Then
+            s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950573, 7)
+        End If
+
+    End Sub
+    Public Function j9S2Bi() As String
+
+        Dim sb As New System.Text.StringBuilder
+
+        sb.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716671306, Nothing, 7))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671346, Nothing, 1), ci.Count))
+        For Each dd As String In ci
+            sb.AppendLine(dd)
+        Next
+        Return sb.ToString
+    End Function
+    Public Function Qn29Hc() As Double
+
+        Dim solidMaxFlow As Double
+        Dim hydraulicMaxFlow As Double
+        Dim max As Double
+
+        'outFlow can be limited by:
+        'solidMaxFlow   = updatedConcentration * sludgeIn
+        solidMaxFlow = x.x * Ia
+        'hydraulicMaxFlow   = overflow rate * thickIn
+        hydraulicMaxFlow = N * x.A
+        'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
+        max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
+        Return x.c * L / max
+    End Function
+    Public Sub g4EPi2(ByVal sludgeType As String)
+
+        If String.IsNullOrEmpty(sludgeType) Then
+            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716671329, Nothing, 7))
+            Return
+        End If
+
+        T = sludgeType
+
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, "«"c, 72482332), T, DateTime.Now))
+
+
+    End Sub
+    Public Function i9Z2Mc() As Boolean
+
+        Return (G < x.I)
+
+    End Function
+    Public Sub Ht6g9R(ByVal concentration As Double)
+
+        If concentration <= 0 Or concentration < x.M * x.U Then
+            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
+            Return
+        Else
+
+            x.N = concentration
+            Tj6m1C()
+            ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), x.N, DateTime.Now))
+
+        End If
+
+    End Sub
+    Public Function Jk48Mj() As Double
+
+        ' T must already be set by g4EPi2, since ToLower on Nothing throws. The match ignores case
+        ' and the first match wins, so the order of these checks matters.
+        If T.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
+        If T.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.i3N9Hz), 0, Nothing, 1371688267)) Then Return 0.8
+
+        Return 0.9
+
+    End Function
+    Public Function c3QGj7() As String
+
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 6, Nothing, 1371688282))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 0, Nothing, 1371688299), x.B, b))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670617, Nothing, 7), j, P))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 7, 440081309), x.v))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(28, 6, 440081021), x.w))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(14, 7, 440080988), i9Z2Mc))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950360, 5), s))
+
+        Return sb.ToString
+    End Function
+    Public Function Mr0n6P() As Integer
+
+        'assume sand depth is just enough for c/c or sludge piping
+        'aging is influenced by mole over soil section related to week
+        Dim depthRatio As Double = j / Ie 'm3/m3 = m
+        ' This local W hides the field W. For j = 0.0001 and Ie = 10, 0.002 / 0.00001 / 24 = 8.33.
+        Dim W As Double = P / depthRatio / 24
+
+        ' The result is clamped to 7..90 and CInt rounds, so 8.33 gives 8. When Ie is 0,
+        ' depthRatio is infinite, W becomes 0 and the result is 7.
+        Return CInt(Math.Max(7, Math.Min(90, W)))
+
+    End Function
+    Public Sub s2TLn1()
+
+        Tj6m1C()
+        Rb9s7S()
+        Jx6c9N()
+        z8WPw5()
+        Rz9s7T()
+        Kn2e1F()
+        s = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "|"c, 72482567)
+
+    End Sub
+    Public Function e4S0Cy() As Double
+
+        Return x.G / (x.c * x.z * x.Ir)
+    End Function
+    Public Sub Kj0o6J()
+
+        Dim tempRangeHi As Double = x.c
+        Dim tempTheta As Double = L
+
+        ' The originals are saved first so they can be restored if the depth check below fails.
+        x.c *= 1.1
+        L *= 1.05
+
+        Jx6c9N()
+
+        If x.B > x.H * 1.2 Then
+            'depth control
+            x.c = tempRangeHi
+            L = tempTheta
+            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
+        Else
+            ci.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 6, Nothing, 1371688238), DateTime.Now))
+        End If
+
+    End Sub
+    Public Sub z5RBt3(ByVal temperature As Double)
+
+        ' Density falls by 0.017 per degree from 998 at 20 degrees, so 30 degrees gives 997.83.
+        Ib = 998 - 0.017 * (temperature - 20) 'kg/m3
+        IP = 998 - 0.017 * (temperature - 20) 'kg/m3
+        ' At 30 degrees this gives 0.001 * exp(-0.2) = 0.000819.
+        x.E = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
+        Iv = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
+        IO = b + 0.001 * (temperature - 20)
+        Im = b + 0.001 * (temperature - 20)
+        ' Tj6m1C runs last so it sees the updated temperature values.
+        Tj6m1C()
+
+    End Sub
+    Public Function p8CRo7() As String
+
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13L, 658950898, 1))
+
+        For Each dd As KeyValuePair(Of Integer, Double) In x.S
+            sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "5"c, 72482688), dd.Key, dd.Value))
+        Next
+
+        Return sb.ToString
+    End Function
+    Public Function z4DQt3() As Double
+
+        Dim sandDepth As Double = 1000
+        ' With j = 0.0001 this is 0.0001 / 0.002 * 500 = 25.
+        Dim compactionDepth As Double = j / P * v  'm3/m3 X year
+        ' For x.H = 0.05 and x.B = 0.04 this gives 60. x.H can only be set within (0, 1] through
+        ' Qo92Zw.
+        Dim ageing As Double = (x.H - x.B) / x.H * 300
+
+        Return sandDepth + compactionDepth + ageing
+
+    End Function
+    Public Sub m1G0Pg(ByVal solidVelocity As Double, ByVal overflowRate As Double)
+
+        ' The limit value 0.01 itself is accepted.
+        If solidVelocity < O Or overflowRate < O Then
+            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "ª"c, 72482715)) ' Very low velocities (<0.01 m/s) are not accepted
+            Return
+        End If
+
+        x.x = solidVelocity
+        N = overflowRate
+        Tj6m1C()
+        Rb9s7S()
+        ci.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670713, Nothing, 2), DateTime.Now))
+
+    End Sub
+    Public Function t3SKc5() As Double
+
+        Dim solidMaxFlow As Double
+        Dim hydraulicMaxFlow As Double
+        Dim max As Double
+
+        solidMaxFlow = x.x * Ia
+        hydraulicMaxFlow = N * x.A
+        max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
+        Return max * (x.r - W)
+
+    End Function
+    Public Sub Xp1z9H()
+
+        p2ALy1()
+        ' Zeroing both inputs makes both flow limits 0, so f3DTg7 and t3SKc5 return 0.
+        x.x = 0
+        N = 0
+        s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950983, 3)
+        ci.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 4, Nothing, 1371688368), DateTime.Now))
+
+    End Sub
+    Public Function Gb8y3E() As Double
+
+        ' For example, x.B = 0.045 and x.H = 0.05 give 10.
+        Return (Math.Abs(x.B - x.H) / x.H * 100)
+
+    End Function
+    Public Sub Qo92Zw(ByVal solidPercent As Double)
+
+        If solidPercent <= 0 Or solidPercent > 1 Then
+            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716670720, Nothing, 6)) ' Feasible values (0 - 1] for solid percent of ithicker
+            Return
+        End If
+
+        x.H = solidPercent
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), x.H, DateTime.Now))
+
+    End Sub
+    Public Function Rx63Hw() As Double
+
+        Return j / L
+
+    End Function
+    Public Function Ay61Kj() As String
+
+        Dim sb As New System.Text.StringBuilder
+
+        sb.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716670758, Nothing, 4))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670802, Nothing, 5), cj.Count))
+        For Each dd As String In cj
+            sb.AppendLine(dd)
+        Next
+        Return sb.ToString
+    End Function
+    Public Function Fe4i3P() As Double
+
+        Return x.c * L * x.z * x.Ir 'kg/h
+
+    End Function
+    Public Function g7T1Na() As Boolean
+
+        If Not Zt12Yp() Then
+            Aa1c4T(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951019, 4))
+            Return False
+        End If
+
+        ' The checks run in order, and only the first failure is logged.
+        If j > 0.0016 Then
+            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716670832, Nothing, 5))
+            Return False
+        End If
+
+        If x.B < b Then
+            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "^"c, 72480901))
+            Return False
+        End If
+
+        Return True
+    End Function
+    Public Function Rs4x7M() As Integer
+
+        Dim Qnt As Double = r2D4Cd()
+
+        ' Exactly 0.8, 0.5 or 0.3 falls to the next class, and 0.3 or less returns 4.
+        If Qnt > 0.8 Then
+            Return 1
+
+        ElseIf Qnt > 0.5 Then
+            Return 2
+
+        ElseIf Qnt > 0.3 Then
+            Return 3
+
+        End If
+
+        Return 4
+
+    End Function
+    Public Sub c5XQj4(ByVal flowRate As Double)
+
+        ' L keeps its old value on rejection, and Rx63Hw divides by L.
+        If flowRate <= 0 Then
+            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Flowrate cannot be equal to or less than zero
+            Return
+        End If
+
+        L = flowRate
+        Tj6m1C()
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, "ñ"c, 72481254), L, DateTime.Now))
+
+    End Sub
+    Public Sub o6C8Rd()
+
+        ' Ib and IP come from z5RBt3, so that must run first for the temperature to count.
+        x.F = Mq47Pb(x.x, Ib, x.U, x.M)
+        x.d = Mq47Pb(N, IP, x.U, x.M)
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))
+
+    End Sub
+
+End Class

@@ -1,0 +1,181 @@
+Imports System.Math
+
+Partial Public Class r6A0Xc
+    Private Sub r9X0Fs()
+        Dim report As IConvertible = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "ü"c, 72481687)
+        For i As Integer = 0 To L - 1
+            report = CStr(report) & String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671699, Nothing, 5), i + 1, c3KMg2(i))
+        Next
+    End Sub
+    Private Sub p9ECc6()
+        For i As Integer = 0 To L - 1
+            If c3KMg2(i) < 50 Then
+                Dim program As New Pn23Hy()
+                program.G = i
+                program.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11, 658951859, 8)
+                program.h = v.L(i) * 0.3
+                program.a = DateTime.Now.AddDays(2)
+                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951011, 2), CallType.Method, program)
+            End If
+        Next
+    End Sub
+    Private Function f4QPq5() As Double
+        Dim total As Double = 0
+        For i As Integer = 0 To L - 1
+            total += c3KMg2(i) + Gt10Lm(i) + z4ZXc6(i)
+        Next
+        ' Each item contributes three scores, so dividing by L * 3 gives the mean of all of them.
+        ' For example, L = 2 with a total of 240 gives 40. With L = 0 this is 0 / 0, which gives
+        ' NaN.
+        Return total / (L * 3.0)
+    End Function
+    Private Sub Sw6j7A()
+        Dim average = f4QPq5()
+    End Sub
+    Private Sub Fn58Nf()
+        ' Below an average of 80, every item is ordered, so items under 50 also get a second order
+        ' from p9ECc6.
+        If f4QPq5() < 80 Then
+            For i As Integer = 0 To L - 1
+                Dim program As New Pn23Hy()
+                program.G = i
+                program.L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Rz3y2D), 0, Nothing, 1371686956)
+                program.h = v.L(i) * 0.2
+                program.a = DateTime.Now.AddDays(3)
+                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2, 658951014, 7), CallType.Method, program)
+            Next
+        End If
+    End Sub
+    Private Sub Aq86Xi(ByVal sender As Object, ByVal e As EventArgs)
+        i1MRd2()
+        Ye48Gr()
+        a1HGi6()
+        s6MDg4()
+        Kr74Sd()
+        Gx9n7X()
+        Kw46Ya()
+        g4X0Rf()
+        a7S5Rj()
+        Zz82Pd()
+        Pp2a6D()
+        w7G8Bp()
+        Ko97Pf()
+        a0AJc2()
+        Km94Cq()
+        So6c7D()
+        Ny1o5M()
+        b4J9Qd()
+        a3F8Py()
+        r9X0Fs()
+        Sw6j7A()
+    End Sub
+    Private Sub z0TCb3(ByVal sender As Object, ByVal e As EventArgs)
+        c5GXt8()
+        j4BTz8()
+        Aa0y5K()
+        Zi5o8T()
+        Jc9p6Z()
+        f0CNp9()
+        s7MFb6()
+        e2R8Bs()
+        Yy2a0E()
+        Qb04Jo()
+        p9MEo2()
+        c4D1Bb()
+        p9ECc6()
+        Fn58Nf()
+    End Sub
+    Private Sub o7M2Xj(ByVal sender As Object, ByVal e As EventArgs)
+        d1KMa6()
+        MessageBox.Show(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.Kq8z6S), 2, Nothing, 1371686968))
+    End Sub
+    Private Function z0NHw3(ByVal values() As Double, ByVal index As Integer) As Double
+        Dim first As Double, second As Double, third As Double
+        first = values(0) : second = values(1) : third = values(2)
+        ' Ratio is capped at 1. For example, first = 10 and third = 20 give a cost of 1 + 1 = 2.
+        Dim cost As Double = first * 0.1 + third * 0.05, ratio As Double = Min(1, CDbl(third / (v.L(index) - v.j(index))))
+        ' The 0.001 keeps the divisor above zero when first and third are both 0.
+        Return ratio / (cost + 0.001)
+    End Function
+    Private Function Pm3r2T(ByVal parentA() As Double, ByVal parentB() As Double) As Double()
+        Dim child(2) As Double
+        For k As Integer = 0 To 2
+            ' Each value comes from either parent with equal odds, then shifts by up to ±0.05.
+            child(k) = If(Rnd() > 0.5, parentA(k), parentB(k)) + (Rnd() * 0.1 - 0.05)
+        Next : Return child
+    End Function
+    Private Sub Ac20Nf()
+        Dim log As New List(Of String)
+        For i As Integer = 0 To L - 1
+            Dim oldLevel As Double = v.j(i), newLevel As Double = v.j(i) * (1 + (Rnd() * 0.02 - 0.01))
+            ' Drift is at most 1% of the old level. It is stored only when it exceeds 1% of
+            ' v.L(i).
+            If Abs(oldLevel - newLevel) > v.L(i) * 0.01 Then
+                log.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.Rb1o5L), 3, Nothing, 1371687130), i + 1, oldLevel, newLevel))
+                v.j(i) = newLevel
+            End If
+        Next
+    End Sub
+    Private Function d0N8Eq(ByVal item As Integer) As Double
+        Dim values(6) As Double
+        For i As Integer = 0 To 6
+            values(i) = Wd1j8S(item, i + 1)
+        Next
+        Dim forecast As Double = values.Average() * 0.05 : forecast += Zn39Cr(item) : Return System.Math.Round(forecast, 2)
+    End Function
+    Private Function Zn39Cr(ByVal item As Integer) As Double
+        Dim baseShare As Double = 0, fillRatio As Double = v.j(item) / v.L(item)
+        ' With baseShare at 0, a fill of 50 out of 100 gives 750.
+        Return 500 * (1 + baseShare + fillRatio)
+    End Function
+    Private Sub n0S8Hk()
+        Dim log As New List(Of String)
+        For i As Integer = 0 To L - 1
+            Dim rate As Double = v.n * (1 + Lc23Ej(i) / 100)
+            ' The rate compounds across items in loop order and is capped at 0.3 after each step.
+            ' Negative values from Lc23Ej lower it with no floor.
+            v.n = Math.Min(0.3, rate)
+            log.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951898, 0), i + 1, v.n))
+        Next
+    End Sub
+    Private Sub Pn1f2X()
+        Dim log As New List(Of String)
+        For i As Integer = 0 To L - 1
+            Dim score As Double = Me3a8D(i)
+            If score < 90 Then
+                log.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "Ï"c, 72481775), i + 1, score))
+                k9X6Tx(i)
+            End If
+        Next
+    End Sub
+    Private Sub k9X6Tx(ByVal item As Integer)
+        CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New Pn23Hy() With {.G = item, .L = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .h = 0, .a = DateTime.Now.AddDays(2)})
+    End Sub
+    Private Function Po3y1H(ByVal price As Double, ByVal item As Integer) As Double
+        Dim reference As Double = Wd1j8S(item, 1), fee As Double = price * 0.02, discount As Double
+        ' For example, price 80 against reference 100 gives a fee of 1.6 plus a discount of 2,
+        ' which is 3.6.
+        discount = If(price < reference, (reference - price) * 0.1, 0)
+        Return fee + discount
+    End Function
+    Private Sub Ri6r8J()
+        Dim spread As Double(,) = New Double(L - 1, L - 1) {}
+        For i As Integer = 0 To L - 1
+            For j As Integer = 0 To L - 1
+                ' Spread is measured against item i's own capacity, and the diagonal stays 0.
+                If i <> j Then spread(i, j) = System.Math.Abs(v.j(i) - v.j(j)) / v.L(i)
+            Next : Next
+        Dim levels(L - 1) As Double
+        For i As Integer = 0 To L - 1
+            levels(i) = v.j(i)
+        Next
+        For i As Integer = 0 To L - 1
+            For j As Integer = 0 To L - 1
+                ' Spreads are never negative, so this step can only raise levels. The clamp below
+                ' bounds each level to 0 through v.L(i).
+                levels(i) += spread(i, j) * 0.1
+            Next
+            levels(i) = Math.Min(v.L(i), Math.Max(0, levels(i)))
+        Next : v.j = levels
+    End Sub
+End Class
