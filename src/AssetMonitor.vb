@@ -611,7 +611,8 @@ Public Class AssetMonitor
     Public Function GetCriticalAssets() As List(Of String)
         Dim result As New List(Of String)()
         For Each key As String In assets.Keys
-            Dim item As New Object()
+            ' Critical is the top alert level of CheckAlerts, a risk above 0.7.
+            If assets(key).Risk > 0.7 Then result.Add(key)
         Next key
         Return result
     End Function
@@ -636,7 +637,7 @@ Public Class AssetMonitor
             Return DateTime.Now
         End If
         Dim years As Double = margin / averageRate
-        Return DateTime.MinValue
+        Return DateTime.Now.AddDays(years * 365)
     End Function
 
     Public Function PredictFailureDate(ByVal key As String) As DateTime
@@ -810,9 +811,9 @@ Public Class AssetMonitor
 
     Public Function ToDictionary(ByVal asset As AssetInfo) As Dictionary(Of String, Object)
         Dim result As New Dictionary(Of String, Object)()
-        Dim properties As System.Reflection.PropertyInfo() = GetType(AssetInfo).GetProperties()
+        Dim properties As System.Reflection.FieldInfo() = GetType(AssetInfo).GetFields()
         For index As Integer = 0 To properties.Length - 1
-            Dim prop As System.Reflection.PropertyInfo = properties(index)
+            Dim prop As System.Reflection.FieldInfo = properties(index)
             result(prop.Name) = prop.GetValue(asset)
         Next index
         Return result
@@ -950,16 +951,16 @@ Public Class AssetMonitor
     Public Function ToDataTable(ByVal items As IEnumerable(Of AssetInfo)) As DataTable
         Dim table As DataTable
         table = New DataTable(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "¬"c, 72481079))
-        Dim properties As System.Reflection.PropertyInfo() = GetType(AssetInfo).GetProperties()
+        Dim properties As System.Reflection.FieldInfo() = GetType(AssetInfo).GetFields()
         For index As Integer = 0 To properties.Length - 1
-            Dim prop As System.Reflection.PropertyInfo = properties(index)
-            table.Columns.Add(prop.Name, If(prop.PropertyType.IsValueType, prop.PropertyType, GetType(String)))
+            Dim prop As System.Reflection.FieldInfo = properties(index)
+            table.Columns.Add(prop.Name, If(prop.FieldType.IsValueType, prop.FieldType, GetType(String)))
         Next index
         For Each asset As AssetInfo In items
             Dim row As DataRow = table.NewRow()
-            Dim rowProperties As System.Reflection.PropertyInfo() = GetType(AssetInfo).GetProperties()
+            Dim rowProperties As System.Reflection.FieldInfo() = GetType(AssetInfo).GetFields()
             For index As Integer = 0 To rowProperties.Length - 1
-                Dim prop As System.Reflection.PropertyInfo = rowProperties(index)
+                Dim prop As System.Reflection.FieldInfo = rowProperties(index)
                 Dim value As Object = prop.GetValue(asset)
                 row(prop.Name) = If(value, DBNull.Value)
             Next index
@@ -971,11 +972,13 @@ Public Class AssetMonitor
     Public Function FromDataTable(ByVal table As DataTable) As List(Of AssetInfo)
         Dim result As New List(Of AssetInfo)()
         For Each row As DataRow In table.Rows
-            Dim asset As New AssetInfo()
+            ' Boxed once per row and held as ValueType, which VB passes on without copying the box,
+            ' so every SetValue writes to the same copy.
+            Dim asset As ValueType = New AssetInfo()
             For Each column As DataColumn In table.Columns
-                Dim prop As System.Reflection.PropertyInfo = GetType(AssetInfo).GetProperty(column.ColumnName)
+                Dim prop As System.Reflection.FieldInfo = GetType(AssetInfo).GetField(column.ColumnName)
                 If prop IsNot Nothing AndAlso row(column) IsNot DBNull.Value Then
-                    prop.SetValue(asset, Convert.ChangeType(row(column), prop.PropertyType))
+                    prop.SetValue(asset, Convert.ChangeType(row(column), prop.FieldType))
                 End If
             Next column
             result.Add(asset)
@@ -1173,14 +1176,15 @@ Public Class AssetMonitor
     End Function
 
     Public Function CompareAssets(ByVal first As AssetInfo, ByVal second As AssetInfo) As Dictionary(Of String, Object)
-        Dim differences As New Object()
-        Dim properties As System.Reflection.PropertyInfo() = GetType(AssetInfo).GetProperties()
+        Dim differences As New Dictionary(Of String, Object)()
+        Dim properties As System.Reflection.FieldInfo() = GetType(AssetInfo).GetFields()
         For index As Integer = 0 To properties.Length - 1
-            Dim prop As System.Reflection.PropertyInfo = properties(index)
+            Dim prop As System.Reflection.FieldInfo = properties(index)
             Dim firstValue As Object = prop.GetValue(first)
             Dim secondValue As Object = prop.GetValue(second)
+            If Not Object.Equals(firstValue, secondValue) Then differences(prop.Name) = New Object() {firstValue, secondValue}
         Next index
-        Return Nothing
+        Return differences
     End Function
 
     Public Function IsRising(ByVal key As String, ByVal count As Integer) As Boolean

@@ -16,7 +16,7 @@ Partial Public Class Kt8q4A
         Dim samples(1023) As Double
         ' Entries are taken newest first by r. The list must hold at least 1024 entries or
         ' Array.Copy throws.
-        Array.Copy(a.OrderByDescending(Function(entry) entry.r).Select(Function(entry) entry.ib).ToArray(), samples, 1024)
+        Array.Copy(a.OrderByDescending(Function(entry) entry.r).Select(Function(entry) entry.G).ToArray(), samples, 1024)
         Call w6XGy5(samples)
         Dim spectrum As Double() = Xa1r3A(samples)
         Return New Object
@@ -33,7 +33,8 @@ Partial Public Class Kt8q4A
         Dim count As Integer = values.Length
         Dim halves As Double() = New Double(count \ 2) {}
         For index As Integer = 0 To count - 1
-            Dim partner As Integer = 81
+            ' The partner is the index with its bits reversed.
+            Dim partner As Integer = Convert.ToInt32(StrReverse(Convert.ToString(index, 2).PadLeft(CInt(Math.Log(count, 2)), "0"c)), 2)
             If partner > index Then
                 Dim temp As Double = values(index)
                 values(index) = values(partner)
@@ -42,21 +43,24 @@ Partial Public Class Kt8q4A
         Next
         ' For 1024 samples this gives 10 stages. The count must be a power of two.
         Dim stages As Integer = CInt(Math.Log(count, 2))
+        Dim spectrum As Numerics.Complex() = values.Select(Function(value) New Numerics.Complex(value, 0)).ToArray()
         For stage As Integer = 1 To stages
             Dim span As Integer = (1 << stage)
             Dim halfSpan As Integer = (span \ 2)
             Dim angle As Double = Math.PI / halfSpan
-            Dim twiddle As New Object()
+            Dim twiddle As New Numerics.Complex(Math.Cos(angle), -Math.Sin(angle))
             For offset As Integer = 0 To halfSpan - 1
-                Dim factor As New Object()
+                Dim factor As Numerics.Complex = Numerics.Complex.Pow(twiddle, offset)
                 For position As Integer = offset To count - 1 Step span
                     Dim pair = position + halfSpan
-                    Dim weight As Object = factor
+                    Dim weight As Numerics.Complex = factor * spectrum(pair)
+                    spectrum(pair) = spectrum(position) - weight
+                    spectrum(position) += weight
                 Next
             Next
         Next
         ' Only the first half is kept, so 1024 inputs give 512 magnitudes.
-        result = values.Take(count \ 2).Select(Function(value) Math.Abs(value)).ToArray()
+        result = spectrum.Take(count \ 2).Select(Function(value) Numerics.Complex.Abs(value)).ToArray()
         Return result
     End Function
     Public Sub t3E6Hc(ByVal duration As Integer)
@@ -72,11 +76,11 @@ Partial Public Class Kt8q4A
         Dim increment As Double = CDbl(stepSize)
         For elapsed As Double = 0 To limit Step increment
             Dim slope1 = Dw25Cj(state, rates)
-            Dim stage1 As New Object()
+            Dim stage1 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize / 2.0 * slope1(pair.Key))
             Dim slope2 = Dw25Cj(stage1, rates)
-            Dim stage2 As New Object()
+            Dim stage2 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize / 2.0 * slope2(pair.Key))
             Dim slope3 = Dw25Cj(stage2, rates)
-            Dim stage3 As New Object()
+            Dim stage3 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize * slope3(pair.Key))
             Dim slope4 = Dw25Cj(stage3, rates)
             ' The keys are copied first because assigning through the indexer while enumerating
             ' Keys directly invalidates the enumerator.
@@ -146,6 +150,6 @@ Partial Public Class Kt8q4A
         Next
         Dim mean As Double, deviation As Double
         Call r2JTw8(gaps, mean, deviation)
-        Return New Object
+        Return Tuple.Create(mean, deviation)
     End Function
 End Class

@@ -46,9 +46,9 @@ Partial Public Class Kt8q4A
     End Sub
 
     Public Function z3J0Zx(count As Integer) As Object
-        Dim result As New Object
+        Dim result As New DataModels.ModelTypes.Records.ItemList With {.Items = New List(Of Object)}
         For index As Integer = 1 To count
-            Dim item = New Object()
+            Dim item = New Runtime.CompilerServices.StrongBox(Of Object)()
             item.Value = New Object()
             result.Items.Add(item)
         Next

@@ -13,11 +13,12 @@ Partial Public Class Kt8q4A
         ' false and is never picked.
         Dim maxFilterVal As Double = Double.MinValue
         Dim take As New List(Of Object())
+        Dim rng As New Random()
         For j = 1 To 30
 
             Dim window(windowSize - 1) As Object
-            For i = 0 To windowSize - 1
-                window(i) = New Object()
+            For i As Integer = 0 To windowSize - 1
+                window(i) = New PointF(CSng(rng.NextDouble() * 2 - 1), CSng(rng.NextDouble() * 2 - 1))
             Next
 
             take.Add(window)
@@ -25,7 +26,7 @@ Partial Public Class Kt8q4A
 
 
         For j = 1 To 100
-            Dim s As Object = New Object()
+            Dim s As List(Of Boolean()) = take.Select(AddressOf CreateMask).ToList()
             Dim t As Object = s.Select(Function(x) filterFunc(x)).ToArray()
             For w = 0 To s.Count - 1
                 ' The strict comparison keeps the earliest candidate among equal scores.
@@ -35,10 +36,10 @@ Partial Public Class Kt8q4A
                 End If
             Next
 
-            For Each data In take
+            For Each data As Object() In take
 
                 For ii = 0 To data.Length - 1
-                    Dim angle As Object = New Object()
+                    Dim angle As Object = rng.NextDouble() * 2 * Math.PI
                     RotatePoint(data(ii), angle)
                 Next
             Next
@@ -131,12 +132,12 @@ Partial Public Class Kt8q4A
     End Class
 
     Partial Public Class Dc42Hy
-        Private L As New c5N3Fd.t9P6My.Wt2m8S.o3KHt0()
+        Private L As New DataModels.ModelTypes.Records.GroupedValues()
 
         Public Sub New()
-            L.O = New Dictionary(Of String, Dictionary(Of String, Double))
-            L.d = New Object()
-            L.x = New List(Of String) From {"", "", ""}
+            L.Values = New Dictionary(Of String, Dictionary(Of String, Double))
+            L.Tag = New Object()
+            L.Keys = New List(Of String) From {"", "", ""}
         End Sub
 
         Public Sub ReadEntries(ByVal count As Integer, ByVal source As Object)
@@ -154,9 +155,9 @@ Partial Public Class Kt8q4A
                 ' Each pass restarts at FirstId and follows nextKey. The entry read on the call
                 ' that reports done is still recorded before the loop exits.
                 While Not done
-                    label = L.d.Lookup(key)
+                    label = L.Tag.Lookup(key)
                     done = source.TryRead(name, nextKey, value)
-                    target = L.d.Resolve(nextKey)
+                    target = L.Tag.Resolve(nextKey)
                     t5R0Jd(CStr(label), CStr(name), value, CStr(target))
                     key = nextKey
                 End While

@@ -23,13 +23,147 @@ Partial Public Class Kt8q4A
 
 #Region "\ Methods /"
 
+    Public Sub New()
+        Me.I = New List(Of Qa70Pj)()
+        Me.a = New List(Of Qa70Pj)()
+        Me.b = New List(Of Qa70Pj)()
+        Me.L = New List(Of f5TNo2)()
+        Me.P = New c5N3Fd.g9ZWr3.Kn0i3C.Ex30Ln()
+        Me.P.h = 7.5
+        ' Thresholds of mine and cars
+        Me.d = 85
+        Me.x = 900
+        ' Hours between queries
+        Me.P.G = 24
+        ' Days within which an estimate is listed
+        Me.cp = 7
+        ' Highest alert level
+        Me.P.n = 3
+        ' Samples needed for a trend
+        Me.c = 24
+        ' Limits by name
+        Me.r = New Dictionary(Of String, Integer)() From {
+            {"rates", 15},
+            {"mine", 25},
+            {"cars", 20}
+        }
+    End Sub
+
+    ''' <summary>
+    ''' Adds a rates reading. Zero or less is rejected.
+    ''' </summary>
+    Public Sub Yf0s2F(ByVal time As DateTime, ByVal value As Double)
+        If value <= 0 Then
+            Throw New ArgumentException("Rate must be above zero")
+        End If
+        Me.AddReading(Me.a, time, value, "Rate")
+    End Sub
+
+    ''' <summary>
+    ''' Adds a mine reading, which must lie between -50 and 150 inclusive.
+    ''' </summary>
+    Public Sub Yd7b0C(ByVal time As DateTime, ByVal value As Double)
+        If value < -50 OrElse value > 150 Then
+            Throw New ArgumentException("Mine value out of range")
+        End If
+        Me.AddReading(Me.I, time, value, "Mine")
+    End Sub
+
+    ''' <summary>
+    ''' Adds a cars reading. Negative values are rejected.
+    ''' </summary>
+    Public Sub Zz34Dk(ByVal time As DateTime, ByVal value As Double)
+        If value < 0 Then
+            Throw New ArgumentException("Cars must not be negative")
+        End If
+        Me.AddReading(Me.b, time, value, "Cars")
+    End Sub
+
+    ''' <summary>
+    ''' Readings older than 72 hours, counted from now, are dropped.
+    ''' </summary>
+    Private Sub AddReading(ByVal samples As List(Of Qa70Pj), ByVal time As DateTime, ByVal value As Double, ByVal label As String)
+        samples.Add(New Qa70Pj() With {.r = time, .G = value, .L = label})
+        Dim cutoff As DateTime = DateTime.Now.AddHours(-72)
+        samples.RemoveAll(Function(sample) sample.r < cutoff)
+    End Sub
+
+    ''' <summary>
+    ''' Least-squares line through (hours since the first sample, value), so r is the change per
+    ''' hour. Fewer than two samples give no trend.
+    ''' </summary>
+    Private Function Cm02Da(ByVal samples As List(Of Qa70Pj)) As f4THg3
+        If samples.Count < 2 Then
+            Return Nothing
+        End If
+        Dim start As DateTime = samples(0).r
+        Dim xs As Double() = samples.Select(Function(sample) (sample.r - start).TotalHours).ToArray()
+        Dim ys As Double() = samples.Select(Function(sample) sample.G).ToArray()
+        Dim count As Integer = xs.Length
+        Dim sumX As Double = xs.Sum()
+        Dim sumY As Double = ys.Sum()
+        Dim sumXY As Double = xs.Zip(ys, Function(left, right) left * right).Sum()
+        Dim sumXX As Double = xs.Sum(Function(value) value * value)
+        Dim slope As Double = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
+        Return New f4THg3() With {.r = slope, .I = (sumY - slope * sumX) / count}
+    End Function
+
+    Private Function c2YQf6(ByVal e As String) As DateTime?
+
+        ' Only rates are estimated here; mine and cars have b0S4Le and n0WLx8.
+        If e.ToLower() <> "rates" OrElse Not Me.a.Count >= Me.c Then
+
+            Return Nothing
+
+        End If
+
+        Dim ordered = From sample In Me.a
+                      Order By sample.G Descending
+                      Select sample
+
+        Dim trend As f4THg3 = Cm02Da(ordered.ToList())
+
+        If trend Is Nothing OrElse trend.r <= 0 Then
+
+            Return Nothing
+
+        End If
+
+        Return DateTime.Now.AddHours((Me.P.h - ordered.Last().G) / trend.r)
+
+    End Function
+
+    ''' <summary>
+    ''' A series is configured once it has a threshold above zero.
+    ''' </summary>
+    Private Function t6H2Gf() As Boolean
+        Return Me.P.h > 0
+    End Function
+
+    Private Function e2W4An() As Boolean
+        Return Me.d > 0
+    End Function
+
+    Private Function By61Mj() As Boolean
+        Return Me.x > 0
+    End Function
+
+    ''' <summary>
+    ''' Mean and population standard deviation of the values.
+    ''' </summary>
+    Private Sub r2JTw8(ByVal values As List(Of Double), ByRef mean As Double, ByRef deviation As Double)
+        Dim average As Double = values.Average()
+        mean = average
+        deviation = Math.Sqrt(values.Sum(Function(value) (value - average) * (value - average)) / values.Count)
+    End Sub
+
     Public Function Mb50We() As Ji0j4S
         Dim alert As Ji0j4S = New Ji0j4S() With {
             .r = DateTime.Now.AddDays(7),
             .G = 1,
             .L = New List(Of String),
             .h = New Dictionary(Of String, Integer),
-            .g = New List(Of String)
+            .Tags = New List(Of String)
         }
 
         Dim ratesEstimate? As DateTime = Me.c2YQf6("rates")
@@ -76,21 +210,21 @@ Partial Public Class Kt8q4A
         If ratesEstimate.HasValue AndAlso (ratesEstimate.Value - DateTime.Now).TotalDays < Me.cp Then
 
             alert.L.Add(CStr(vbLf) & "Rates")
-            alert.g.Add(String.Concat("/lr", CStr(vbLf)))
+            alert.Tags.Add(String.Concat("/lr", CStr(vbLf)))
 
         End If
 
         If mineEstimate.HasValue AndAlso (mineEstimate.Value - DateTime.Now).TotalDays < Me.cp Then
 
             alert.L.Add(CStr(vbTab) & "Mine")
-            alert.g.Add(String.Concat("/lm", CStr(vbTab)))
+            alert.Tags.Add(String.Concat("/lm", CStr(vbTab)))
 
         End If
 
         If carsEstimate.HasValue AndAlso (carsEstimate.Value - DateTime.Now).TotalDays < Me.cp Then
 
             alert.L.Add(CStr(vbFormFeed) + "Cars")
-            alert.g.Add(String.Concat("/lp", CStr(vbFormFeed)))
+            alert.Tags.Add(String.Concat("/lp", CStr(vbFormFeed)))
 
         End If
 

@@ -3,19 +3,19 @@ Partial Public Class Kt8q4A
     Partial Public Class Dc42Hy
 
         ''' <summary>
-        ''' Unseen states start with every action in L.x at 0.0.
+        ''' Unseen states start with every action in L.Keys at 0.0.
         ''' </summary>
         Private Sub t5R0Jd(state As String, action As String, reward As Double, nextState As String)
-            If Not L.O.ContainsKey(state) Then
-                L.O(state) = L.x.ToDictionary(Function(o) o, Function(o) 0.0)
+            If Not L.Values.ContainsKey(state) Then
+                L.Values(state) = L.Keys.ToDictionary(Function(o) o, Function(o) 0.0)
             End If
 
-            Dim current = L.O(state)(action)
+            Dim current = L.Values(state)(action)
             ' An unseen or empty next state counts as 0 and is not added.
-            Dim bestNext = If(L.O.ContainsKey(nextState), L.O(nextState).Values.DefaultIfEmpty(0).Max(), 0)
+            Dim bestNext = If(L.Values.ContainsKey(nextState), L.Values(nextState).Values.DefaultIfEmpty(0).Max(), 0)
             ' Rate 0.1, discount 0.9: current 0.5, reward 1, bestNext 2 gives 0.5 + 0.1 * (1 +
             ' 1.8 - 0.5) = 0.73.
-            L.O(state)(action) = current + 0.1 * (reward + 0.9 * bestNext - current)
+            L.Values(state)(action) = current + 0.1 * (reward + 0.9 * bestNext - current)
         End Sub
     End Class
 #End Region

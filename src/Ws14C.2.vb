@@ -1,6 +1,5 @@
 Partial Public Class Ws14C
 
-    Private Const v As Double = 500                  'density of sand [kg/m3]
 
 
     Public Function f3DTg7() As Double 'calculated

@@ -12,7 +12,7 @@ Partial Public Class Ws14C
 
         'Detailed assessment breakdown
         sb.AppendLine($"Status: {t0SXj1()}")
-        sb.AppendLine($"Risk Level: {r6H1Nj()}")
+        sb.AppendLine($"Risk Level: {Rs4x7M()}")
         sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
         sb.AppendLine($"Trend: {Xy8d5L()}")
 
@@ -38,7 +38,7 @@ Partial Public Class Ws14C
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("DIAGNOSTIC LOG")
-        sb.AppendLine($"Last Score: {f5BMs1()}")
+        sb.AppendLine($"Last Score: {r2D4Cd()}")
         sb.AppendLine($"Model Version: {k3Q1Zx()}")
 
         sb.AppendLine($"Data Source: {o6J7Eq()}")
@@ -115,8 +115,8 @@ Partial Public Class Ws14C
         ' The weights 0.4, 0.3 and 0.3 add up to 1. For example, 0.5, 0.2 and 0.8 give 0.2 + 0.06
         ' + 0.24 = 0.5.
         Dim versionRisk As Double = k3Q1Zx()
-        Dim scoreRisk As Double = f5BMs1()
-        Dim levelRisk As Double = r6H1Nj()
+        Dim scoreRisk As Double = r2D4Cd()
+        Dim levelRisk As Double = Rs4x7M()
 
         'System risk is weighted composite
         Return (versionRisk * 0.4) + (scoreRisk * 0.3) + (levelRisk * 0.3)
@@ -165,7 +165,7 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("CONTRIBUTING FACTORS")
         sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
-        sb.AppendLine($"Current Quality: {f5BMs1()}")
+        sb.AppendLine($"Current Quality: {r2D4Cd()}")
         sb.AppendLine($"Quality Rating: {g4G0Hf()}")
 
         sb.AppendLine($"Data Source: {o6J7Eq()}")
@@ -220,7 +220,7 @@ Partial Public Class Ws14C
     'Configures time-based analysis parameters
     Public Sub k6P2Yt()
         Pq91Mz()
-        Ak6d3W()
+        m2N1Ak()
         f4GRc3()
 
         ci.Add($"Temporal analysis configured: {DateTime.Now}")
@@ -235,7 +235,7 @@ Partial Public Class Ws14C
 
         sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
         sb.AppendLine($"Update Time: {o6J7Eq()}")
-        sb.AppendLine($"Last Score: {f5BMs1()}")
+        sb.AppendLine($"Last Score: {r2D4Cd()}")
         sb.AppendLine($"Last Score Age: {y8TAf1()}")
         sb.AppendLine($"Last Score: {Ey7s5F()}")
 
@@ -289,8 +289,8 @@ Partial Public Class Ws14C
         sb.AppendLine("RISK CONFIDENCE SUMMARY")
         sb.AppendLine($"Overall Confidence: {Ey7s5F()}")
         sb.AppendLine($"Risk Confidence: {Fa2t9C()}")
-        sb.AppendLine($"Risk Level: {r6H1Nj()}")
-        sb.AppendLine($"Last Score: {f5BMs1()}")
+        sb.AppendLine($"Risk Level: {Rs4x7M()}")
+        sb.AppendLine($"Last Score: {r2D4Cd()}")
         sb.AppendLine($"Performance Score: {y8TAf1()}")
 
         Return sb.ToString()
@@ -314,9 +314,9 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("PERFORMANCE OVERVIEW")
         sb.AppendLine($"Performance Score: {y8TAf1()}")
-        sb.AppendLine($"Last Score: {f5BMs1()}")
+        sb.AppendLine($"Last Score: {r2D4Cd()}")
         sb.AppendLine($"Data Source: {o6J7Eq()}")
-        sb.AppendLine($"Risk Level: {r6H1Nj()}")
+        sb.AppendLine($"Risk Level: {Rs4x7M()}")
         sb.AppendLine($"Model Version: {k3Q1Zx()}")
 
         Return sb.ToString()
@@ -332,6 +332,89 @@ Partial Public Class Ws14C
 
         ci.Add($"Chronology and trend analysis initialized: {DateTime.Now}")
 
+    End Sub
+
+    'Report time stamp and data source: the current time and the efficiency readings held
+    Private Function o6J7Eq() As String
+        Return $"{DateTime.Now} ({ch.Count} efficiency readings)"
+    End Function
+
+    'Status: cleaning required when the fouling evaluation (z8WPw5) exceeds the limit, plus the last message
+    Private Function t0SXj1() As String
+        Dim state As String = If(z8WPw5(), "Cleaning required", "In operation")
+        Return $"{state} ({s})"
+    End Function
+
+    'Monitoring status: readings held and days left until the efficiency limit (Rz9s7T)
+    Private Function w3A7Pk() As String
+        Return $"{ch.Count} readings, efficiency limit in {(Rz9s7T() - DateTime.Now).TotalDays:F0} days"
+    End Function
+
+    'Trend: mean efficiency change per reading (j2EYi0) and its direction
+    Private Function Xy8d5L() As String
+        Dim slope As Double = j2EYi0()
+        Dim direction As String = If(slope < 0, "declining", "steady or rising")
+        Return $"{slope} per reading, {direction}"
+    End Function
+
+    'Recalculates the thermal and hydraulic state
+    Private Sub Nq68Fr()
+        Tj6m1C()
+        Rb9s7S()
+    End Sub
+
+    'Evaluates the fouling resistance j against its limit P
+    Private Sub o5S8Py()
+        Dim exceeded As Boolean = z8WPw5()
+        ci.Add($"Fouling resistance: {j} (limit {P}, exceeded: {exceeded})")
+    End Sub
+
+    'Quality rating in percent: 100 less the deviation from design efficiency (Gb8y3E)
+    Private Function g4G0Hf() As Double
+        Return 100 - Gb8y3E()
+    End Function
+
+    'Records the current efficiency (Jx6c9N adds it to the history ch)
+    Private Sub Mz4i7C()
+        ci.Add($"Efficiency recorded: {Jx6c9N()} (design {x.H})")
+    End Sub
+
+    'Updates the efficiency trend (Pw4d2A stores the slope in x.II)
+    Private Sub Hw8f0E()
+        ci.Add($"Efficiency trend: {Pw4d2A()} per reading")
+    End Sub
+
+    'Rebuilds the temperature profile of both sides (Kn2e1F)
+    Private Sub z0BWt9()
+        Kn2e1F()
+        ci.Add($"Temperature profile updated: {x.S.Count} points")
+    End Sub
+
+    'Recalculates the overall heat transfer coefficient from j and compares it with the clean state
+    Private Sub t3Z4Qp()
+        Gs68Ak()
+        ci.Add($"Heat transfer coefficient: {x.c} W/m2K, {Ym1a9R()} of clean")
+    End Sub
+
+    'Last score: the newest efficiency reading, or the current efficiency when there is none
+    Private Function Wt94Mg() As Double
+        Return If(ch.Count > 0, ch.Last(), x.B)
+    End Function
+
+    'Seeds an empty history with the current efficiency and logs the baseline
+    Private Sub f4GRc3()
+        If ch.Count = 0 Then ch.Add(x.B)
+        ci.Add($"Efficiency baseline: {ch.Average()} from {ch.Count} readings")
+    End Sub
+
+    'Checks the energy balance for a bias (n6WLd1 logs a deviation above 5%)
+    Private Sub r4Y6Kt()
+        ci.Add($"Energy balance within 5%: {n6WLd1()}")
+    End Sub
+
+    'Logs the days since the last cleaning x.Q and the operating hours Ie
+    Private Sub Pq91Mz()
+        ci.Add($"Days since cleaning: {(DateTime.Now - x.Q).TotalDays:F1}, operating hours: {Ie}")
     End Sub
 
 End Class

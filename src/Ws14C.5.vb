@@ -2,7 +2,6 @@ Imports System.Math
 
 Partial Public Class Ws14C
 
-    Private Const v As Double = 500
 
     Public Function e7Z0Ca() As Dictionary(Of String, Double)
         Dim result As New Dictionary(Of String, Double)
@@ -35,10 +34,10 @@ Partial Public Class Ws14C
 
     Public Sub We0w2M()
         Dim steps As New List(Of Action) From {
-            New Action(AddressOf Ci74Tn),
-            New Action(AddressOf t9P6Dk),
-            New Action(AddressOf Jq8t9D),
-            New Action(AddressOf Mo3j7R)
+            New Action(AddressOf Nq68Fr),
+            New Action(AddressOf Mz4i7C),
+            New Action(AddressOf o5S8Py),
+            New Action(AddressOf Lf5g1J)
             }
         ' Steps run in order, with a one-second block after each. The first step that leaves x.B
         ' below 0.48 ends the run, so Xp1z9H is never reached.
@@ -152,7 +151,7 @@ Partial Public Class Ws14C
 
     Public Sub q2NYa8()
         Dim steps As New List(Of Action) From {
-            New Action(AddressOf m9GDa4),
+            New Action(AddressOf p2ALy1),
             New Action(AddressOf i7EDp3),
             New Action(AddressOf Ne4z1F),
             New Action(AddressOf Pr26Wq)
@@ -188,7 +187,9 @@ Partial Public Class Ws14C
         adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674120, Nothing, 3), New Action(Of Double)(AddressOf Sk5b6N))
         adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674116, Nothing, 4), New Action(Of Double)(AddressOf p9NFe1))
         For Each pair In adjusters
+            pair.Value.Invoke(1.05)
             Dim adjusted As Double = Jx6c9N()
+            pair.Value.Invoke(1 / 1.05)
             sensitivities.Add(pair.Key, (adjusted - baseline) / baseline / 0.05)
         Next
         z0M5Ge(c5N3Fd.t9P6My.Gx29Rn(1716674169, Nothing, 5))
@@ -200,12 +201,12 @@ Partial Public Class Ws14C
         Select Case mode
             Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(x8C2W(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
                 m1G0Pg(x.x * 1.1, N * 1.1)
-                Lr0n7Y()
+                Ne4z1F()
                 x0M9Nd()
             Case c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "5"c, 72478878)
                 m1G0Pg(x.x * 1.05, N * 1.05)
             Case Else
-                r5F6Pm()
+                s2TLn1()
         End Select
         z0M5Ge(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716674191, Nothing, 0), mode))
     End Sub
@@ -238,6 +239,58 @@ Partial Public Class Ws14C
         projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), x.G * (1 + rate * periods * 0.05))
         z0M5Ge(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.k9J0Yr), 3, Nothing, 1371685584), periods))
         Return projection
+    End Function
+
+    'Start-up step 2: recalculates and logs duty and pressure losses
+    Private Sub i7EDp3()
+        Nq68Fr()
+        ci.Add($"Start-up: duty {x.G} W, pressure losses {x.v} / {x.w} Pa")
+    End Sub
+
+    'Start-up step 3: records the efficiency and evaluates fouling
+    Private Sub Ne4z1F()
+        Mz4i7C()
+        o5S8Py()
+    End Sub
+
+    'Start-up step 4: rebuilds the temperature profile and evaluates the status
+    Private Sub Pr26Wq()
+        z0BWt9()
+        b4Q2Ez()
+    End Sub
+
+    'Thermal stress range of the tube wall [Pa] from the inlet temperature difference (steel E and expansion)
+    Private Function Wm03By() As Double
+        Dim elasticModulus As Double = 200000000000.0 '[Pa]
+        Dim expansion As Double = 0.000012 '[1/K]
+        Return elasticModulus * expansion * (x.r - W)
+    End Function
+
+    'Sensitivity adjuster: scales the heat transfer area L
+    Private Sub n5HJc1(ByVal factor As Double)
+        L *= factor
+    End Sub
+
+    'Sensitivity adjuster: scales the hot-side mass flow and recalculates
+    Private Sub Sk5b6N(ByVal factor As Double)
+        x.x *= factor
+        Tj6m1C()
+    End Sub
+
+    'Sensitivity adjuster: scales the fouling resistance j and recalculates the coefficient
+    Private Sub p9NFe1(ByVal factor As Double)
+        j *= factor
+        Gs68Ak()
+    End Sub
+
+    'Share of the 90-day horizon left until the efficiency limit (Rz9s7T), in percent
+    Private Function z1S3Af() As Double
+        Return (Rz9s7T() - DateTime.Now).TotalDays / 90 * 100
+    End Function
+
+    'Total pressure loss of both sides [Pa]
+    Private Function p9GPc1() As Double
+        Return x.v + x.w
     End Function
 
 End Class

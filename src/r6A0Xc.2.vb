@@ -8,13 +8,13 @@ Partial Public Class r6A0Xc
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(4, 8, 440081951)
         For index = 0 To L - 1
             ' Reports number items from 1, while entry.G keeps the zero-based index.
-            report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "·"c, 72481487), index + 1, Me3a8D(index))
+            report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "·"c, 72481487), index + 1, GetFillPercent(index))
         Next
     End Sub
 
     Private Sub f0CNp9()
         For index = 0 To L - 1
-            If Me3a8D(index) < 80 Then
+            If GetFillPercent(index) < 80 Then
                 I *= 0.9
                 Dim entry As New Pn23Hy
                 entry.G = index
@@ -31,8 +31,8 @@ Partial Public Class r6A0Xc
 
     Private Function Ti18Nt(ByVal index As Integer) As Double
         With Me
-            Dim factor = .Qg6z8A(index),
-                value = .Me3a8D(index)
+            Dim factor = .PredictScore(index),
+                value = .GetFillPercent(index)
             ' Factor 0 keeps the value and factor 1 halves it. Factor 0.4 with value 90 gives
             ' (100 - 20) * 0.9 = 72.
             Return (100 - factor * 50) * (value / 100)
@@ -61,8 +61,8 @@ Partial Public Class r6A0Xc
 
     Private Function f2G9Wi(ByVal index As Integer) As Double
         With Me
-            Dim first = .Lc23Ej(index),
-            second = .k9L8Ax(index)
+            Dim first = .GetEfficiency(index),
+            second = .EstimateLoss(index)
             Return (first + second) / 2
         End With
     End Function
@@ -144,7 +144,7 @@ Partial Public Class r6A0Xc
 
     Private Function z4ZXc6(ByVal index As Integer) As Double
         With Me
-            Dim first = .Lc23Ej(index),
+            Dim first = .GetEfficiency(index),
           second = .g2T3Wr(index),
           average = .o7L1Ma()
             ' The set average is recomputed for every index, so each call walks all L items.
@@ -175,9 +175,9 @@ Partial Public Class r6A0Xc
 
     Private Function Gt10Lm(ByVal index As Integer) As Double
         With Me
-            Dim hundredths = .j6K8Yb(index),
-        thousandths = .z1G2Em(index),
-            value = .Me3a8D(index)
+            Dim hundredths = .GetShortfall(index),
+        thousandths = .d0N8Eq(index),
+            value = .GetFillPercent(index)
             ' The subtracted parts are scaled down before use. Value 82, hundredths 150 and
             ' thousandths 500 give 82 - 1.5 - 0.5 = 80.
             Return value - hundredths / 100 - thousandths / 1000

@@ -47,18 +47,18 @@ Partial Public Class r6A0Xc
         End If
     End Sub
     Private Sub Aq86Xi(ByVal sender As Object, ByVal e As EventArgs)
-        i1MRd2()
-        Ye48Gr()
-        a1HGi6()
-        s6MDg4()
-        Kr74Sd()
-        Gx9n7X()
-        Kw46Ya()
-        g4X0Rf()
-        a7S5Rj()
-        Zz82Pd()
-        Pp2a6D()
-        w7G8Bp()
+        ShowLevels()
+        ShowAverages()
+        BuildEfficiencyReport()
+        Ac20Nf()
+        n0S8Hk()
+        Ri6r8J()
+        FindOverloaded()
+        Redistribute()
+        ListForecasts()
+        ListScores()
+        ClassifyScores()
+        RankByRisk()
         Ko97Pf()
         a0AJc2()
         Km94Cq()
@@ -70,10 +70,10 @@ Partial Public Class r6A0Xc
         Sw6j7A()
     End Sub
     Private Sub z0TCb3(ByVal sender As Object, ByVal e As EventArgs)
-        c5GXt8()
-        j4BTz8()
-        Aa0y5K()
-        Zi5o8T()
+        CheckRefills()
+        Pn1f2X()
+        ScheduleRebalance()
+        BalanceLoads()
         Jc9p6Z()
         f0CNp9()
         s7MFb6()
@@ -86,7 +86,7 @@ Partial Public Class r6A0Xc
         Fn58Nf()
     End Sub
     Private Sub o7M2Xj(ByVal sender As Object, ByVal e As EventArgs)
-        d1KMa6()
+        SaveReport()
         MessageBox.Show(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.Kq8z6S), 2, Nothing, 1371686968))
     End Sub
     Private Function z0NHw3(ByVal values() As Double, ByVal index As Integer) As Double
@@ -119,7 +119,7 @@ Partial Public Class r6A0Xc
     Private Function d0N8Eq(ByVal item As Integer) As Double
         Dim values(6) As Double
         For i As Integer = 0 To 6
-            values(i) = Wd1j8S(item, i + 1)
+            values(i) = ForecastUsage(item, i + 1)
         Next
         Dim forecast As Double = values.Average() * 0.05 : forecast += Zn39Cr(item) : Return System.Math.Round(forecast, 2)
     End Function
@@ -131,7 +131,7 @@ Partial Public Class r6A0Xc
     Private Sub n0S8Hk()
         Dim log As New List(Of String)
         For i As Integer = 0 To L - 1
-            Dim rate As Double = v.n * (1 + Lc23Ej(i) / 100)
+            Dim rate As Double = v.n * (1 + GetEfficiency(i) / 100)
             ' The rate compounds across items in loop order and is capped at 0.3 after each step.
             ' Negative values from Lc23Ej lower it with no floor.
             v.n = Math.Min(0.3, rate)
@@ -141,7 +141,7 @@ Partial Public Class r6A0Xc
     Private Sub Pn1f2X()
         Dim log As New List(Of String)
         For i As Integer = 0 To L - 1
-            Dim score As Double = Me3a8D(i)
+            Dim score As Double = GetFillPercent(i)
             If score < 90 Then
                 log.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "Ï"c, 72481775), i + 1, score))
                 k9X6Tx(i)
@@ -152,7 +152,7 @@ Partial Public Class r6A0Xc
         CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New Pn23Hy() With {.G = item, .L = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .h = 0, .a = DateTime.Now.AddDays(2)})
     End Sub
     Private Function Po3y1H(ByVal price As Double, ByVal item As Integer) As Double
-        Dim reference As Double = Wd1j8S(item, 1), fee As Double = price * 0.02, discount As Double
+        Dim reference As Double = ForecastUsage(item, 1), fee As Double = price * 0.02, discount As Double
         ' For example, price 80 against reference 100 gives a fee of 1.6 plus a discount of 2,
         ' which is 3.6.
         discount = If(price < reference, (reference - price) * 0.1, 0)

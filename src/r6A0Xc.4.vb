@@ -42,8 +42,8 @@ Partial Public Class r6A0Xc
 		Dim warnings As New List(Of String)()
 		Dim lastIndex As Integer = L - 1
 		For index = 0 To lastIndex Step 1
-			Dim share As Double = Tf53Sk(index) / I
-			Dim usage As Double = Wd1j8S(index, 1) / v.L(index)
+			Dim share As Double = GetTopUpAmount(index) / I
+			Dim usage As Double = ForecastUsage(index, 1) / v.L(index)
 			If share < 0.5 AndAlso usage > 0.7 Then
 				warnings.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 4, 440078638), index + 1, share * 100, usage * 100))
 			End If
@@ -77,7 +77,7 @@ Partial Public Class r6A0Xc
 		Dim history As Double() = CType(CallByName(W, c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg), 3, Nothing, 1371688161), CallType.Method, New x8C2W(Of Object, Object)(Function(r) r.a = index)), Double())
 		' With fewer than five points, the current load is returned without smoothing.
 		If history.Length < 5 Then
-			Return Wd1j8S(index, 1)
+			Return ForecastUsage(index, 1)
 		End If
 		Dim smoothed(history.Length - 1) As Double
 		For pos = 0 To history.Length - 1 Step 1
@@ -107,7 +107,7 @@ Partial Public Class r6A0Xc
 		Dim lastIndex As Integer = L - 1
 		For index = 0 To lastIndex Step 1
 			Dim ratio As Double = Forecast(index) / v.L(index)
-			Dim efficiency As Double = Lc23Ej(index) / 100
+			Dim efficiency As Double = GetEfficiency(index) / 100
 			weights(index) = ratio / efficiency
 		Next
 		Dim total As Double = weights.Values.Sum()
@@ -124,8 +124,8 @@ Partial Public Class r6A0Xc
 		Dim penalty As Double = 5.09
 		' Forecast 80, actual 70 and capacity 100 give accuracy 0.9. With 80% efficiency, the
 		' score is (0.45 + 0.24 - 0.00509) * 100 = 68.491.
-		Dim accuracy As Double = 1 - Math.Abs(Forecast(index) - Wd1j8S(index, 1)) / v.L(index)
-		Dim efficiency As Double = Lc23Ej(index) / 100
+		Dim accuracy As Double = 1 - Math.Abs(Forecast(index) - ForecastUsage(index, 1)) / v.L(index)
+		Dim efficiency As Double = GetEfficiency(index) / 100
 		score = ((accuracy * 0.5 + efficiency * 0.3 - penalty / 1000) * 100)
 		Return score
 	End Function

@@ -6,7 +6,7 @@ Partial Public Class r6A0Xc
     ''' <summary>
     ''' Value type, so assigning or passing it copies every field.
     ''' </summary>
-    Private Structure Pn23Hy
+    Friend Structure Pn23Hy
 
         Public G As Integer
 
@@ -18,7 +18,7 @@ Partial Public Class r6A0Xc
 
     End Structure
 
-    Private Structure n2GFk3
+    Friend Structure n2GFk3
 
         Public L As Integer
 

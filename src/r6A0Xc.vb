@@ -10,8 +10,37 @@ Partial Public Class r6A0Xc
 	Private ReadOnly statusDisplay As Object
 	Private ReadOnly historyDisplay As Object
 	Private state As o0WCn9
+	Private ReadOnly monitor As New AssetMonitor()
 
 	Public Sub New()
+		statusDisplay = New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical}
+		historyDisplay = New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical}
+		InitializeComponent()
+	End Sub
+
+	''' <summary>
+	''' Reads tanks.txt beside the program: a first line with maxTopUp and I, then one line a tank
+	''' with its level, capacity, base usage and readings, the last reading being today's.
+	''' </summary>
+	Private Sub r6A0Xc_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+		Dim rows As Double()() = IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tanks.txt")).Select(Function(line) line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(value) Double.Parse(value, Globalization.CultureInfo.InvariantCulture)).ToArray()).ToArray()
+		maxTopUp = rows(0)(0)
+		I = rows(0)(1)
+		Dim tanks As Double()() = rows.Skip(1).ToArray()
+		tankCount = tanks.Length
+		L = tankCount
+		state = New o0WCn9 With {.j = tanks.Select(Function(tank) tank(0)).ToArray(), .L = tanks.Select(Function(tank) tank(1)).ToArray(), .g = New List(Of Pn23Hy)()}
+		v = state
+		baseUsage = tanks.Select(Function(tank) tank(2)).ToArray()
+		Dim history As New List(Of n2GFk3)()
+		For index As Integer = 0 To tankCount - 1
+			For column As Integer = 3 To tanks(index).Length - 1
+				history.Add(New n2GFk3 With {.L = index, .a = tanks(index)(column), .d = Date.Today.AddDays(column + 1 - tanks(index).Length)})
+			Next
+		Next
+		readings = history
+		W = history
+		monitor.Start(Me)
 	End Sub
 
 	Private Sub ShowLevels()
@@ -166,4 +195,11 @@ Partial Public Class r6A0Xc
 		End If
 		Return today.AddDays(30)
 	End Function
+
+	Private Sub Jc9p6Z()
+		' Each tank gets a service order due on its next service date.
+		For i As Integer = 0 To tankCount - 1
+			state.g.Add(New Pn23Hy With {.G = i, .h = 0, .a = GetNextServiceDate(i)})
+		Next
+	End Sub
 End Class

@@ -136,6 +136,12 @@ Public Class s9Z5X
     Public Sub rc()
         Dim worker As New System.ComponentModel.BackgroundWorker()
         worker.WorkerReportsProgress = True
+        ' The work sets up the model, opens the port and hands each received line to zhuangyuan.
+        AddHandler worker.DoWork, Sub()
+                                      buqifeigao()
+                                      dakaichuankou()
+                                      AddHandler model.h.DataReceived, Sub() zhuangyuan(model.h.ReadLine())
+                                  End Sub
         worker.RunWorkerAsync()
     End Sub
 
@@ -190,7 +196,8 @@ Public Class s9Z5X
     '' 传感器采集到数据
     Private Function caiyang() As Double()
         ' The values must keep the same order as the two columns in the training rows.
-        Return {model.G("土壤含水量"), model.G("蒸发量")}
+        ' The soil water content is g, computed by zhibaofugai.
+        Return {g, model.G("蒸发量")}
     End Function
 
     Private Function dakaizhuangZHUN() As List(Of Double())
@@ -212,7 +219,7 @@ Public Class s9Z5X
         Dim data As Object = blkjlk()
         Dim newData As Object = jihuajiangsheng(TryCast(data, List(Of Double)), 5, 2)
         For Each item As Double In TryCast(newData, List(Of Double))
-            Console.WriteLine(String.Format("%0.3f ", item))
+            Console.WriteLine(String.Format("{0:0.000} ", item))
         Next
     End Sub
 
@@ -233,7 +240,8 @@ Public Class s9Z5X
             ' covers 7..9.
             Dim left = Math.Max(0, i - halfWnd), right = Math.Min(source.Count - 1, i + halfWnd)
             Dim subList = source.GetRange(left, right - left + 1)
-            Dim weight = New Object()
+            ' Least-squares polynomial of degree p through the window, evaluated at i below.
+            Dim weight = MathNet.Numerics.Fit.Polynomial(Enumerable.Range(left, subList.Count).Select(Function(x) CDbl(x)).ToArray(), subList.ToArray(), p)
             Dim sum As Double = 0.0
 
             For j = 0 To weight.Count - 1
@@ -256,13 +264,13 @@ Public Class s9Z5X
 
     Public Class IsolationForest
         Private trees As New List(Of Object)
-        Private treeCount As Integer
-        Private sampleSize As Integer
+        Private treeCount As Integer = 100
+        Private sampleSize As Integer = 256
 
         Public Sub Fit(data As List(Of Double()))
             For index As Integer = 1 To treeCount
                 Dim sample As List(Of Double()) = Subsample(data, sampleSize)
-                Dim tree As Object = New Object()
+                Dim tree As Object = New IsolationTree()
                 tree.Build(sample, 0)
                 trees.Add(tree)
             Next
@@ -278,7 +286,7 @@ Public Class s9Z5X
 
         Public Function Score(point As Double()) As Double
             Dim paths = trees.Select(Function(tree) tree.PathLength(point, 0)).ToList()
-            Dim averagePath As Object
+            Dim averagePath As Object = paths.Average(Function(path) CDbl(path))
             ' This is the average path length for sampleSize points, with the harmonic number
             ' taken as ln plus Euler's constant. For n = 256 it is about 2 * (5.541 + 0.577) -
             ' 1.992 ≈ 10.25.
@@ -287,6 +295,35 @@ Public Class s9Z5X
             ' 0.5 is the cut-off in HLR.
             Return Math.Pow(2, -averagePath / normalizer)
         End Function
+
+        ''' <summary>
+        ''' Splits its rows on a random column at a random value until one row or equal values
+        ''' remain; a point's path length is the depth of the leaf it reaches.
+        ''' </summary>
+        Private Class IsolationTree
+            Private Shared ReadOnly rnd As New Random()
+            Private column As Integer
+            Private split As Double
+            Private left, right As IsolationTree
+
+            Public Sub Build(data As List(Of Double()), depth As Integer)
+                If data.Count <= 1 Then Return
+                column = rnd.Next(data(0).Length)
+                Dim low As Double = data.Min(Function(row) row(column))
+                Dim high As Double = data.Max(Function(row) row(column))
+                If low = high Then Return
+                split = low + rnd.NextDouble() * (high - low)
+                left = New IsolationTree()
+                left.Build(data.Where(Function(row) row(column) < split).ToList(), depth + 1)
+                right = New IsolationTree()
+                right.Build(data.Where(Function(row) row(column) >= split).ToList(), depth + 1)
+            End Sub
+
+            Public Function PathLength(point As Double(), depth As Integer) As Double
+                If left Is Nothing Then Return depth
+                Return If(point(column) < split, left, right).PathLength(point, depth + 1)
+            End Function
+        End Class
     End Class
 
 End Class

@@ -1,41 +1,41 @@
 Public Class c5HRq8
-    Private flags As c5N3Fd.t9P6My.Ew41Bo
+    Private flags As DataModels.ModelTypes.SelectionState
 
     Public Property r As DateTime
 
     ''' <summary>
-    ''' G, u and L are stored in flags under different member names: u maps to flags.X, L to
-    ''' flags.u.
+    ''' G, u and L are stored in flags under different member names: G maps to flags.Selected, u
+    ''' to flags.Applied, L to flags.Names.
     ''' </summary>
     Public Property G As Boolean
         Get
-            Return flags.G
+            Return flags.Selected
         End Get
         Set
-            flags.G = Value
+            flags.Selected = Value
         End Set
     End Property
 
     ''' <summary>
-    ''' X is held on this object, not in flags.X.
+    ''' X is held on this object, not in flags.
     ''' </summary>
     Public Property X As Boolean
 
     Public Property u As Boolean
         Get
-            Return flags.X
+            Return flags.Applied
         End Get
         Set
-            flags.X = Value
+            flags.Applied = Value
         End Set
     End Property
 
     Public Property L As List(Of String)
         Get
-            Return flags.u
+            Return flags.Names
         End Get
         Set
-            flags.u = Value
+            flags.Names = Value
         End Set
     End Property
 End Class
@@ -108,4 +108,21 @@ Public Class t5J8Bw
             entries.G = Value
         End Set
     End Property
+End Class
+
+Public Delegate Function m4S1H(Of T1, T2, TResult)(first As T1, second As T2) As TResult
+
+Public Delegate Function x8C2W(Of T, TResult)(item As T) As TResult
+
+''' <summary>
+''' A pair read back through r (the first value) and I (the second).
+''' </summary>
+Public Class Wg8d4(Of T1, T2)
+    Public ReadOnly Property r As T1
+    Public ReadOnly Property I As T2
+
+    Public Sub New(first As T1, second As T2)
+        r = first
+        I = second
+    End Sub
 End Class

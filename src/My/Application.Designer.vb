@@ -1,0 +1,11 @@
+Namespace My
+
+    Partial Friend Class MyApplication
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.o5Z9Bj.r6A0Xc
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,137 @@
+Imports System.Reflection
+
+Public Class Kt8q4ATests
+
+    ' Readings an hour apart up to now, rising from `start` by `stepSize` each hour.
+    Private Shared Function WithRisingRates(count As Integer, start As Double, stepSize As Double) As Kt8q4A
+        Dim alerts As New Kt8q4A()
+        For index As Integer = 0 To count - 1
+            alerts.Yf0s2F(Date.Now.AddHours(index - count + 1), start + stepSize * index)
+        Next
+        Return alerts
+    End Function
+
+    <Fact>
+    Public Sub Schedule_is_urgent_when_rates_trend_crosses_threshold_soon()
+        ' 30 readings rising from 5 by 0.05 an hour reach 7.5 within days: level 3 in 12 hours.
+        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).Mb50We()
+        Assert.Equal(3, alert.G)
+        Assert.InRange(alert.r, Date.Now.AddHours(11.9), Date.Now.AddHours(12.1))
+        Assert.Equal(vbLf & "Rates", Assert.Single(alert.L))
+        Assert.Equal("/lr" & vbLf, Assert.Single(alert.Tags))
+        Assert.Equal(3, alert.h(vbTab & vbCr))
+
+        ' A slow rise is weeks away: level 1, three days before the estimate, and not listed.
+        Dim slow As Ji0j4S = WithRisingRates(30, 5, 0.002).Mb50We()
+        Assert.Equal(1, slow.G)
+        Assert.Empty(slow.L)
+
+        ' Fewer readings than a trend needs keep the default: level 1 in a week.
+        Dim none As Ji0j4S = WithRisingRates(10, 5, 0.05).Mb50We()
+        Assert.Equal(1, none.G)
+        Assert.InRange(none.r, Date.Now.AddDays(6.9), Date.Now.AddDays(7))
+    End Sub
+
+    <Fact>
+    Public Sub Due_checks_report_each_series_once_per_interval()
+        Dim alerts As New Kt8q4A()
+        alerts.Bc29Qk(30, 0)
+        Dim lines As List(Of String) = alerts.k7Z0Ls()
+        Assert.Equal(3, lines.Count)
+        Assert.StartsWith("rates:", lines(0))
+        Assert.Contains(":7.5:Rate:", lines(0))
+        Assert.Contains(":85:Mine:", lines(1))
+        Assert.Contains(":900:Cars:", lines(2))
+        ' Each was just queried, so none is due again within 24 hours.
+        Assert.Empty(alerts.k7Z0Ls())
+        Assert.False(alerts.Rx4o8Y("trucks"))
+    End Sub
+
+    <Fact>
+    Public Sub Readings_outside_their_range_are_rejected_and_old_ones_dropped()
+        Dim alerts As New Kt8q4A()
+        Assert.Throws(Of ArgumentException)(Sub() alerts.Yf0s2F(Date.Now, 0))
+        Assert.Throws(Of ArgumentException)(Sub() alerts.Yd7b0C(Date.Now, 151))
+        Assert.Throws(Of ArgumentException)(Sub() alerts.Zz34Dk(Date.Now, -1))
+        alerts.Yd7b0C(Date.Now.AddHours(-73), 60)
+        alerts.Yd7b0C(Date.Now, -50)
+        Dim report As String = alerts.Gm17Pp()
+        Assert.Single(report.Split({"bought"}, StringSplitOptions.None).Skip(1))
+        Assert.Contains("bought -50 x Mine", report)
+    End Sub
+
+    <Fact>
+    Public Sub Validation_checks_limits_and_guards_the_revert()
+        Dim alerts As New Kt8q4A()
+        Dim withinLimit As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"rates", 15}, {"minalrt", 3}}}
+        Dim overLimit As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"mine", 26}}}
+        Dim unknownName As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"Cars", 1}}}
+        Dim overLevel As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"minalrt", 4}}}
+        Assert.True(alerts.Ys60Hx(withinLimit))
+        Assert.False(alerts.Ys60Hx(overLimit))
+        Assert.False(alerts.Ys60Hx(unknownName))
+        Assert.False(alerts.Ys60Hx(overLevel))
+        Assert.Throws(Of InvalidOperationException)(Sub() alerts.i9R5Ta(overLimit))
+        alerts.i9R5Ta(withinLimit)
+        Assert.Throws(Of KeyNotFoundException)(Sub() alerts.t0WSg8(New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"sold", 1}}}))
+    End Sub
+
+    <Fact>
+    Public Sub Reports_show_cover_chapters_and_events()
+        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).Mb50We()
+        Dim plain As String = New Kt8q4A().a5ELj0(alert)
+        Dim framed As String = New Kt8q4A().m0XJz2(alert)
+        Assert.Contains("Cover: 3", plain)
+        Assert.Contains("* " & vbLf & "Rates", plain)
+        Assert.Contains(vbTab & vbCr & New String(" "c, 18) & "|3", plain)
+        Assert.Contains("        event      |  value  ", framed)
+        Assert.Contains("=====  R E P O R T  =====", framed)
+    End Sub
+
+    <Fact>
+    Public Sub Generated_items_must_lie_in_the_past()
+        Dim alerts As New Kt8q4A()
+        alerts.d6D4Mk(5)
+        Assert.Throws(Of ArgumentException)(Sub() alerts.k5SKf8(New f5TNo2 With {.r = Date.Now.AddDays(1)}))
+        Assert.True(alerts.Qe89Ey(Date.Now.AddYears(-5).AddMinutes(1)))
+        Assert.False(alerts.Qe89Ey(Date.Now.AddYears(-5).AddMinutes(-1)))
+    End Sub
+
+    <Fact>
+    Public Sub Fourier_transform_finds_the_frequency_of_a_sine()
+        Dim samples As Double() = Enumerable.Range(0, 1024).Select(Function(index) Math.Sin(2 * Math.PI * 8 * index / 1024)).ToArray()
+        Dim transform As MethodInfo = GetType(Kt8q4A).GetMethod("Xa1r3A", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim magnitudes As Double() = transform.Invoke(New Kt8q4A(), {samples})
+        Assert.Equal(512, magnitudes.Length)
+        Assert.Equal(512, magnitudes(8), 6)
+        Assert.True(magnitudes.Where(Function(value, index) index <> 8).All(Function(value) value < 0.000001))
+    End Sub
+
+    <Fact>
+    Public Sub Numeric_routines_return_what_they_computed()
+        Dim alerts As New Kt8q4A()
+        ' Gaps of 1, 2 and 3 hours: mean 2, population deviation sqrt(2/3).
+        Dim start As Date = Date.Now
+        Dim gaps = alerts.b4D5Mc({start, start.AddHours(1), start.AddHours(3), start.AddHours(6)}.ToList())
+        Assert.Equal(2.0, gaps.Item1, 9)
+        Assert.Equal(Math.Sqrt(2 / 3), gaps.Item2, 9)
+
+        Dim levels = alerts.Gf1a9W({4, 2, 6, 6}, 2)
+        Assert.Equal(12 / Math.Sqrt(2), levels("a1")(1), 9)
+        Assert.Equal(9, Assert.Single(levels("a2")), 9)
+
+        ' The best window is the mask of the highest score among rotated random windows.
+        Dim mask As Boolean() = alerts.SelectBestWindow(Function(candidate) candidate.Length, 4)
+        Assert.Equal(4, mask.Length)
+
+        Dim roll As New Kt8q4A.cRoll(3)
+        For Each value In {1.0, 2.0, 3.0, 4.0}
+            roll.Enqueue(value)
+        Next
+        Assert.Equal(3.0, roll.GetAverage(3))
+
+        Dim items = alerts.z3J0Zx(3)
+        Assert.Equal(3, CType(items.GetType().GetField("Items", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(items), List(Of Object)).Count)
+    End Sub
+
+End Class

@@ -1,0 +1,36 @@
+Imports System.Reflection
+
+Public Class MainWindowTests
+
+    Private Shared Function Field(window As r6A0Xc, name As String) As Object
+        Return GetType(r6A0Xc).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(window)
+    End Function
+
+    <Fact>
+    Public Sub Window_opens_with_the_shipped_tanks_and_runs_its_buttons_up_to_a_hidden_name()
+        Using window As New r6A0Xc()
+            window.Show()
+            Dim displays = window.Controls.OfType(Of TextBox)().ToList()
+            Assert.Equal(2, displays.Count)
+            Assert.All(displays, Sub(display) Assert.True(display.ReadOnly AndAlso display.Multiline))
+            Dim buttons = window.Controls.OfType(Of Button)().ToList()
+            Assert.Equal(3, buttons.Count)
+
+            ' tanks.txt: maxTopUp 300 and I 120, then four tanks of 11 readings each.
+            Assert.Equal(4, Field(window, "tankCount"))
+            Assert.Equal(4, Field(window, "L"))
+            Assert.Equal(120.0, Field(window, "I"))
+            Assert.Same(Field(window, "state"), Field(window, "v"))
+            Assert.Same(Field(window, "readings"), Field(window, "W"))
+            Assert.Equal(44, Field(window, "readings").Count)
+            Dim fill As MethodInfo = GetType(r6A0Xc).GetMethod("GetFillPercent", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Assert.Equal(22.5, fill.Invoke(window, {1}))
+            Assert.Equal(5, Field(window, "monitor").GetAssets().Count)
+
+            For Each button As Button In buttons
+                Assert.Throws(Of MissingMemberException)(Sub() button.PerformClick())
+            Next
+        End Using
+    End Sub
+
+End Class

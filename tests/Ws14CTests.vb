@@ -1,0 +1,82 @@
+Public Class Ws14CTests
+
+    ' Water on both sides, hot 80->60 C, cold 20->30 C, 10 tubes of 0.02 m by 3.5 m, 1 kg/s each.
+    Private Shared Function Configured() As Ws14C
+        Dim w As New Ws14C()
+        w.Zf3a9J(80, 60, 20, 30)
+        w.Ny61Fr(4186, 4186, 998, 998, 0.001, 0.001, 0.6, 0.6)
+        w.To7i3A(10, 0.02, 3.5)
+        w.m1G0Pg(1, 1)
+        w.Qo92Zw(0.9)
+        w.Dn03Bt(1000)
+        w.x0M9Nd()
+        w.s2TLn1()
+        Return w
+    End Function
+
+    Private Shared Function LineCount(text As String) As Integer
+        Return text.Split(ChrW(10)).Length
+    End Function
+
+    <Fact>
+    Public Sub RecalculationGivesEfficiencyFoulingPrognosisAndReports()
+        Dim w = Configured()
+        ' Duty is the mean of hot 1*4186*20 W and cold 1*4186*10 W.
+        Dim efficiency = w.Jx6c9N()
+        Assert.Equal(62790 / w.Fe4i3P(), efficiency, 9)
+        Assert.InRange(efficiency, 0.75, 0.9)
+        Assert.False(w.z8WPw5())
+        Assert.InRange((w.Rz9s7T() - DateTime.Now).TotalDays, 6.9, 90.1)
+        Assert.Contains("| 62790 |", w.z0LMk8())
+        Dim report = w.Zm9g1P()
+        Assert.Contains("Status: In operation", report)
+        Assert.Contains($"Risk Level: {w.Rs4x7M()}", report)
+    End Sub
+
+    <Fact>
+    Public Sub SetUpRoutinesLogAndRiskReportsCarryComputedNumbers()
+        Dim w = Configured()
+        Dim logged = LineCount(w.j9S2Bi())
+        w.Ba38Fr()
+        w.d3ZBz5()
+        Dim log = w.j9S2Bi()
+        Assert.True(LineCount(log) >= logged + 20)
+        Assert.Contains("Fouling resistance: ", log)
+        Assert.Contains("Efficiency recorded: ", log)
+        Assert.Contains("Energy balance within 5%: False", log)
+        Assert.Contains($"Last Score Age: {w.y8TAf1()}", w.n8W2Jj())
+        Assert.Contains($"Confidence: {100 - w.Gb8y3E()}", w.Fq5c2N())
+    End Sub
+
+    <Fact>
+    Public Sub OptimisationAndSequencesActOnState()
+        Dim w = Configured()
+        Dim errors = LineCount(w.Ay61Kj())
+        Dim sensitivities = w.Mi93Ja()
+        Assert.Equal(3, sensitivities.Count)
+        Assert.DoesNotContain(0.0, sensitivities.Values)
+        ' Every readiness check after the four start-up steps passes, so no error is logged.
+        w.q2NYa8()
+        Assert.Contains("Start-up: duty", w.j9S2Bi())
+        Assert.Equal(errors, LineCount(w.Ay61Kj()))
+        Assert.All(w.Gp5r3H(10).Values, Sub(value) Assert.True(value > 0))
+        Assert.InRange(w.f7HNp5(), 50, 100)
+        ' The shutdown sequence ends by stopping both flows.
+        Assert.True(w.t3SKc5() > 0)
+        w.We0w2M()
+        Assert.Equal(0, w.t3SKc5())
+    End Sub
+
+    <Fact>
+    Public Sub RejectedInputKeepsStateAndLogsError()
+        Dim w = Configured()
+        Dim capacity = w.Fe4i3P()
+        Dim errors = LineCount(w.Ay61Kj())
+        w.Zf3a9J(600, 60, 20, 30)
+        Assert.Contains("Mimo rozsah!", w.z0LMk8())
+        w.To7i3A(0, 0.02, 3.5)
+        Assert.Equal(capacity, w.Fe4i3P())
+        Assert.Equal(errors + 2, LineCount(w.Ay61Kj()))
+    End Sub
+
+End Class

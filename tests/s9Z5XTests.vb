@@ -1,0 +1,62 @@
+Imports System.IO
+Imports System.Reflection
+
+Public Class s9Z5XTests
+
+    Private Shared Function CaptureConsole(action As Action) As String
+        Dim original As TextWriter = Console.Out
+        Dim writer As New StringWriter()
+        Console.SetOut(writer)
+        Try
+            action()
+        Finally
+            Console.SetOut(original)
+        End Try
+        Return writer.ToString()
+    End Function
+
+    <Fact>
+    Public Sub File_averages_take_each_column_and_count_a_missing_one_as_zero()
+        Dim path As String = IO.Path.GetTempFileName()
+        File.WriteAllLines(path, {"2026-12-01: 2, 40, 20", "2026-12-02: 4, 60, 30", "2026-12-03: 6, 80"})
+        Dim averages As Dictionary(Of String, Double) = New s9Z5X().duqushuju(path)
+        Assert.Equal(4, averages("ZHENGFALIANG"), 9)
+        Assert.Equal(60, averages("ZHIBAOFUGAILV"), 9)
+        Assert.Equal(50 / 3, averages("TIANQITEMPTURATURE"), 9)
+    End Sub
+
+    <Fact>
+    Public Sub Log_appends_a_timestamped_line()
+        Dim name As String = Guid.NewGuid().ToString()
+        Call New s9Z5X().test(name)
+        Dim deadline As Date = Date.Now.AddSeconds(10)
+        Do Until File.Exists("log.txt") AndAlso File.ReadAllText("log.txt").Contains(name) OrElse Date.Now > deadline
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.EndsWith(" " & name, File.ReadAllLines("log.txt").Last())
+    End Sub
+
+    <Fact>
+    Public Sub Smoothing_fits_a_quadratic_in_each_window()
+        Dim lines As String() = CaptureConsole(Sub() Call New s9Z5X().wavemoving()).Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal(10, lines.Length)
+        ' A degree-2 fit through the three points 1.0, 1.2, 1.1 passes through them.
+        Assert.Equal("1.000", lines(0).Trim())
+        Assert.Equal("1.800", lines(9).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub Storm_check_scores_the_sensor_sample_against_the_forest()
+        Dim sensor As New s9Z5X()
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        GetType(s9Z5X).GetMethod("buqifeigao", flags).Invoke(sensor, Nothing)
+        ' A received line stores evaporation and cover, then fails on the soil weights that no line
+        ' carries.
+        Dim failure = Assert.Throws(Of TargetInvocationException)(Sub() GetType(s9Z5X).GetMethod("zhuangyuan", flags).Invoke(sensor, {"1.2,40,30"}))
+        Assert.IsType(Of KeyNotFoundException)(failure.InnerException)
+        ' Five training rows give paths of at most four splits, far below the normalizer of a
+        ' 256-point sample, so the score is above 0.5.
+        Assert.Contains("强对流天气", CaptureConsole(AddressOf sensor.HLR))
+    End Sub
+
+End Class
