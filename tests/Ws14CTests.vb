@@ -19,7 +19,7 @@ Public Class Ws14CTests
     End Function
 
     <Fact>
-    Public Sub RecalculationGivesEfficiencyFoulingPrognosisAndReports()
+    Public Sub Recalculation_gives_efficiency_fouling_prognosis_and_reports()
         Dim w = Configured()
         ' Duty is the mean of hot 1*4186*20 W and cold 1*4186*10 W.
         Dim efficiency = w.Jx6c9N()
@@ -34,7 +34,7 @@ Public Class Ws14CTests
     End Sub
 
     <Fact>
-    Public Sub SetUpRoutinesLogAndRiskReportsCarryComputedNumbers()
+    Public Sub Set_up_routines_log_and_risk_reports_carry_computed_numbers()
         Dim w = Configured()
         Dim logged = LineCount(w.j9S2Bi())
         w.Ba38Fr()
@@ -49,7 +49,7 @@ Public Class Ws14CTests
     End Sub
 
     <Fact>
-    Public Sub OptimisationAndSequencesActOnState()
+    Public Sub Optimisation_and_sequences_act_on_the_state()
         Dim w = Configured()
         Dim errors = LineCount(w.Ay61Kj())
         Dim sensitivities = w.Mi93Ja()
@@ -68,7 +68,7 @@ Public Class Ws14CTests
     End Sub
 
     <Fact>
-    Public Sub RejectedInputKeepsStateAndLogsError()
+    Public Sub Rejected_input_keeps_the_state_and_logs_an_error()
         Dim w = Configured()
         Dim capacity = w.Fe4i3P()
         Dim errors = LineCount(w.Ay61Kj())
