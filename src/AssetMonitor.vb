@@ -467,7 +467,8 @@ Public Class AssetMonitor
     End Function
 
     Private Sub CheckAlerts()
-        For Each key As String In assets.Keys
+        ' RaiseAlert and ClearAlert assign assets(key), so the keys are walked from a copy.
+        For Each key As String In assets.Keys.ToList()
             Dim asset As AssetInfo = assets(key)
             ' Levels are tested from highest to lowest, so exactly one branch runs. A risk of
             ' exactly 0.3 clears the alert, and 0.5 (thin wall plus stress) gives level 1, not 2.
@@ -489,6 +490,7 @@ Public Class AssetMonitor
         If Not store.R.Contains(key) Then
             store.R.Add(key)
         End If
+        SetAlertState(key, level)
         LogAlert(key, message)
     End Sub
 
@@ -496,6 +498,15 @@ Public Class AssetMonitor
         If store.R.Contains(key) Then
             store.R.Remove(key)
         End If
+        SetAlertState(key, 0)
+    End Sub
+
+    Private Sub SetAlertState(ByVal key As String, ByVal level As Integer)
+        ' AssetState's order (Normal, Watch, Warning, Critical) is the alert level's order.
+        states(key) = CType(level, AssetState)
+        Dim asset As AssetInfo = assets(key)
+        asset.StatusColor = GetLevelColor(level)
+        assets(key) = asset
     End Sub
 
     Private Function GetLevelColor(ByVal level As Integer) As System.Drawing.Color

@@ -80,7 +80,7 @@ Partial Public Class Kt8q4A
 
         Private externalRounding As Boolean
 
-        Private count As Integer
+        Private count As Integer = -1
 
         Public Sub New(ByVal size As Integer)
             Me.filteringWindow = size

@@ -134,18 +134,18 @@ Partial Public Class Kt8q4A
     End Function
 
     ''' <summary>
-    ''' A series is configured once it has a threshold above zero.
+    ''' A series is configured to be reported once it holds readings.
     ''' </summary>
     Private Function t6H2Gf() As Boolean
-        Return Me.P.h > 0
+        Return Me.a.Count > 0
     End Function
 
     Private Function e2W4An() As Boolean
-        Return Me.d > 0
+        Return Me.I.Count > 0
     End Function
 
     Private Function By61Mj() As Boolean
-        Return Me.x > 0
+        Return Me.b.Count > 0
     End Function
 
     ''' <summary>

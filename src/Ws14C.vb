@@ -269,7 +269,7 @@ Partial Public Class Ws14C
         Dim decline As Double = x.H - x.B
         ' Days until efficiency reaches R (0.75) at the rate implied by decline spread over Ie
         ' days; the date is always 7 to 90 days ahead.
-        Dim days As Double = (R - x.B) / (decline / Ie)
+        Dim days As Double = (x.B - R) / (decline / Ie)
         x.Ix = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
 
         Return x.Ix

@@ -133,7 +133,7 @@ Partial Public Class r6A0Xc
         For i As Integer = 0 To L - 1
             Dim rate As Double = v.n * (1 + GetEfficiency(i) / 100)
             ' The rate compounds across items in loop order and is capped at 0.3 after each step.
-            ' Negative values from Lc23Ej lower it with no floor.
+            ' Each step raises it by GetEfficiency's average fill percent of itself.
             v.n = Math.Min(0.3, rate)
             log.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951898, 0), i + 1, v.n))
         Next

@@ -19,7 +19,7 @@ Partial Public Class r6A0Xc
 	End Sub
 
 	''' <summary>
-	''' Reads tanks.txt beside the program: a first line with maxTopUp and I, then one line a tank
+	''' Reads tanks.txt beside the program: a first line with maxTopUp, I and the starting rate n, then one line a tank
 	''' with its level, capacity, base usage and readings, the last reading being today's.
 	''' </summary>
 	Private Sub r6A0Xc_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -29,7 +29,7 @@ Partial Public Class r6A0Xc
 		Dim tanks As Double()() = rows.Skip(1).ToArray()
 		tankCount = tanks.Length
 		L = tankCount
-		state = New o0WCn9 With {.j = tanks.Select(Function(tank) tank(0)).ToArray(), .L = tanks.Select(Function(tank) tank(1)).ToArray(), .g = New List(Of Pn23Hy)()}
+		state = New o0WCn9 With {.j = tanks.Select(Function(tank) tank(0)).ToArray(), .L = tanks.Select(Function(tank) tank(1)).ToArray(), .n = rows(0)(2), .g = New List(Of Pn23Hy)()}
 		v = state
 		baseUsage = tanks.Select(Function(tank) tank(2)).ToArray()
 		Dim history As New List(Of n2GFk3)()

@@ -268,6 +268,7 @@ Public Class s9Z5X
         Private sampleSize As Integer = 256
 
         Public Sub Fit(data As List(Of Double()))
+            sampleSize = Math.Min(sampleSize, data.Count)
             For index As Integer = 1 To treeCount
                 Dim sample As List(Of Double()) = Subsample(data, sampleSize)
                 Dim tree As Object = New IsolationTree()

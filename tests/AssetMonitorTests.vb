@@ -29,6 +29,10 @@ Public Class AssetMonitorTests
             Assert.Equal(1.0, asset.Risk + asset.Health, 9)
             Assert.Equal(asset.Risk > 0.3, monitor.IsAlerted(asset.Id))
             Assert.Equal(asset.Risk > 0.7, monitor.GetCriticalAssets().Contains(asset.Id))
+            ' The alert level of the risk band is the state, and GetLevelColor's colour goes with it.
+            Dim level As Integer = If(asset.Risk > 0.7, 3, If(asset.Risk > 0.5, 2, If(asset.Risk > 0.3, 1, 0)))
+            Assert.Equal(CType(level, AssetMonitor.AssetState), monitor.GetState(asset.Id))
+            Assert.Equal({Color.Green, Color.Yellow, Color.Orange, Color.Red}(level), monitor.GetStatusColor(asset.Id))
             Assert.Equal(asset.CorrosionRate, monitor.GetHistory(asset.Id).Last())
         Next
     End Sub

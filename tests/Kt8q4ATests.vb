@@ -45,6 +45,11 @@ Public Class Kt8q4ATests
         ' Each was just queried, so none is due again within 24 hours.
         Assert.Empty(alerts.k7Z0Ls())
         Assert.False(alerts.Rx4o8Y("trucks"))
+
+        ' A series without readings is not reported.
+        Dim mineOnly As New Kt8q4A()
+        mineOnly.Yd7b0C(Date.Now, 60)
+        Assert.StartsWith("mine:60:85:Mine:", Assert.Single(mineOnly.k7Z0Ls()))
     End Sub
 
     <Fact>
@@ -125,10 +130,11 @@ Public Class Kt8q4ATests
         Assert.Equal(4, mask.Length)
 
         Dim roll As New Kt8q4A.cRoll(3)
-        For Each value In {1.0, 2.0, 3.0, 4.0}
-            roll.Enqueue(value)
-        Next
-        Assert.Equal(3.0, roll.GetAverage(3))
+        ' A part-filled window averages the values it holds.
+        Assert.Equal({4.0, 5.0, 6.0, 8.0}, {4.0, 6.0, 8.0, 10.0}.Select(Function(value)
+                                                                      roll.Enqueue(value)
+                                                                      Return roll.GetAverage(3)
+                                                                  End Function).ToArray())
 
         Dim items = alerts.z3J0Zx(3)
         Assert.Equal(3, CType(items.GetType().GetField("Items", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(items), List(Of Object)).Count)

@@ -1,14 +1,14 @@
 Public Class Ws14CTests
 
     ' Water on both sides, hot 80->60 C, cold 20->30 C, 10 tubes of 0.02 m by 3.5 m, 1 kg/s each.
-    Private Shared Function Configured() As Ws14C
+    Private Shared Function Configured(Optional hours As Double = 1000) As Ws14C
         Dim w As New Ws14C()
         w.Zf3a9J(80, 60, 20, 30)
         w.Ny61Fr(4186, 4186, 998, 998, 0.001, 0.001, 0.6, 0.6)
         w.To7i3A(10, 0.02, 3.5)
         w.m1G0Pg(1, 1)
         w.Qo92Zw(0.9)
-        w.Dn03Bt(1000)
+        w.Dn03Bt(hours)
         w.x0M9Nd()
         w.s2TLn1()
         Return w
@@ -31,6 +31,20 @@ Public Class Ws14CTests
         Dim report = w.Zm9g1P()
         Assert.Contains("Status: In operation", report)
         Assert.Contains($"Risk Level: {w.Rs4x7M()}", report)
+    End Sub
+
+    <Fact>
+    Public Sub Prognosis_is_later_for_a_slower_decline_above_the_limit()
+        ' After 10 hours the baseline efficiency lies 0.02 above the current one for the slow unit
+        ' and 0.04 above it for the fast one.
+        Dim slow = Configured(10), fast = Configured(10)
+        Dim efficiency = slow.Jx6c9N()
+        fast.Jx6c9N()
+        slow.Qo92Zw(efficiency + 0.02)
+        fast.Qo92Zw(efficiency + 0.04)
+        Dim slowDays = (slow.Rz9s7T() - DateTime.Now).TotalDays, fastDays = (fast.Rz9s7T() - DateTime.Now).TotalDays
+        Assert.InRange(fastDays, 6.9, 90.1)
+        Assert.InRange(slowDays, fastDays + 1, 90.1)
     End Sub
 
     <Fact>

@@ -46,7 +46,7 @@ Public Class s9Z5XTests
     End Sub
 
     <Fact>
-    Public Sub Storm_check_scores_the_sensor_sample_against_the_forest()
+    Public Sub Storm_check_scores_training_rows_low_and_far_samples_high()
         Dim sensor As New s9Z5X()
         Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
         GetType(s9Z5X).GetMethod("buqifeigao", flags).Invoke(sensor, Nothing)
@@ -54,9 +54,13 @@ Public Class s9Z5XTests
         ' carries.
         Dim failure = Assert.Throws(Of TargetInvocationException)(Sub() GetType(s9Z5X).GetMethod("zhuangyuan", flags).Invoke(sensor, {"1.2,40,30"}))
         Assert.IsType(Of KeyNotFoundException)(failure.InnerException)
-        ' Five training rows give paths of at most four splits, far below the normalizer of a
-        ' 256-point sample, so the score is above 0.5.
-        Assert.Contains("强对流天气", CaptureConsole(AddressOf sensor.HLR))
+        ' Rows on a line like HLR's five: the forest scores a row among them below the 0.5
+        ' cut-off and a sample far away above it. Eight rows keep both scores clear of chance.
+        Dim rows As List(Of Double()) = Enumerable.Range(0, 8).Select(Function(row) New Double() {1 + row / 10, 2 + row / 10}).ToList()
+        Dim forest As New s9Z5X.IsolationForest()
+        forest.Fit(rows)
+        Assert.InRange(forest.Score(rows(3)), 0, 0.5)
+        Assert.InRange(forest.Score({40, 30}), 0.5, 1)
     End Sub
 
 End Class
