@@ -111,13 +111,25 @@ Partial Public Class Kt8q4A
     Private Function c2YQf6(ByVal e As String) As DateTime?
 
         ' Only rates are estimated here; mine and cars have b0S4Le and n0WLx8.
-        If e.ToLower() <> "rates" Then
+        If e.ToLower() <> "rates" OrElse Not Me.a.Count >= Me.c Then
 
             Return Nothing
 
         End If
 
-        Return EstimateCrossing(Me.a, Me.P.h)
+        Dim ordered = From sample In Me.a
+                      Order By sample.G Descending
+                      Select sample
+
+        Dim trend As f4THg3 = Cm02Da(ordered.ToList())
+
+        If trend Is Nothing OrElse trend.r <= 0 Then
+
+            Return Nothing
+
+        End If
+
+        Return DateTime.Now.AddHours((Me.P.h - ordered.Last().G) / trend.r)
 
     End Function
 
@@ -225,23 +237,14 @@ Partial Public Class Kt8q4A
 
     Private Function b0S4Le() As DateTime?
 
-        Return EstimateCrossing(Me.I, Me.d)
-
-    End Function
-
-    ''' <summary>
-    ''' When the samples' trend reaches the threshold, for the rates, mine and cars estimates.
-    ''' </summary>
-    Private Function EstimateCrossing(ByVal samples As List(Of Qa70Pj), ByVal threshold As Double) As DateTime?
-
         ' Fewer than c samples give no estimate.
-        If Not samples.Count >= Me.c Then
+        If Not Me.I.Count >= Me.c Then
 
             Return Nothing
 
         End If
 
-        Dim ordered = From sample In samples
+        Dim ordered = From sample In Me.I
                       Order By sample.G Descending
                       Select sample
 
@@ -258,7 +261,7 @@ Partial Public Class Kt8q4A
         Dim lastValue As Double = ordered.Last().G
         ' Hours until the threshold at the trend's rate. For example, threshold 100, last value 80
         ' and rate 4 give 5 hours.
-        Dim hoursLeft As Double = (threshold - lastValue) / trend.r
+        Dim hoursLeft As Double = (Me.d - lastValue) / trend.r
 
         Return DateTime.Now.AddHours(hoursLeft)
 
@@ -266,7 +269,28 @@ Partial Public Class Kt8q4A
 
     Private Function n0WLx8() As DateTime?
 
-        Return EstimateCrossing(Me.b, Me.x)
+        If Not Me.b.Count >= Me.c Then
+
+            Return Nothing
+
+        End If
+
+        Dim ordered = From sample In Me.b
+                      Order By sample.G Descending
+                      Select sample
+
+        Dim trend As f4THg3 = Cm02Da(ordered.ToList())
+
+        If trend Is Nothing OrElse trend.r <= 0 Then
+
+            Return Nothing
+
+        End If
+
+        Dim lastValue As Double = ordered.Last().G
+        Dim hoursLeft As Double = (Me.x - lastValue) / trend.r
+
+        Return DateTime.Now.AddHours(hoursLeft)
 
     End Function
 
