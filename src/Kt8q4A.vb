@@ -90,22 +90,24 @@ Partial Public Class Kt8q4A
 
     ''' <summary>
     ''' Least-squares line through (hours since the first sample, value), so r is the change per
-    ''' hour. Fewer than two samples give no trend.
+    ''' hour. Values are measured from the first sample's value, so a steady series sums to exactly
+    ''' 0 and has no slope. Fewer than two samples give no trend.
     ''' </summary>
     Private Function Cm02Da(ByVal samples As List(Of Qa70Pj)) As f4THg3
         If samples.Count < 2 Then
             Return Nothing
         End If
         Dim start As DateTime = samples(0).r
+        Dim first As Double = samples(0).G
         Dim xs As Double() = samples.Select(Function(sample) (sample.r - start).TotalHours).ToArray()
-        Dim ys As Double() = samples.Select(Function(sample) sample.G).ToArray()
+        Dim ys As Double() = samples.Select(Function(sample) sample.G - first).ToArray()
         Dim count As Integer = xs.Length
         Dim sumX As Double = xs.Sum()
         Dim sumY As Double = ys.Sum()
         Dim sumXY As Double = xs.Zip(ys, Function(left, right) left * right).Sum()
         Dim sumXX As Double = xs.Sum(Function(value) value * value)
         Dim slope As Double = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
-        Return New f4THg3() With {.r = slope, .I = (sumY - slope * sumX) / count}
+        Return New f4THg3() With {.r = slope, .I = first + (sumY - slope * sumX) / count}
     End Function
 
     Private Function c2YQf6(ByVal e As String) As DateTime?

@@ -33,6 +33,28 @@ Public Class Kt8q4ATests
     End Sub
 
     <Fact>
+    Public Sub Steady_series_leave_the_schedule_to_the_rates_estimate()
+        ' Readings an hour and a few ticks apart, as a clock read at each reading gives them: a
+        ' steady mine or cars series must have no trend, whatever the ticks.
+        For ticks As Integer = 1 To 12
+            Dim ending As Date = Date.Now
+            Dim rates As New Kt8q4A()
+            Dim all As New Kt8q4A()
+            For index As Integer = 0 To 29
+                Dim time As Date = ending.AddHours(index - 29).AddTicks(index * ticks * 37)
+                rates.Yf0s2F(time, 5 + 0.002 * index)
+                all.Yf0s2F(time, 5 + 0.002 * index)
+                all.Yd7b0C(time, 60)
+                all.Zz34Dk(time, 800)
+            Next
+            Dim expected As Ji0j4S = rates.Mb50We()
+            Dim actual As Ji0j4S = all.Mb50We()
+            Assert.Equal(expected.G, actual.G)
+            Assert.Equal(expected.r, actual.r, TimeSpan.FromMinutes(1))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Due_checks_report_each_series_once_per_interval()
         Dim alerts As New Kt8q4A()
         alerts.Bc29Qk(30, 0)
