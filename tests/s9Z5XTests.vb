@@ -28,10 +28,14 @@ Public Class s9Z5XTests
     <Fact>
     Public Sub Log_appends_a_timestamped_line()
         Dim name As String = Guid.NewGuid().ToString()
+        Dim log As New FileInfo("log.txt")
+        Dim before As Long = If(log.Exists, log.Length, 0)
         Call New s9Z5X().test(name)
         Dim deadline As Date = Date.Now.AddSeconds(10)
-        Do Until File.Exists("log.txt") AndAlso File.ReadAllText("log.txt").Contains(name) OrElse Date.Now > deadline
+        ' Only the length is polled: a read that holds the file open makes the append fail.
+        Do Until log.Exists AndAlso log.Length > before OrElse Date.Now > deadline
             Threading.Thread.Sleep(50)
+            log.Refresh()
         Loop
         Assert.EndsWith(" " & name, File.ReadAllLines("log.txt").Last())
     End Sub
