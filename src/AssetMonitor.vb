@@ -920,6 +920,11 @@ Public Class AssetMonitor
     End Function
 
     Public Sub SimulateFault(ByVal key As String, ByVal fault As String)
+        ' An unknown key has no history or forecast, so storing an asset under it would break the
+        ' next tick.
+        If Not assets.ContainsKey(key) Then
+            Return
+        End If
         Dim asset As AssetInfo = GetAsset(key)
         ' The fault text is lower-cased before matching, so only lower-case Case labels can match.
         Select Case fault.ToLower()

@@ -47,6 +47,9 @@ Public Class AssetMonitorTests
         Assert.Equal(3, monitor.GetAsset(key).AlarmLevel)
         monitor.SimulateFault(key, "unknown")
         Assert.True(monitor.GetAsset(key).AlarmActive)
+        ' A key that names no asset adds none, since the next tick could not update it.
+        monitor.SimulateFault("no such asset", "unknown")
+        Assert.Equal(5, monitor.GetAssets().Count)
         monitor.ResetAlarms()
         Assert.False(monitor.GetAsset(key).AlarmActive)
         Assert.Equal(0, monitor.GetAsset(key).AlarmLevel)
