@@ -429,13 +429,17 @@ Public Class AssetMonitor
         End If
         Dim rate As Double = CalculateCorrosionRate(asset)
         ' NextDouble can return exactly 0, so the rate can be 0 only on that draw with no extra
-        ' terms. That is the one case this guard catches.
+        ' terms. A rate just above 0 is caught further down.
         If rate <= 0 Then
             Return TimeSpan.MaxValue
         End If
         ' Margin and rate are treated as units per year. Example: a margin of 2.0 at 0.05 per year
         ' is 40 years, or 14,600 days.
         Dim years As Double = margin / rate
+        ' A life beyond TimeSpan's range is reported as MaxValue, the same as a zero rate.
+        If years * 365 >= TimeSpan.MaxValue.TotalDays Then
+            Return TimeSpan.MaxValue
+        End If
         Return TimeSpan.FromDays(years * 365)
     End Function
 
@@ -543,8 +547,10 @@ Public Class AssetMonitor
         item.Risk = asset.Risk
         item.RemainingLife = asset.RemainingLife
         ' The failure date is the current time plus the remaining life computed on this tick, so
-        ' it moves every time the update runs.
-        item.FailureDate = DateTime.Now.Add(asset.RemainingLife)
+        ' it moves every time the update runs. A life that reaches past DateTime's range gives
+        ' MaxValue.
+        Dim now As DateTime = DateTime.Now
+        item.FailureDate = If(asset.RemainingLife >= DateTime.MaxValue - now, DateTime.MaxValue, now.Add(asset.RemainingLife))
         item.Recommendation = asset.Recommendation
         forecasts(key) = item
     End Sub
@@ -648,7 +654,12 @@ Public Class AssetMonitor
             Return DateTime.Now
         End If
         Dim years As Double = margin / averageRate
-        Return DateTime.Now.AddDays(years * 365)
+        ' A date past DateTime's range is reported as MaxValue, the same as too short a history.
+        Dim now As DateTime = DateTime.Now
+        If years * 365 >= (DateTime.MaxValue - now).TotalDays Then
+            Return DateTime.MaxValue
+        End If
+        Return now.AddDays(years * 365)
     End Function
 
     Public Function PredictFailureDate(ByVal key As String) As DateTime
@@ -676,7 +687,12 @@ Public Class AssetMonitor
         ' The thickness margin is divided by the fitted rate per history index. Example: a margin
         ' of 1.5 at a slope of 0.01 gives 150 days.
         Dim days As Double = (current - minimum) / slope
-        Return DateTime.Now.AddDays(days)
+        ' A date past DateTime's range is reported as MaxValue, the same as a flat slope.
+        Dim now As DateTime = DateTime.Now
+        If days >= (DateTime.MaxValue - now).TotalDays Then
+            Return DateTime.MaxValue
+        End If
+        Return now.AddDays(days)
     End Function
 
     Public Sub DrawHealthBar(ByVal g As System.Drawing.Graphics, ByVal bounds As System.Drawing.Rectangle, ByVal value As Double)

@@ -72,6 +72,11 @@ Public Class AssetMonitorTests
         history.AddRange({0.1, 0.2, 0.3})
         Assert.InRange(monitor.PredictFailureDate(asset.Id), Date.Now.AddDays((asset.Thickness - asset.MinThickness) / 0.1 - 1), Date.Now.AddDays((asset.Thickness - asset.MinThickness) / 0.1))
         Assert.Equal(DateTime.MaxValue, monitor.PredictFailureDateSmoothed(asset.Id, 0.5))
+        ' Rates too small for the calendar give MaxValue too.
+        history.Clear()
+        history.AddRange({0.000000001, 0.000000002, 0.000000003, 0.000000004, 0.000000005})
+        Assert.Equal(DateTime.MaxValue, monitor.PredictFailureDate(asset.Id))
+        Assert.Equal(DateTime.MaxValue, monitor.PredictFailureDateSmoothed(asset.Id, 0.5))
     End Sub
 
     <Fact>
@@ -150,6 +155,34 @@ Public Class AssetMonitorTests
             monitor.DrawTooltip(graphics, New Point(10, 19), "ok")
             Assert.Equal(Color.DarkOrange.ToArgb(), image.GetPixel(10, 19).ToArgb())
         End Using
+    End Sub
+
+    ' Draws a fixed value, after a pause when asked, in place of the monitor's generator.
+    Private Class FixedRandom
+        Inherits Random
+        Public Value As Double
+        Public Pause As Integer
+        Public Overrides Function NextDouble() As Double
+            Threading.Thread.Sleep(Pause)
+            Return Value
+        End Function
+    End Class
+
+    Private Const Hidden As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+
+    <Fact>
+    Public Sub A_tick_with_a_tiny_corrosion_rate_forecasts_no_failure()
+        Dim monitor As AssetMonitor = Started(False)
+        GetType(AssetMonitor).GetField("randomGenerator", Hidden).SetValue(monitor, New FixedRandom With {.Value = 0.000000001})
+        Dim assets As Dictionary(Of String, AssetMonitor.AssetInfo) = GetType(AssetMonitor).GetField("assets", Hidden).GetValue(monitor)
+        Dim key As String = assets.Keys.First()
+        Dim asset As AssetMonitor.AssetInfo = assets(key)
+        ' No fixed term of the corrosion rate applies, so the rate is the random base alone.
+        asset.Thickness = 10 : asset.Salinity = 0 : asset.Moisture = 0 : asset.PH = 7 : asset.Sulfates = 0 : asset.Chlorides = 0 : asset.Bacteria = 0
+        assets(key) = asset
+        GetType(AssetMonitor).GetMethod("Timer_Tick", Hidden).Invoke(monitor, {Nothing, EventArgs.Empty})
+        Assert.Equal(TimeSpan.MaxValue, monitor.GetAsset(key).RemainingLife)
+        Assert.Equal(DateTime.MaxValue, monitor.GetForecast(key).FailureDate)
     End Sub
 
 End Class
