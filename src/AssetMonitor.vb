@@ -290,12 +290,16 @@ Public Class AssetMonitor
     End Sub
 
     Private Sub Timer_Tick(ByVal sender As Object, ByVal e As EventArgs)
-        UpdateAssets()
-        CheckAlerts()
-        UpdateForecasts()
-        RefreshOwner()
-        PrintStatus()
-        lastUpdate = DateTime.Now
+        ' UpdateAssetsParallel takes the same lock, so no worker writes assets, the histories or
+        ' randomGenerator while a tick runs.
+        SyncLock assets
+            UpdateAssets()
+            CheckAlerts()
+            UpdateForecasts()
+            RefreshOwner()
+            PrintStatus()
+            lastUpdate = DateTime.Now
+        End SyncLock
     End Sub
 
     Private Sub UpdateAssets()
@@ -1019,7 +1023,12 @@ Public Class AssetMonitor
     End Function
 
     Public Sub UpdateAssetsParallel()
-        Parallel.ForEach(assets.Keys.ToList(), Sub(key) UpdateAsset(key))
+        ' Random, Dictionary and List are not thread-safe, so each UpdateAsset runs under the lock.
+        Parallel.ForEach(assets.Keys.ToList(), Sub(key)
+                                                   SyncLock assets
+                                                       UpdateAsset(key)
+                                                   End SyncLock
+                                               End Sub)
     End Sub
 
     Public Function FindNearestValue(ByVal key As String, ByVal target As Double) As Double

@@ -185,4 +185,18 @@ Public Class AssetMonitorTests
         Assert.Equal(DateTime.MaxValue, monitor.GetForecast(key).FailureDate)
     End Sub
 
+    <Fact>
+    Public Sub Parallel_updates_from_two_threads_lose_no_update()
+        Dim monitor As AssetMonitor = Started(False)
+        Dim before As List(Of AssetMonitor.AssetInfo) = monitor.GetAssets()
+        ' The pause keeps each update running long enough for the two calls to meet.
+        GetType(AssetMonitor).GetField("randomGenerator", Hidden).SetValue(monitor, New FixedRandom With {.Value = 0.5, .Pause = 2})
+        Parallel.Invoke(Sub() monitor.UpdateAssetsParallel(), Sub() monitor.UpdateAssetsParallel())
+        For Each asset As AssetMonitor.AssetInfo In before
+            ' Each update adds StressGrowth once.
+            Assert.Equal(asset.Stress + asset.StressGrowth + asset.StressGrowth, monitor.GetAsset(asset.Id).Stress)
+            Assert.Equal(monitor.GetHistory(before(0).Id).Count, monitor.GetHistory(asset.Id).Count)
+        Next
+    End Sub
+
 End Class
