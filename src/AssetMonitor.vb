@@ -1132,11 +1132,14 @@ Public Class AssetMonitor
     Public Sub FlashControl(ByVal control As System.Windows.Forms.Control, ByVal times As Integer, ByVal delay As Integer)
         Dim originalColor As System.Drawing.Color = control.BackColor
         ' Each pass sleeps for twice the delay, so the whole call takes times × 2 × delay
-        ' milliseconds on the caller's thread.
+        ' milliseconds on the caller's thread. Sleeping holds up the message loop, so each colour
+        ' is painted at once with Refresh.
         For index As Integer = 1 To times
             control.BackColor = System.Drawing.Color.Red
+            control.Refresh()
             System.Threading.Thread.Sleep(delay)
             control.BackColor = originalColor
+            control.Refresh()
             System.Threading.Thread.Sleep(delay)
         Next index
     End Sub

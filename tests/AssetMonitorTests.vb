@@ -199,4 +199,24 @@ Public Class AssetMonitorTests
         Next
     End Sub
 
+    Private Class PaintedPanel
+        Inherits Panel
+        Public ReadOnly Painted As New List(Of Color)()
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            Painted.Add(BackColor)
+            MyBase.OnPaint(e)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub Flash_paints_the_red_while_the_caller_waits()
+        Using form As New Form(), panel As New PaintedPanel() With {.Dock = DockStyle.Fill}
+            form.Controls.Add(panel)
+            form.Show()
+            Application.DoEvents()
+            Call New AssetMonitor().FlashControl(panel, 1, 1)
+            Assert.Contains(Color.Red, panel.Painted)
+        End Using
+    End Sub
+
 End Class
