@@ -119,7 +119,7 @@ Partial Public Class Kt8q4A
     End Function
     Private Function p3CHj6(ByVal values As Double(), ByVal lag As Integer, ByVal seasonLength As Integer, ByVal windowSize As Integer, ByVal horizon As Integer) As List(Of Double)
         Dim length As Integer = values.Length
-        Dim source = New Object()
+        Dim source = values.ToList()
         Dim alpha As Double = 0.6
         Dim beta As Double = 0.3
         Dim differences As New List(Of Double)
@@ -127,7 +127,7 @@ Partial Public Class Kt8q4A
             differences.Add(source(index) - alpha * source(index - 1))
         Next
         Dim forecast As New List(Of Double)
-        Dim level = source.smoothed
+        Dim level = source.Aggregate(Function(smoothed, value) alpha * value + (1 - alpha) * smoothed)
         For stepIndex As Integer = 1 To horizon
             ' Differences are read from the end, so step 1 uses the last one. Steps past the
             ' available differences use 0.
@@ -136,7 +136,7 @@ Partial Public Class Kt8q4A
             forecast.Add(nextValue)
             level = nextValue
         Next
-        Return New Object
+        Return forecast
     End Function
     Public Function b4D5Mc(ByVal timestamps As List(Of Date)) As Object
         ' At least two timestamps are needed to form a gap.

@@ -162,4 +162,14 @@ Public Class Kt8q4ATests
         Assert.Equal(3, CType(items.GetType().GetField("Items", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(items), List(Of Object)).Count)
     End Sub
 
+    <Fact>
+    Public Sub Forecast_gives_one_value_per_step()
+        ' A steady series of 2 has one difference, 2 - 0.6 * 2: step 1 uses it, later steps use 0.
+        Dim forecast As MethodInfo = GetType(Kt8q4A).GetMethod("p3CHj6", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim values As List(Of Double) = forecast.Invoke(New Kt8q4A(), {New Double() {2, 2}, 1, 1, 1, 3})
+        Assert.Equal(3, values.Count)
+        Assert.Equal(0.6 * 2 - 0.3 * 0.8, values(0), 9)
+        Assert.Equal(0.6 * values(1), values(2), 9)
+    End Sub
+
 End Class
