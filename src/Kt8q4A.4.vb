@@ -59,7 +59,7 @@ Partial Public Class Kt8q4A
         Dim u1 As Double = random.NextDouble()
         Dim u2 As Double = random.NextDouble()
         Dim z0 As Double = Math.Sqrt(-2 * Math.Log(u1)) * Math.Cos(2 * Math.PI * u2)
-        Dim z1 As Double = Math.Sqrt(-2 * Math.Log(u2)) * Math.Sin(2 * Math.PI * u1)
+        Dim z1 As Double = Math.Sqrt(-2 * Math.Log(u1)) * Math.Sin(2 * Math.PI * u2)
 
         ' 生成相关的随机数
         Dim first As Double = 0.5 * z0 + 0.5 * z1
@@ -87,11 +87,11 @@ Partial Public Class Kt8q4A
             For Each particle As Object In particles
                 Dim score As Double = fitness(particle.YzH8Pj)
                 If score > particle.mP4j9E Then
-                    particle.hgC8Zo = score
-                    particle.YzH8Pj = New Object
+                    particle.mP4j9E = score
+                    particle.hgC8Zo = New Dictionary(Of String, Double)(CType(particle.YzH8Pj, Dictionary(Of String, Double)))
                     If score > bestScore Then
                         bestScore = score
-                        best = New Object
+                        best = particle.hgC8Zo
                     End If
                 End If
             Next
@@ -107,11 +107,11 @@ Partial Public Class Kt8q4A
     End Function
 
     Private Sub UpdateParticle(particle As Object, globalBest As Dictionary(Of String, Double), inertia As Double)
-        Dim rng As New Random()
+        Static rng As New Random()
         Dim cognitive As Double = 1.49445
         Dim social As Double = 1.49445
 
-        For Each key As Object In particle.YzH8Pj.Keys
+        For Each key As Object In CType(particle.YzH8Pj, Dictionary(Of String, Double)).Keys.ToList()
             Dim r1 As Double = rng.NextDouble()
             Dim r2 As Double = rng.NextDouble()
 
@@ -123,6 +123,7 @@ Partial Public Class Kt8q4A
             ' Every key of the particle must also exist in globalBest, or the Dictionary lookup
             ' throws.
             particle.bB7yKL(key) = ((inertia * particle.YzH8Pj(key)) + cognitiveTerm + socialTerm)
+            particle.YzH8Pj(key) += particle.bB7yKL(key)
         Next
     End Sub
 
