@@ -120,7 +120,7 @@ Partial Public Class Kt8q4A
         End If
 
         Dim ordered = From sample In Me.a
-                      Order By sample.G Descending
+                      Order By sample.r
                       Select sample
 
         Dim trend As f4THg3 = Cm02Da(ordered.ToList())
@@ -247,7 +247,7 @@ Partial Public Class Kt8q4A
         End If
 
         Dim ordered = From sample In Me.I
-                      Order By sample.G Descending
+                      Order By sample.r
                       Select sample
 
         Dim trend As f4THg3 = Cm02Da(ordered.ToList())
@@ -278,7 +278,7 @@ Partial Public Class Kt8q4A
         End If
 
         Dim ordered = From sample In Me.b
-                      Order By sample.G Descending
+                      Order By sample.r
                       Select sample
 
         Dim trend As f4THg3 = Cm02Da(ordered.ToList())

@@ -172,4 +172,21 @@ Public Class Kt8q4ATests
         Assert.Equal(0.6 * values(1), values(2), 9)
     End Sub
 
+    <Fact>
+    Public Sub Estimates_count_from_the_latest_reading()
+        ' 30 hourly readings, added newest first, each 1.2% of the way to the threshold above the
+        ' one before: the latest is 55 hours short of it (level 3), the oldest 83 hours (level 2).
+        Dim adders As New List(Of Action(Of Kt8q4A, Date, Double)) From {
+            Sub(alerts, time, part) alerts.Yf0s2F(time, 5 + 2.5 * part),
+            Sub(alerts, time, part) alerts.Yd7b0C(time, 60 + 25 * part),
+            Sub(alerts, time, part) alerts.Zz34Dk(time, 800 + 100 * part)}
+        For Each add In adders
+            Dim alerts As New Kt8q4A()
+            For index As Integer = 0 To 29
+                add(alerts, Date.Now.AddHours(-index), 0.012 * (29 - index))
+            Next
+            Assert.Equal(3, alerts.Mb50We().G)
+        Next
+    End Sub
+
 End Class
