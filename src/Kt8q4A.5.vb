@@ -115,9 +115,9 @@ Partial Public Class Kt8q4A
         Public Function GetSeries(ByVal t As SeriesType) As Object
             Dim listSer = listSeries.Where(Function(nm) nm.Cx0r6T(t)).ToList()
             If Not listSer.Any() Then
-                GetSeries = New Object()
-            Else
                 GetSeries = Nothing
+            Else
+                GetSeries = listSer(0)
             End If
         End Function
     End Class

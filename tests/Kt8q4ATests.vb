@@ -189,4 +189,20 @@ Public Class Kt8q4ATests
         Next
     End Sub
 
+    Public Class MatchingSeries
+        Public Function Cx0r6T(kind As Kt8q4A.SeriesType) As Boolean
+            Return True
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub Series_collection_returns_the_matching_series()
+        Dim collection As New Kt8q4A.SeriesCollection()
+        Dim kind As New Kt8q4A.SeriesType()
+        Assert.Null(collection.GetSeries(kind))
+        Dim series As New MatchingSeries()
+        CType(GetType(Kt8q4A.SeriesCollection).GetField("listSeries", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(collection), List(Of Object)).Add(series)
+        Assert.Same(series, collection.GetSeries(kind))
+    End Sub
+
 End Class
