@@ -35,15 +35,15 @@ Partial Public Class Kt8q4A
         Dim builder As New Text.StringBuilder
         builder.AppendLine("-- SALES --")
         For Each item In a
-            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r.ToString("ddMMyyyy"), CType(item, Qa70Pj).G, item.L)
+            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, item.L)
             builder.AppendLine()
         Next item
         For Each item In I
-            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r.ToString("ddMMyyyy"), CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
+            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
             builder.AppendLine()
         Next item
         For Each item In b
-            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r.ToString("ddMMyyyy"), CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
+            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
             builder.AppendLine()
         Next item
         Return builder.ToString
@@ -58,7 +58,7 @@ Partial Public Class Kt8q4A
 
         CType(builder, Text.StringBuilder).AppendLine("-------------------------")
         CType(builder, Text.StringBuilder).AppendLine("-- REPORT --")
-        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r.ToString("ddMMyyyy"))
+        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
         CType(builder, Text.StringBuilder).AppendLine()
         CType(builder, Text.StringBuilder).AppendFormat("Cover: {0}" & vbLf, entry.G)
 
@@ -164,7 +164,7 @@ Partial Public Class Kt8q4A
     End Function
     Function a5ELj0(ByVal entry As Ji0j4S) As String
         Dim builder As Object = New Text.StringBuilder
-        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r.ToString("ddMMyyyy"))
+        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
         CType(builder, Text.StringBuilder).AppendLine()
         CType(builder, Text.StringBuilder).AppendFormat("Cover: {0}" & vbLf, entry.G)
         CType(builder, Text.StringBuilder).AppendLine()
