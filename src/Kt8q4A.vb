@@ -432,7 +432,7 @@ Partial Public Class Kt8q4A
         If e Is Nothing Then
             Throw New ArgumentNullException("alert")
         ElseIf e.r > DateTime.Now Then
-            Throw New ArgumentException("Scheduled Time Must be a Future Date")
+            Throw New ArgumentException("Scheduled Time Must not be a Future Date")
         End If
 
         Me.L.Add(e)
