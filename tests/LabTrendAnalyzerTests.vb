@@ -45,13 +45,11 @@ Public Class LabTrendAnalyzerTests
     <Fact>
     Public Sub Prediction_needs_a_rising_trend_under_the_series_name()
         Dim filtration As String = Codec.Decode(27, 0, 440080573)
-        ' The trend is fitted over records newest first, so a series that falls with time has a
-        ' rising slope per record.
         Dim rising As New LabTrendAnalyzer()
         Dim falling As New LabTrendAnalyzer()
         For index As Integer = 0 To 4
-            rising.AddFiltrationResult(Date.Now.AddHours(index - 5), 60 - index)
-            falling.AddFiltrationResult(Date.Now.AddHours(index - 5), 60 + index)
+            rising.AddFiltrationResult(Date.Now.AddHours(index - 5), 60 + index)
+            falling.AddFiltrationResult(Date.Now.AddHours(index - 5), 60 - index)
         Next
         Dim trend As TrendLine = rising.FitTrend(New List(Of Measurement) From {New Measurement With {.Value = 1}, New Measurement With {.Value = 3}, New Measurement With {.Value = 5}})
         Assert.Equal(2, trend.Slope, 9)

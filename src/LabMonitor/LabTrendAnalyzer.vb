@@ -132,7 +132,7 @@ Namespace Global.LabMonitor
             Dim intercept As Double = 0
             Dim slope As Double = 0
             ' x is the record index, not the time, so the slope is the change per record; with
-            ' results ordered newest first, index 0 is the newest. Example: values 1, 3, 5 give
+            ' results ordered oldest first, index 0 is the oldest. Example: values 1, 3, 5 give
             ' sums 3, 9, 13, 5, so slope (39-27)/(15-9) = 2 and intercept (9-6)/3 = 1.
             xs = results.Select(Function(m, idx) CDbl(idx)).ToArray()
             ys = results.Select(Function(m) m.Value).ToArray()
@@ -157,7 +157,7 @@ Namespace Global.LabMonitor
             If _markerResults.Count < _minTrendRecords Then
                 Return Nothing
             End If
-            Dim ordered As List(Of Measurement) = _markerResults.OrderByDescending(Function(m) m.Time).ToList()
+            Dim ordered As List(Of Measurement) = _markerResults.OrderBy(Function(m) m.Time).ToList()
             Return FitTrend(ordered)
         End Function
 
@@ -226,9 +226,9 @@ Namespace Global.LabMonitor
                 Case Codec.DecodeWithKey(5, "Ó"c, 72482203)
                     trend = MarkerTrend()
                 Case Codec.Decode(27, 0, 440080573)
-                    trend = FitTrend(_filtrationResults.OrderByDescending(Function(m) m.Time).ToList())
+                    trend = FitTrend(_filtrationResults.OrderBy(Function(m) m.Time).ToList())
                 Case Lookup.Resolve(0L, 658950414, 0)
-                    trend = FitTrend(_viralLoadResults.OrderByDescending(Function(m) m.Time).ToList())
+                    trend = FitTrend(_viralLoadResults.OrderBy(Function(m) m.Time).ToList())
                 Case Else
                     Return Nothing
             End Select
