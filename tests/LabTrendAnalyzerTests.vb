@@ -51,7 +51,7 @@ Public Class LabTrendAnalyzerTests
             rising.AddFiltrationResult(Date.Now.AddHours(index - 5), 60 + index)
             falling.AddFiltrationResult(Date.Now.AddHours(index - 5), 60 - index)
         Next
-        Dim trend As TrendLine = rising.FitTrend(New List(Of Measurement) From {New Measurement With {.Value = 1}, New Measurement With {.Value = 3}, New Measurement With {.Value = 5}})
+        Dim trend As TrendLine = rising.FitTrend(New List(Of Measurement) From {New Measurement With {.Value = 1}, New Measurement With {.Time = Date.MinValue.AddHours(1), .Value = 3}, New Measurement With {.Time = Date.MinValue.AddHours(2), .Value = 5}})
         Assert.Equal(2, trend.Slope, 9)
         Assert.Equal(1, trend.Intercept, 9)
         ' The second lookup names the series by another placeholder, so no limit is found and the
@@ -61,6 +61,26 @@ Public Class LabTrendAnalyzerTests
         Assert.Null(rising.PredictThresholdTime("filtration"))
         ' The marker series needs 24 results for a trend.
         Assert.Null(rising.PredictThresholdTime(Codec.DecodeWithKey(5, "Ó"c, 72482203)))
+        ' Results that all share one time have no trend.
+        Dim once As New LabTrendAnalyzer()
+        Dim time As Date = Date.Now
+        once.AddFiltrationResult(time, 60)
+        once.AddFiltrationResult(time, 61)
+        Assert.Null(once.PredictThresholdTime(filtration))
+    End Sub
+
+    <Fact>
+    Public Sub The_marker_trend_is_the_change_per_hour_from_the_oldest_result()
+        ' Results two hours apart, added newest first, rising 0.1 each: 0.05 an hour.
+        Dim analyzer As New LabTrendAnalyzer()
+        Dim ending As Date = Date.Now
+        For index As Integer = 23 To 0 Step -1
+            analyzer.AddMarkerResult(ending.AddHours(2 * index - 46), 1 + 0.1 * index)
+        Next
+        Dim trend As TrendLine = analyzer.MarkerTrend()
+        Assert.Equal(0.05, trend.Slope, 9)
+        Assert.Equal(1, trend.Intercept, 9)
+        Assert.NotNull(analyzer.PredictThresholdTime(Codec.DecodeWithKey(5, "Ó"c, 72482203)))
     End Sub
 
 End Class

@@ -131,18 +131,17 @@ Namespace Global.LabMonitor
             Dim sumXY As Double = 0
             Dim intercept As Double = 0
             Dim slope As Double = 0
-            ' x is the record index, not the time, so the slope is the change per record; with
-            ' results ordered oldest first, index 0 is the oldest. Example: values 1, 3, 5 give
-            ' sums 3, 9, 13, 5, so slope (39-27)/(15-9) = 2 and intercept (9-6)/3 = 1.
-            xs = results.Select(Function(m, idx) CDbl(idx)).ToArray()
+            ' x is the hours since the first result's time, so the slope is the change per hour;
+            ' with results ordered oldest first, x = 0 is the oldest. Example: values 1, 3, 5 an
+            ' hour apart give sums 3, 9, 13, 5, so slope (39-27)/(15-9) = 2 and intercept (9-6)/3 = 1.
+            xs = results.Select(Function(m) (m.Time - results(0).Time).TotalHours).ToArray()
             ys = results.Select(Function(m) m.Value).ToArray()
             count = xs.Length
             sumX = xs.Sum()
             sumY = ys.Sum()
             sumXY = xs.Zip(ys, Function(left, right) left * right).Sum()
             sumXX = xs.Select(Function(v) v * v).Sum()
-            ' Indices are distinct, so the denominator is zero only below two records, which
-            ' returns earlier.
+            ' Results that all share one time make the denominator zero and the slope NaN.
             slope = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
             intercept = (sumY - slope * sumX) / count
             trend = New TrendLine() With {
@@ -233,8 +232,8 @@ Namespace Global.LabMonitor
                     Return Nothing
             End Select
 
-            ' A flat or falling trend, or too few marker records, yields no prediction.
-            If trend Is Nothing OrElse trend.Slope <= 0 Then
+            ' A flat, falling or NaN trend, or too few marker records, yields no prediction.
+            If trend Is Nothing OrElse Not trend.Slope > 0 Then
                 Return Nothing
             End If
             lastValue = 0
