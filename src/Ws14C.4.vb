@@ -363,7 +363,7 @@ Partial Public Class Ws14C
         Rb9s7S()
     End Sub
 
-    'Evaluates the fouling resistance j against its limit P
+    'Evaluates fouling against its limit P (z8WPw5 reads the resistance the measured duty shows) and logs j
     Private Sub o5S8Py()
         Dim exceeded As Boolean = z8WPw5()
         ci.Add($"Fouling resistance: {j} (limit {P}, exceeded: {exceeded})")

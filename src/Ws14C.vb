@@ -177,7 +177,9 @@ Partial Public Class Ws14C
         Dim effectiveness As Double = (x.I - W) / (x.r - W)
         Dim isUnitRatio As Boolean = Math.Abs(ratio - 1) < 0.0001
         If isUnitRatio Then
-            result = effectiveness / Math.Log((1 - effectiveness) / (1 - effectiveness * ratio))
+            ' At ratio 1 the form below is 0/0; its limit puts effectiveness/(1 − effectiveness) in
+            ' place of ln((1 − effectiveness)/(1 − effectiveness·ratio))/(ratio − 1).
+            result = Math.Sqrt(2) * effectiveness / (1 - effectiveness) / Math.Log((2 - effectiveness * (2 - Math.Sqrt(2))) / (2 - effectiveness * (2 + Math.Sqrt(2))))
         Else
             ' This is the usual correction factor for one shell pass with an even number of tube
             ' passes.
@@ -259,7 +261,9 @@ Partial Public Class Ws14C
         ' force at that recalculation.
         j = 1 / x.c - 1 / cleanCoefficient
 
-        Return j > P
+        ' The limit is checked against the resistance the measured duty shows: x.G over
+        ' L·LMTD·F is the coefficient met, less the clean films' resistance.
+        Return L * x.z * x.Ir / x.G - 1 / cleanCoefficient > P
     End Function
 
     ''' <summary>
@@ -268,8 +272,10 @@ Partial Public Class Ws14C
     Public Function Rz9s7T() As DateTime
         Dim decline As Double = x.H - x.B
         ' Days until efficiency reaches R (0.75) at the rate implied by decline spread over Ie
-        ' days; the date is always 7 to 90 days ahead.
-        Dim days As Double = (x.B - R) / (decline / Ie)
+        ' days; the date is always 7 to 90 days ahead. A rise counts as no decline.
+        Dim days As Double = (x.B - R) / (Math.Max(0, decline) / Ie)
+        ' No decline over no hours (0/0) gives no rate, so the full 90 days apply.
+        If Double.IsNaN(days) Then days = 90
         x.Ix = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
 
         Return x.Ix

@@ -48,6 +48,26 @@ Public Class Ws14CTests
     End Sub
 
     <Fact>
+    Public Sub Prognosis_without_a_decline_is_the_full_horizon()
+        ' Cleaning before any operating hours are logged gives 0/0 days, which used to throw.
+        Configured(0)
+        Dim w = Configured()
+        w.Qo92Zw(0.8)
+        Assert.InRange((w.Rz9s7T() - DateTime.Now).TotalDays, 89.9, 90.1)
+    End Sub
+
+    <Fact>
+    Public Sub Equal_temperature_changes_and_a_low_duty_are_read_from_the_readings()
+        Dim w = Configured()
+        ' Both sides change by 15 K: the correction factor's ratio is 1 and the duty stays 62790 W.
+        w.Zf3a9J(80, 65, 20, 35)
+        Assert.InRange(w.Jx6c9N(), 0.75, 0.9)
+        ' A quarter of that duty shows a fouling resistance above its limit.
+        w.Zf3a9J(80, 75, 20, 22.5)
+        Assert.True(w.z8WPw5())
+    End Sub
+
+    <Fact>
     Public Sub Set_up_routines_log_and_risk_reports_carry_computed_numbers()
         Dim w = Configured()
         Dim logged = LineCount(w.j9S2Bi())
