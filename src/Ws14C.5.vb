@@ -197,7 +197,7 @@ Partial Public Class Ws14C
     End Function
 
     Public Sub Tx0j1N()
-        Dim mode As String
+        Dim mode As String = T
         Select Case mode
             Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(x8C2W(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
                 m1G0Pg(x.x * 1.1, N * 1.1)

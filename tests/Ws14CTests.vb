@@ -102,6 +102,15 @@ Public Class Ws14CTests
     End Sub
 
     <Fact>
+    Public Sub Mode_set_by_g4EPi2_selects_its_adjustment()
+        Dim w = Configured()
+        Dim limit = w.t3SKc5()
+        w.g4EPi2(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "5"c, 72478878))
+        w.Tx0j1N()
+        Assert.Equal(limit * 1.05, w.t3SKc5(), 6)
+    End Sub
+
+    <Fact>
     Public Sub Rejected_input_keeps_the_state_and_logs_an_error()
         Dim w = Configured()
         Dim capacity = w.Fe4i3P()
