@@ -322,7 +322,7 @@ Partial Public Class Ws14C
     ''' </summary>
     ''' <param name="od"></param>
     Private Sub Aa1c4T(ByVal od As String)
-        cj.Add(String.Format("[#] od: {1}", DateTime.Now, od))
+        cj.Add(String.Format("[{0}] od: {1}", DateTime.Now, od))
         ' Error log keeps the newest 50 entries.
         If cj.Count > 50 Then cj.RemoveAt(0)
 
@@ -492,7 +492,7 @@ Partial Public Class Ws14C
     ''' <param name="value">nová hodnota</param>
     Public Sub d6JCw8(ByVal value As Double)
         ' Value must lie in (0, x.N]; otherwise H is left unchanged.
-        If value <= 0 Or value > x.N Then Aa1c4T("Hodnota vnitřní teploty: {0}") : Exit Sub 'hodnota musí být v povoleném rozsahu
+        If value <= 0 Or value > x.N Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
         H = value
         Tj6m1C() 'kalkulace výstupu.
