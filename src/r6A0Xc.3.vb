@@ -108,9 +108,9 @@ Partial Public Class r6A0Xc
         Dim log As New List(Of String)
         For i As Integer = 0 To L - 1
             Dim oldLevel As Double = v.j(i), newLevel As Double = v.j(i) * (1 + (Rnd() * 0.02 - 0.01))
-            ' Drift is at most 1% of the old level. It is stored only when it exceeds 1% of
+            ' Drift is at most 1% of the old level. It is stored only when it exceeds 0.1% of
             ' v.L(i).
-            If Abs(oldLevel - newLevel) > v.L(i) * 0.01 Then
+            If Abs(oldLevel - newLevel) > v.L(i) * 0.001 Then
                 log.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.Rb1o5L), 3, Nothing, 1371687130), i + 1, oldLevel, newLevel))
                 v.j(i) = newLevel
             End If

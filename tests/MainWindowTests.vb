@@ -33,4 +33,17 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Level_drift_updates_the_shipped_tanks()
+        Using window As New r6A0Xc()
+            window.Show()
+            Dim state As Object = Field(window, "state")
+            Dim levels As Double() = state.GetType().GetField("j", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(state)
+            Dim before As Double() = levels.Clone()
+            Rnd(-1) : Randomize(1)
+            GetType(r6A0Xc).GetMethod("Ac20Nf", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window, Nothing)
+            Assert.NotEqual(before, levels)
+        End Using
+    End Sub
+
 End Class
