@@ -172,9 +172,9 @@ Partial Public Class r6A0Xc
 		Next
 	End Sub
 	Private Sub RankByRisk()
-		' The reversed comparer sorts highest priority first. SortedList.Add throws
-		' ArgumentException when two units reach the same priority.
-		Dim ranking As New SortedList(Of Double, String)(Comparer(Of Double).Create(Function(x, y) y.CompareTo(x)))
+		' The reversed comparer sorts highest priority first. It never reports two keys equal,
+		' so units with the same priority are all kept, in unit order.
+		Dim ranking As New SortedList(Of Double, String)(Comparer(Of Double).Create(Function(x, y) If(y.CompareTo(x) = 0, -1, y.CompareTo(x))))
 		Dim lastIndex As Integer = L - 1
 		For index = 0 To lastIndex Step 1
 			Dim predicted As Double = PredictScore(index)
