@@ -181,6 +181,7 @@ Partial Public Class r6A0Xc
 		For i As Integer = 0 To tankCount - 1
 			report &= String.Format(Kn0i3C.Pt5s1R(6, ChrW(171), 72481203), i + 1, GetEfficiency(i))
 		Next
+		CallByName(historyDisplay, w8XEi6.t9PJr6(6L, 658950727, 2), CallType.Let, CallByName(historyDisplay, w8XEi6.t9PJr6(6L, 658950727, 2), CallType.Get) & report)
 	End Sub
 
 	Private Function GetNextServiceDate(index As Integer) As Date
