@@ -98,7 +98,7 @@ Public Class s9Z5X
         Dim datas = File.ReadAllLines(filename)
         ' 以key-value（key为时间，value是采样的数据 ）方式进行操作
         Dim records = From line In datas
-                      Let parts = line.Split(":"c)
+                      Let parts = {line.Remove(line.LastIndexOf(":"c)), line.Substring(line.LastIndexOf(":"c) + 1)}
                       Let time = DateTime.Parse(parts(0).Trim())
                       Let values = parts(1).Split(","c).Select(Function(data) Convert.ToDouble(data.Trim()))
                       Select time, values

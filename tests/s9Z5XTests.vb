@@ -23,6 +23,12 @@ Public Class s9Z5XTests
         Assert.Equal(4, averages("ZHENGFALIANG"), 9)
         Assert.Equal(60, averages("ZHIBAOFUGAILV"), 9)
         Assert.Equal(50 / 3, averages("TIANQITEMPTURATURE"), 9)
+        ' A clock time's own colons stay in the timestamp; the values follow the last one.
+        File.WriteAllLines(path, {"2026-12-01 08:30:15: 2, 40, 20", "2026-12-01 09:45: 4, 60, 30"})
+        averages = New s9Z5X().duqushuju(path)
+        Assert.Equal(3, averages("ZHENGFALIANG"), 9)
+        Assert.Equal(50, averages("ZHIBAOFUGAILV"), 9)
+        Assert.Equal(25, averages("TIANQITEMPTURATURE"), 9)
     End Sub
 
     <Fact>
