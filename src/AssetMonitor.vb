@@ -46,7 +46,7 @@ Public Class AssetMonitor
     Private ratingValues As New Dictionary(Of String, Integer)()
     Private onlineFlags As New Dictionary(Of String, Boolean)()
     Private locationTexts As New Dictionary(Of String, String)()
-    Private store As New c5N3Fd.g9ZWr3.Kn0i3C.x5T9Hk()
+    Private store As New c5N3Fd.g9ZWr3.Kn0i3C.AssetMonitorState()
 
     Public Enum AssetKind
         Pipe
@@ -150,9 +150,9 @@ Public Class AssetMonitor
     End Structure
 
     Public Sub New()
-        store.a = New Dictionary(Of String, List(Of Double))()
-        store.P = 2000
-        store.R = New HashSet(Of String)()
+        store.Histories = New Dictionary(Of String, List(Of Double))()
+        store.TimerInterval = 2000
+        store.AlertedKeys = New HashSet(Of String)()
         store.v = New Dictionary(Of String, String)()
         store.O = New Dictionary(Of String, String)()
         store.m = New Dictionary(Of String, DateTime)()
@@ -174,7 +174,7 @@ Public Class AssetMonitor
         store.Y = New Dictionary(Of String, System.Drawing.Color)()
         store.c = New Dictionary(Of String, Integer)()
         store.Z = New Dictionary(Of String, DateTime)()
-        store.Ia = New Dictionary(Of String, WeakReference)()
+        store.AssetCache = New Dictionary(Of String, WeakReference)()
     End Sub
 
     ''' <summary>
@@ -183,7 +183,7 @@ Public Class AssetMonitor
     ''' run before it returns.
     ''' </summary>
     Public Sub Start(ByVal owner As Object)
-        store.I = owner
+        store.Owner = owner
         CreateAssets()
         InitThresholds()
         StartTimer()
@@ -196,12 +196,12 @@ Public Class AssetMonitor
         ' can run only once per instance.
         For Each key As String In New String() {c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.Mo06Gz), 2, Nothing, 1371688723), c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440080768), c5N3Fd.t9P6My.Gx29Rn(1716671248, Nothing, 4), c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950506, 5), c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "S"c, 72482310)}
             assets.Add(key, CreateAsset(key))
-            store.a.Add(key, New List(Of Double)())
+            store.Histories.Add(key, New List(Of Double)())
             forecasts.Add(key, Nothing)
             states.Add(key, AssetState.Normal)
             ' Every asset starts in the set that IsAlerted checks. The first CheckAlerts removes
             ' any key whose risk is 0.3 or lower.
-            store.R.Add(key)
+            store.AlertedKeys.Add(key)
         Next key
     End Sub
 
@@ -271,12 +271,12 @@ Public Class AssetMonitor
     End Sub
 
     Private Sub StartTimer()
-        store.b = New System.Windows.Forms.Timer()
-        ' store.P is set to 2000 in the constructor, so ticks are two seconds apart. The
-        ' constructor must therefore run before StartTimer.
-        store.b.Interval = store.P
-        AddHandler store.b.Tick, AddressOf Timer_Tick
-        store.b.Start()
+        store.Timer = New System.Windows.Forms.Timer()
+        ' store.TimerInterval is set to 2000 in the constructor, so ticks are two seconds apart.
+        ' The constructor must therefore run before StartTimer.
+        store.Timer.Interval = store.TimerInterval
+        AddHandler store.Timer.Tick, AddressOf Timer_Tick
+        store.Timer.Start()
     End Sub
 
     Private Sub FillHistory()
@@ -284,7 +284,7 @@ Public Class AssetMonitor
             Dim count As Integer = historySize
             ' The range 0 To count is inclusive, so historySize + 1 values are seeded per key.
             For index As Integer = 0 To count
-                store.a(key).Add(randomGenerator.NextDouble() * 0.2)
+                store.Histories(key).Add(randomGenerator.NextDouble() * 0.2)
             Next index
         Next key
     End Sub
@@ -344,9 +344,9 @@ Public Class AssetMonitor
         assets(key) = asset
         ' Each tick appends one rate and removes the oldest once the list is longer than
         ' historySize, so the list stops growing.
-        store.a(key).Add(asset.CorrosionRate)
-        If store.a(key).Count > historySize Then
-            store.a(key).RemoveAt(0)
+        store.Histories(key).Add(asset.CorrosionRate)
+        If store.Histories(key).Count > historySize Then
+            store.Histories(key).RemoveAt(0)
         End If
     End Sub
 
@@ -495,16 +495,16 @@ Public Class AssetMonitor
     Private Sub RaiseAlert(ByVal key As String, ByVal level As Integer, ByVal message As String)
         ' IsAlerted reports membership in this set. LogAlert runs on every tick while the risk
         ' stays above 0.3, so the console line repeats each tick.
-        If Not store.R.Contains(key) Then
-            store.R.Add(key)
+        If Not store.AlertedKeys.Contains(key) Then
+            store.AlertedKeys.Add(key)
         End If
         SetAlertState(key, level)
         LogAlert(key, message)
     End Sub
 
     Private Sub ClearAlert(ByVal key As String)
-        If store.R.Contains(key) Then
-            store.R.Remove(key)
+        If store.AlertedKeys.Contains(key) Then
+            store.AlertedKeys.Remove(key)
         End If
         SetAlertState(key, 0)
     End Sub
@@ -560,7 +560,7 @@ Public Class AssetMonitor
     End Sub
 
     Private Sub RefreshOwner()
-        If store.I IsNot Nothing Then
+        If store.Owner IsNot Nothing Then
             Dim state As New Object()
         End If
     End Sub
@@ -596,7 +596,7 @@ Public Class AssetMonitor
     Public Function GetHistory(ByVal key As String) As List(Of Double)
         ' The stored list is returned, not a copy, so a caller that changes it changes the history
         ' used by the predictions.
-        Return If(store.a.ContainsKey(key), store.a(key), New List(Of Double)())
+        Return If(store.Histories.ContainsKey(key), store.Histories(key), New List(Of Double)())
     End Function
 
     Public Function GetThreshold(ByVal key As String) As Double
@@ -614,7 +614,7 @@ Public Class AssetMonitor
     End Sub
 
     Public Function IsAlerted(ByVal key As String) As Boolean
-        Return store.R.Contains(key)
+        Return store.AlertedKeys.Contains(key)
     End Function
 
     Public Function GetServiceCount(ByVal key As String) As Integer
@@ -1175,12 +1175,12 @@ Public Class AssetMonitor
     End Sub
 
     Public Sub CacheAsset(ByVal key As String, ByVal asset As AssetInfo)
-        store.Ia(key) = New WeakReference(asset)
+        store.AssetCache(key) = New WeakReference(asset)
     End Sub
 
     Public Function GetCachedAsset(ByVal key As String) As AssetInfo
-        If store.Ia.ContainsKey(key) AndAlso store.Ia(key).IsAlive Then
-            Dim target As Object = store.Ia(key).Target
+        If store.AssetCache.ContainsKey(key) AndAlso store.AssetCache(key).IsAlive Then
+            Dim target As Object = store.AssetCache(key).Target
             Return If(target IsNot Nothing, CType(target, AssetInfo), Nothing)
         End If
         Return Nothing
@@ -1189,9 +1189,9 @@ Public Class AssetMonitor
     Public Sub CleanCache()
         ' Dead keys are collected into a list first, because removing entries while enumerating
         ' the dictionary throws.
-        Dim deadKeys As List(Of String) = store.Ia.Where(Function(entry) Not entry.Value.IsAlive).Select(Function(entry) entry.Key).ToList()
+        Dim deadKeys As List(Of String) = store.AssetCache.Where(Function(entry) Not entry.Value.IsAlive).Select(Function(entry) entry.Key).ToList()
         For Each key As String In deadKeys
-            store.Ia.Remove(key)
+            store.AssetCache.Remove(key)
         Next key
     End Sub
 

@@ -89,19 +89,19 @@ Namespace Global.c5N3Fd
                 Public G As List(Of String)
             End Structure
 
-            Public Class x5T9Hk
-                Public a As Dictionary(Of String, List(Of Double))
-                Public P As Integer
-                Public R As HashSet(Of String)
+            Public Class AssetMonitorState
+                Public Histories As Dictionary(Of String, List(Of Double))
+                Public TimerInterval As Integer
+                Public AlertedKeys As HashSet(Of String)
                 Public v, O, e As Dictionary(Of String, String)
                 Public m, W, Z As Dictionary(Of String, DateTime)
                 Public X, F, L, k, j, D, Q, H, u As Dictionary(Of String, Double)
                 Public G, N, t, c As Dictionary(Of String, Integer)
                 Public S As Dictionary(Of String, TimeSpan)
                 Public Y As Dictionary(Of String, System.Drawing.Color)
-                Public Ia As Dictionary(Of String, WeakReference)
-                Public I As Object
-                Public b As System.Windows.Forms.Timer
+                Public AssetCache As Dictionary(Of String, WeakReference)
+                Public Owner As Object
+                Public Timer As System.Windows.Forms.Timer
             End Class
 
             Public Class Ex30Ln
