@@ -110,9 +110,9 @@ Namespace Global.c5N3Fd
                 Public G, h As Double
             End Class
 
-            Public Class Nr4d6K
-                Public G As Dictionary(Of String, Double)
-                Public h As IO.Ports.SerialPort
+            Public Class SensorState
+                Public Values As Dictionary(Of String, Double)
+                Public Port As IO.Ports.SerialPort
             End Class
 
             Public Class s4R6Sc

@@ -8,10 +8,10 @@ Public Class s9Z5X
     Dim f As Double
     Dim timer As Threading.Timer
 
-    Dim model As New c5N3Fd.g9ZWr3.Kn0i3C.Nr4d6K
+    Dim model As New c5N3Fd.g9ZWr3.Kn0i3C.SensorState
 
     Private Sub buqifeigao()
-        model.G = New Dictionary(Of String, Double)()
+        model.Values = New Dictionary(Of String, Double)()
         t = 0.0
         g = 0.0
         f = 0.0
@@ -19,8 +19,8 @@ Public Class s9Z5X
 
     Private Sub dakaichuankou()
         ' Fixed at COM3, 9600 baud, 8N1. Open throws if the port is absent or already in use.
-        model.h = New System.IO.Ports.SerialPort("COM3", 9600, Parity.None, 8, StopBits.One)
-        model.h.Open()
+        model.Port = New System.IO.Ports.SerialPort("COM3", 9600, Parity.None, 8, StopBits.One)
+        model.Port.Open()
     End Sub
 
     Private Sub zhuangyuan(items As String)
@@ -28,8 +28,8 @@ Public Class s9Z5X
 
         ' Needs at least three comma-separated fields in the order evaporation, cover,
         ' temperature. Fewer fields throw, and parsing follows the current culture.
-        model.G("蒸发量") = Convert.ToDouble(datas(0))
-        model.G("植被覆盖率") = Convert.ToDouble(datas(1))
+        model.Values("蒸发量") = Convert.ToDouble(datas(0))
+        model.Values("植被覆盖率") = Convert.ToDouble(datas(1))
         t = Convert.ToDouble(datas(2))
         ' The fields must be stored first because the derived values read t and the cover just
         ' written.
@@ -40,13 +40,13 @@ Public Class s9Z5X
     Private Sub zhibaofugai()
         ' Water weight as a percentage of total weight (dry soil plus water). For example, 20
         ' water and 80 soil give 20 / 100 * 100 = 20. If both are 0, the result is NaN.
-        g = (model.G("土壤含水重") / (model.G("土壤重") + model.G("土壤含水重"))) * 100
+        g = (model.Values("土壤含水重") / (model.Values("土壤重") + model.Values("土壤含水重"))) * 100
     End Sub
 
     Private Sub jisuantiaoji()
         ' Temperature scaled by cover taken as a percentage. For example, t = 30 and cover = 40
         ' give 30 * 0.4 = 12.
-        f = t * (model.G("植被覆盖率") / 100)
+        f = t * (model.Values("植被覆盖率") / 100)
     End Sub
 
     Public Function gett() As Double
@@ -65,9 +65,9 @@ Public Class s9Z5X
     ''' Runs on the finalizer thread at no set time.
     ''' </summary>
     Protected Overrides Sub Finalize()
-        If model.h IsNot Nothing Then
-            If model.h.IsOpen = True Then
-                model.h.Close()
+        If model.Port IsNot Nothing Then
+            If model.Port.IsOpen = True Then
+                model.Port.Close()
             End If
         End If
 
@@ -140,7 +140,7 @@ Public Class s9Z5X
         AddHandler worker.DoWork, Sub()
                                       buqifeigao()
                                       dakaichuankou()
-                                      AddHandler model.h.DataReceived, Sub() zhuangyuan(model.h.ReadLine())
+                                      AddHandler model.Port.DataReceived, Sub() zhuangyuan(model.Port.ReadLine())
                                   End Sub
         worker.RunWorkerAsync()
     End Sub
@@ -197,7 +197,7 @@ Public Class s9Z5X
     Private Function caiyang() As Double()
         ' The values must keep the same order as the two columns in the training rows.
         ' The soil water content is g, computed by zhibaofugai.
-        Return {g, model.G("蒸发量")}
+        Return {g, model.Values("蒸发量")}
     End Function
 
     Private Function dakaizhuangZHUN() As List(Of Double())
