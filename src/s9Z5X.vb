@@ -3,8 +3,8 @@ Imports System.ComponentModel
 Imports System.IO.Ports
 
 Public Class s9Z5X
-    Dim t As Double
-    Dim g As Double
+    Dim temperature As Double
+    Dim soilWaterContent As Double
     Dim f As Double
     Dim timer As Threading.Timer
 
@@ -12,8 +12,8 @@ Public Class s9Z5X
 
     Private Sub buqifeigao()
         model.Values = New Dictionary(Of String, Double)()
-        t = 0.0
-        g = 0.0
+        temperature = 0.0
+        soilWaterContent = 0.0
         f = 0.0
     End Sub
 
@@ -30,9 +30,9 @@ Public Class s9Z5X
         ' temperature. Fewer fields throw, and parsing follows the current culture.
         model.Values("蒸发量") = Convert.ToDouble(datas(0))
         model.Values("植被覆盖率") = Convert.ToDouble(datas(1))
-        t = Convert.ToDouble(datas(2))
-        ' The fields must be stored first because the derived values read t and the cover just
-        ' written.
+        temperature = Convert.ToDouble(datas(2))
+        ' The fields must be stored first because the derived values read temperature and the
+        ' cover just written.
         zhibaofugai()
         jisuantiaoji()
     End Sub
@@ -40,21 +40,21 @@ Public Class s9Z5X
     Private Sub zhibaofugai()
         ' Water weight as a percentage of total weight (dry soil plus water). For example, 20
         ' water and 80 soil give 20 / 100 * 100 = 20. If both are 0, the result is NaN.
-        g = (model.Values("土壤含水重") / (model.Values("土壤重") + model.Values("土壤含水重"))) * 100
+        soilWaterContent = (model.Values("土壤含水重") / (model.Values("土壤重") + model.Values("土壤含水重"))) * 100
     End Sub
 
     Private Sub jisuantiaoji()
-        ' Temperature scaled by cover taken as a percentage. For example, t = 30 and cover = 40
-        ' give 30 * 0.4 = 12.
-        f = t * (model.Values("植被覆盖率") / 100)
+        ' Temperature scaled by cover taken as a percentage. For example, temperature = 30 and
+        ' cover = 40 give 30 * 0.4 = 12.
+        f = temperature * (model.Values("植被覆盖率") / 100)
     End Sub
 
-    Public Function gett() As Double
-        Return t
+    Public Function GetTemperature() As Double
+        Return temperature
     End Function
 
-    Public Function getg() As Double
-        Return g
+    Public Function GetSoilWaterContent() As Double
+        Return soilWaterContent
     End Function
 
     Public Function getf() As Double
@@ -196,8 +196,8 @@ Public Class s9Z5X
     '' 传感器采集到数据
     Private Function caiyang() As Double()
         ' The values must keep the same order as the two columns in the training rows.
-        ' The soil water content is g, computed by zhibaofugai.
-        Return {g, model.Values("蒸发量")}
+        ' soilWaterContent is computed by zhibaofugai.
+        Return {soilWaterContent, model.Values("蒸发量")}
     End Function
 
     Private Function dakaizhuangZHUN() As List(Of Double())
