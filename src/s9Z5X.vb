@@ -133,7 +133,7 @@ Public Class s9Z5X
         Return DirectCast(result, Dictionary(Of String, Double))
     End Function
 
-    Public Sub rc()
+    Public Sub StartReading()
         Dim worker As New System.ComponentModel.BackgroundWorker()
         worker.WorkerReportsProgress = True
         ' The work sets up the model, opens the port and hands each received line to zhuangyuan.
@@ -168,7 +168,7 @@ Public Class s9Z5X
     End Function
 
     '' 强对流天气，高的会出现冰雹或者龙卷风
-    Public Sub HLR()
+    Public Sub CheckSevereConvection()
         Dim forest = New IsolationForest()
         forest.Fit(getData())
         Dim datAs As Array = caiyang()
@@ -216,14 +216,14 @@ Public Class s9Z5X
     End Function
 
     Public Sub wavemoving()
-        Dim data As Object = blkjlk()
+        Dim data As Object = GetSampleSeries()
         Dim newData As Object = jihuajiangsheng(TryCast(data, List(Of Double)), 5, 2)
         For Each item As Double In TryCast(newData, List(Of Double))
             Console.WriteLine(String.Format("{0:0.000} ", item))
         Next
     End Sub
 
-    Private Function blkjlk() As List(Of Double)
+    Private Function GetSampleSeries() As List(Of Double)
         Dim datas = New List(Of Double)() From {
            1.0, 1.2, 1.1, 1.5, 1.3, 1.4, 1.6, 1.5, 1.7, 1.8
        }
@@ -293,7 +293,7 @@ Public Class s9Z5X
             ' 1.992 ≈ 10.25.
             Dim normalizer As Double = 2 * (Math.Log(sampleSize - 1) + 0.5772156649) - 2 * (sampleSize - 1) / sampleSize
             ' The score is 0.5 exactly when the average path equals the normalizer, which is why
-            ' 0.5 is the cut-off in HLR.
+            ' 0.5 is the cut-off in CheckSevereConvection.
             Return Math.Pow(2, -averagePath / normalizer)
         End Function
 

@@ -64,8 +64,9 @@ Public Class s9Z5XTests
         ' carries.
         Dim failure = Assert.Throws(Of TargetInvocationException)(Sub() GetType(s9Z5X).GetMethod("zhuangyuan", flags).Invoke(sensor, {"1.2,40,30"}))
         Assert.IsType(Of KeyNotFoundException)(failure.InnerException)
-        ' Rows on a line like HLR's five: the forest scores a row among them below the 0.5
-        ' cut-off and a sample far away above it. Eight rows keep both scores clear of chance.
+        ' Rows on a line like CheckSevereConvection's five: the forest scores a row among them
+        ' below the 0.5 cut-off and a sample far away above it. Eight rows keep both scores clear
+        ' of chance.
         Dim rows As List(Of Double()) = Enumerable.Range(0, 8).Select(Function(row) New Double() {1 + row / 10, 2 + row / 10}).ToList()
         Dim forest As New s9Z5X.IsolationForest()
         forest.Fit(rows)
