@@ -130,7 +130,7 @@ Public Class s9Z5X
                 End Function
             )
 
-        Return DirectCast(result, Dictionary(Of String, Double))
+        Return result
     End Function
 
     Public Sub StartReading()
@@ -171,8 +171,7 @@ Public Class s9Z5X
     Public Sub CheckSevereConvection()
         Dim forest = New IsolationForest()
         forest.Fit(getData())
-        Dim datAs As Array = caiyang()
-        Dim p = forest.Score(TryCast(datAs, Double()))
+        Dim p = forest.Score(caiyang())
         Dim isR = p > 0.5
 
         If isR Then
@@ -190,7 +189,7 @@ Public Class s9Z5X
         data.Add(New Double() {1.3, 2.3})
         data.Add(New Double() {1.4, 2.4})
 
-        Return TryCast(data, List(Of Double()))
+        Return data
     End Function
 
     '' 传感器采集到数据
@@ -212,13 +211,13 @@ Public Class s9Z5X
         result.Add(New Double() {10.0, 2.0})
         result.Add(New Double() {9.0, 3.0})
 
-        Return TryCast(result, List(Of Double()))
+        Return result
     End Function
 
     Public Sub wavemoving()
-        Dim data As Object = GetSampleSeries()
-        Dim newData As Object = jihuajiangsheng(TryCast(data, List(Of Double)), 5, 2)
-        For Each item As Double In TryCast(newData, List(Of Double))
+        Dim data As List(Of Double) = GetSampleSeries()
+        Dim newData As List(Of Double) = jihuajiangsheng(data, 5, 2)
+        For Each item As Double In newData
             Console.WriteLine(String.Format("{0:0.000} ", item))
         Next
     End Sub
@@ -251,7 +250,7 @@ Public Class s9Z5X
             result.Add(sum)
         Next
 
-        Return TryCast(result, List(Of Double))
+        Return result
     End Function
 
     Public Class ModelException
