@@ -82,11 +82,11 @@ Public Class s9Z5X
     ''' Async Sub, so callers cannot await it. Appends a timestamped line to log.txt in the working
     ''' directory, creating the file if needed.
     ''' </summary>
-    Public Async Sub test(filename As String)
+    Public Async Sub AppendLog(text As String)
         Await Task.Run(
             Sub()
                 Using writer As New StreamWriter("log.txt", True)
-                    writer.WriteLine(String.Format("{0} {1}", DateTime.Now, filename))
+                    writer.WriteLine(String.Format("{0} {1}", DateTime.Now, text))
                 End Using
             End Sub)
     End Sub

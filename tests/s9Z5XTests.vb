@@ -36,7 +36,7 @@ Public Class s9Z5XTests
         Dim name As String = Guid.NewGuid().ToString()
         Dim log As New FileInfo("log.txt")
         Dim before As Long = If(log.Exists, log.Length, 0)
-        Call New s9Z5X().test(name)
+        Call New s9Z5X().AppendLog(name)
         Dim deadline As Date = Date.Now.AddSeconds(10)
         ' Only the length is polled: a read that holds the file open makes the append fail.
         Do Until log.Exists AndAlso log.Length > before OrElse Date.Now > deadline
