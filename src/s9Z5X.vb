@@ -171,10 +171,10 @@ Public Class s9Z5X
     Public Sub CheckSevereConvection()
         Dim forest = New IsolationForest()
         forest.Fit(getData())
-        Dim p = forest.Score(caiyang())
-        Dim isR = p > 0.5
+        Dim score = forest.Score(caiyang())
+        Dim isSevere = score > 0.5
 
-        If isR Then
+        If isSevere Then
             Console.WriteLine("我们认为此时必定出现了强对流天气")
         Else
             Console.WriteLine("")
