@@ -667,15 +667,15 @@ Public Class AssetMonitor
     End Function
 
     Public Function PredictFailureDate(ByVal key As String) As DateTime
-        Dim points As List(Of Wg8d4(Of Integer, Double)) = GetHistory(key).Select(Function(value, index) New Wg8d4(Of Integer, Double)(index, value)).ToList()
+        Dim points As List(Of Tuple(Of Integer, Double)) = GetHistory(key).Select(Function(value, index) New Tuple(Of Integer, Double)(index, value)).ToList()
         If points.Count < 3 Then
             Return DateTime.MaxValue
         End If
         Dim count As Integer = points.Count
-        Dim sumX As Integer = points.Sum(Function(point) point.r())
-        Dim sumY As Double = points.Sum(Function(point) point.I())
-        Dim sumXY As Double = points.Sum(Function(point) point.r() * point.I())
-        Dim sumXX As Integer = points.Sum(Function(point) point.r() * point.r())
+        Dim sumX As Integer = points.Sum(Function(point) point.Item1)
+        Dim sumY As Double = points.Sum(Function(point) point.Item2)
+        Dim sumXY As Double = points.Sum(Function(point) point.Item1 * point.Item2)
+        Dim sumXX As Integer = points.Sum(Function(point) point.Item1 * point.Item1)
         ' This is a least-squares line through (index, value) pairs. With at least three distinct
         ' x values the denominator is never zero.
         Dim slope As Double = (count * sumXY - sumX * sumY) / (count * sumXX - sumX ^ 2)

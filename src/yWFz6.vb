@@ -113,16 +113,3 @@ End Class
 Public Delegate Function m4S1H(Of T1, T2, TResult)(first As T1, second As T2) As TResult
 
 Public Delegate Function x8C2W(Of T, TResult)(item As T) As TResult
-
-''' <summary>
-''' A pair read back through r (the first value) and I (the second).
-''' </summary>
-Public Class Wg8d4(Of T1, T2)
-    Public ReadOnly Property r As T1
-    Public ReadOnly Property I As T2
-
-    Public Sub New(first As T1, second As T2)
-        r = first
-        I = second
-    End Sub
-End Class
