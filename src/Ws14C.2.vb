@@ -11,16 +11,16 @@ Partial Public Class Ws14C
 
         ' The same min-of-two-limits formula appears in Qn29Hc and t3SKc5, so a change here must
         ' be made in all three.
-        solidMaxFlow = x.x * Ia
-        hydraulicMaxFlow = N * x.A
+        solidMaxFlow = x.HotMassFlow * Ia
+        hydraulicMaxFlow = N * x.ColdHeatCapacity
         'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
         'solids amout outFlow
-        result = max * (x.r - W)
-        ' Only a zero divisor is caught. It is zero when x.r equals W or either flow limit is
+        result = max * (x.HotInlet - W)
+        ' Only a zero divisor is caught. It is zero when x.HotInlet equals W or either flow limit is
         ' zero, for example after Xp1z9H, and the result is then 0 instead of infinity.
         If result <> 0 Then
-            Return x.G / result
+            Return x.Duty / result
         End If
         Return 0
     End Function
@@ -29,11 +29,11 @@ Partial Public Class Ws14C
 
         ' j must be set before the next line, because it is added to the reciprocal sum.
         j = 0.0001
-        x.Q = Date.Now
-        ' This is a reciprocal sum, so the result stays below 1/j. For example, x.o = 2, x.K = 2
+        x.LastCleaning = Date.Now
+        ' This is a reciprocal sum, so the result stays below 1/j. For example, x.HotFilmCoefficient = 2, x.ColdFilmCoefficient = 2
         ' and j = 0.0001 give 1/(0.5 + 0.5 + 0.0001) = 0.9999.
-        x.c = 1 / (1 / x.o + 1 / x.K + j)
-        x.B = x.H
+        x.OverallCoefficient = 1 / (1 / x.HotFilmCoefficient + 1 / x.ColdFilmCoefficient + j)
+        x.Efficiency = x.DesignEfficiency
         ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658950514, 0), DateTime.Now))
         Rz9s7T()
 
@@ -73,12 +73,12 @@ Partial Public Class Ws14C
 
         'outFlow can be limited by:
         'solidMaxFlow   = updatedConcentration * sludgeIn
-        solidMaxFlow = x.x * Ia
+        solidMaxFlow = x.HotMassFlow * Ia
         'hydraulicMaxFlow   = overflow rate * thickIn
-        hydraulicMaxFlow = N * x.A
+        hydraulicMaxFlow = N * x.ColdHeatCapacity
         'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        Return x.c * L / max
+        Return x.OverallCoefficient * L / max
     End Function
     Public Sub g4EPi2(ByVal sludgeType As String)
 
@@ -95,19 +95,19 @@ Partial Public Class Ws14C
     End Sub
     Public Function i9Z2Mc() As Boolean
 
-        Return (G < x.I)
+        Return (G < x.ColdOutlet)
 
     End Function
     Public Sub Ht6g9R(ByVal concentration As Double)
 
-        If concentration <= 0 Or concentration < x.M * x.U Then
+        If concentration <= 0 Or concentration < x.TubeDiameter * x.TubeCount Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
             Return
         Else
 
-            x.N = concentration
+            x.ShellDiameter = concentration
             Tj6m1C()
-            ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), x.N, DateTime.Now))
+            ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), x.ShellDiameter, DateTime.Now))
 
         End If
 
@@ -126,10 +126,10 @@ Partial Public Class Ws14C
 
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 6, Nothing, 1371688282))
-        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 0, Nothing, 1371688299), x.B, b))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 0, Nothing, 1371688299), x.Efficiency, b))
         sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670617, Nothing, 7), j, P))
-        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 7, 440081309), x.v))
-        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(28, 6, 440081021), x.w))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 7, 440081309), x.HotPressureLoss))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(28, 6, 440081021), x.ColdPressureLoss))
         sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(14, 7, 440080988), i9Z2Mc))
         sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950360, 5), s))
 
@@ -161,22 +161,22 @@ Partial Public Class Ws14C
     End Sub
     Public Function e4S0Cy() As Double
 
-        Return x.G / (x.c * x.z * x.Ir)
+        Return x.Duty / (x.OverallCoefficient * x.LogMeanTemperatureDifference * x.CorrectionFactor)
     End Function
     Public Sub Kj0o6J()
 
-        Dim tempRangeHi As Double = x.c
+        Dim tempRangeHi As Double = x.OverallCoefficient
         Dim tempTheta As Double = L
 
         ' The originals are saved first so they can be restored if the depth check below fails.
-        x.c *= 1.1
+        x.OverallCoefficient *= 1.1
         L *= 1.05
 
         Jx6c9N()
 
-        If x.B > x.H * 1.2 Then
+        If x.Efficiency > x.DesignEfficiency * 1.2 Then
             'depth control
-            x.c = tempRangeHi
+            x.OverallCoefficient = tempRangeHi
             L = tempTheta
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
         Else
@@ -190,7 +190,7 @@ Partial Public Class Ws14C
         Ib = 998 - 0.017 * (temperature - 20) 'kg/m3
         IP = 998 - 0.017 * (temperature - 20) 'kg/m3
         ' At 30 degrees this gives 0.001 * exp(-0.2) = 0.000819.
-        x.E = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
+        x.HotViscosity = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
         Iv = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
         IO = b + 0.001 * (temperature - 20)
         Im = b + 0.001 * (temperature - 20)
@@ -203,7 +203,7 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13L, 658950898, 1))
 
-        For Each dd As KeyValuePair(Of Integer, Double) In x.S
+        For Each dd As KeyValuePair(Of Integer, Double) In x.TemperatureProfile
             sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "5"c, 72482688), dd.Key, dd.Value))
         Next
 
@@ -214,9 +214,9 @@ Partial Public Class Ws14C
         Dim sandDepth As Double = 1000
         ' With j = 0.0001 this is 0.0001 / 0.002 * 500 = 25.
         Dim compactionDepth As Double = j / P * v  'm3/m3 X year
-        ' For x.H = 0.05 and x.B = 0.04 this gives 60. x.H can only be set within (0, 1] through
+        ' For x.DesignEfficiency = 0.05 and x.Efficiency = 0.04 this gives 60. x.DesignEfficiency can only be set within (0, 1] through
         ' Qo92Zw.
-        Dim ageing As Double = (x.H - x.B) / x.H * 300
+        Dim ageing As Double = (x.DesignEfficiency - x.Efficiency) / x.DesignEfficiency * 300
 
         Return sandDepth + compactionDepth + ageing
 
@@ -229,7 +229,7 @@ Partial Public Class Ws14C
             Return
         End If
 
-        x.x = solidVelocity
+        x.HotMassFlow = solidVelocity
         N = overflowRate
         Tj6m1C()
         Rb9s7S()
@@ -242,17 +242,17 @@ Partial Public Class Ws14C
         Dim hydraulicMaxFlow As Double
         Dim max As Double
 
-        solidMaxFlow = x.x * Ia
-        hydraulicMaxFlow = N * x.A
+        solidMaxFlow = x.HotMassFlow * Ia
+        hydraulicMaxFlow = N * x.ColdHeatCapacity
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        Return max * (x.r - W)
+        Return max * (x.HotInlet - W)
 
     End Function
     Public Sub Xp1z9H()
 
         p2ALy1()
         ' Zeroing both inputs makes both flow limits 0, so f3DTg7 and t3SKc5 return 0.
-        x.x = 0
+        x.HotMassFlow = 0
         N = 0
         s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950983, 3)
         ci.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 4, Nothing, 1371688368), DateTime.Now))
@@ -260,8 +260,8 @@ Partial Public Class Ws14C
     End Sub
     Public Function Gb8y3E() As Double
 
-        ' For example, x.B = 0.045 and x.H = 0.05 give 10.
-        Return (Math.Abs(x.B - x.H) / x.H * 100)
+        ' For example, x.Efficiency = 0.045 and x.DesignEfficiency = 0.05 give 10.
+        Return (Math.Abs(x.Efficiency - x.DesignEfficiency) / x.DesignEfficiency * 100)
 
     End Function
     Public Sub Qo92Zw(ByVal solidPercent As Double)
@@ -271,8 +271,8 @@ Partial Public Class Ws14C
             Return
         End If
 
-        x.H = solidPercent
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), x.H, DateTime.Now))
+        x.DesignEfficiency = solidPercent
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), x.DesignEfficiency, DateTime.Now))
 
     End Sub
     Public Function Rx63Hw() As Double
@@ -293,7 +293,7 @@ Partial Public Class Ws14C
     End Function
     Public Function Fe4i3P() As Double
 
-        Return x.c * L * x.z * x.Ir 'kg/h
+        Return x.OverallCoefficient * L * x.LogMeanTemperatureDifference * x.CorrectionFactor 'kg/h
 
     End Function
     Public Function g7T1Na() As Boolean
@@ -309,7 +309,7 @@ Partial Public Class Ws14C
             Return False
         End If
 
-        If x.B < b Then
+        If x.Efficiency < b Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "^"c, 72480901))
             Return False
         End If
@@ -351,8 +351,8 @@ Partial Public Class Ws14C
     Public Sub o6C8Rd()
 
         ' Ib and IP come from z5RBt3, so that must run first for the temperature to count.
-        x.F = Mq47Pb(x.x, Ib, x.U, x.M)
-        x.d = Mq47Pb(N, IP, x.U, x.M)
+        x.HotVelocity = Mq47Pb(x.HotMassFlow, Ib, x.TubeCount, x.TubeDiameter)
+        x.ColdVelocity = Mq47Pb(N, IP, x.TubeCount, x.TubeDiameter)
         ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))
 
     End Sub

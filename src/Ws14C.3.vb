@@ -6,33 +6,33 @@ Partial Public Class Ws14C
 
         Dim builder As New Text.StringBuilder
         builder.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(s9Z5X.Yq5x9.i9ECz), 1, Nothing, 1371687674))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.c7XRb4), 1, Nothing, 1371687553), x.y))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.c7XRb4), 1, Nothing, 1371687553), x.IsSwitchedOff))
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), s))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), x.B))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), x.Efficiency))
         builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672220, Nothing, 7), j))
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(7, ChrW(&H15), 72481233), Rs4x7M()))
-        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), x.Ix))
+        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), x.PredictedLimitDate))
         Return builder.ToString
     End Function
     Public Function a1DFr9() As Double
 
 
-        Return n5LPj6(x.x, Ib, x.F, x.L, x.M, x.E)
+        Return n5LPj6(x.HotMassFlow, Ib, x.HotVelocity, x.TubeLength, x.TubeDiameter, x.HotViscosity)
     End Function
     Public Function d4Z9Gp() As Double
 
-        Dim factor = N / (IP * (x.N ^ 2 - x.U * x.M ^ 2) * m / 4)
+        Dim factor = N / (IP * (x.ShellDiameter ^ 2 - x.TubeCount * x.TubeDiameter ^ 2) * m / 4)
 
 
-        Return n5LPj6(N, IP, factor, x.N, H, Iv)
+        Return n5LPj6(N, IP, factor, x.ShellDiameter, H, Iv)
     End Function
     Public Sub r0M7Kz(value As Double)
 
         If value <= 0 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672202, Nothing, 8))
         Else
-            x.c = value
-            ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), x.c, DateTime.Now))
+            x.OverallCoefficient = value
+            ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), x.OverallCoefficient, DateTime.Now))
         End If
     End Sub
     Public Function j2EYi0() As Double
@@ -70,7 +70,7 @@ Partial Public Class Ws14C
         ' The log count stops counting once it reaches 50 entries. From then on the log term adds
         ' nothing, and with an empty log it adds the full 20 points.
         Dim logFactor = Math.Min(1.0, cj.Count / 50.0)
-        Dim stability = x.B / x.H ' Factor de estabilidad
+        Dim stability = x.Efficiency / x.DesignEfficiency ' Factor de estabilidad
         Dim radiation = 1 - j / P ' Factor de radiación
         ' The weights 0.5, 0.3 and 0.2 sum to 1. Factors of 1, 1 and an empty log therefore give
         ' exactly 100.
@@ -100,8 +100,8 @@ Partial Public Class Ws14C
     Public Sub o4JFe9()
 
 
-        ' B and j are set before Gs68Ak runs, so it works with the restored values.
-        x.B = x.H
+        ' Efficiency and j are set before Gs68Ak runs, so it works with the restored values.
+        x.Efficiency = x.DesignEfficiency
         j = 0.0001
         Gs68Ak()
 
@@ -112,10 +112,10 @@ Partial Public Class Ws14C
     End Sub
     Public Function b0Y5Rz() As Double
 
-        Dim stability = x.B / x.H ' Factor de estabilidad
+        Dim stability = x.Efficiency / x.DesignEfficiency ' Factor de estabilidad
         Dim radiation = 1 - j / P ' Factor de radiación
-        ' The stress factor reaches 0 when x.v + x.w totals 100000 and goes negative above that.
-        Dim stress = 1 - (x.v + x.w) / 100000.0 ' Factor de estrés
+        ' The stress factor reaches 0 when x.HotPressureLoss + x.ColdPressureLoss totals 100000 and goes negative above that.
+        Dim stress = 1 - (x.HotPressureLoss + x.ColdPressureLoss) / 100000.0 ' Factor de estrés
 
         Return (stability * 0.5 + radiation * 0.3 + stress * 0.2) * 100.0 ' Porcentaje
     End Function
@@ -133,16 +133,16 @@ Partial Public Class Ws14C
     End Function
     Public Function t7BTf0() As Double
 
-        Dim nominal = x.G * Ie * 0.0001
+        Dim nominal = x.Duty * Ie * 0.0001
         Dim decay = z4DQt3() * (Ie / (24 * 365))
         Return nominal + decay
     End Function
     Public Function Wt7i1F() As Boolean
 
-        Dim reactivityOk = x.B >= b
+        Dim reactivityOk = x.Efficiency >= b
         ' Strict comparison, so j equal to P fails this check while b4Q2Ez does not flag it.
         Dim radiationOk = j < P
-        Dim stressOk As Boolean = x.v < 100000 AndAlso x.w < 100000
+        Dim stressOk As Boolean = x.HotPressureLoss < 100000 AndAlso x.ColdPressureLoss < 100000
 
 
         If reactivityOk AndAlso radiationOk AndAlso stressOk Then
@@ -158,11 +158,11 @@ Partial Public Class Ws14C
     End Function
     Public Function Ym1a9R() As Double
 
-        Dim radiative = 1 / x.o
-        Dim convective = 1 / x.K
-        ' Combines both terms as o*K/(o+K). For o = 2 and K = 2 the result is 1.
+        Dim radiative = 1 / x.HotFilmCoefficient
+        Dim convective = 1 / x.ColdFilmCoefficient
+        ' Combines both terms as HotFilmCoefficient*ColdFilmCoefficient/(HotFilmCoefficient+ColdFilmCoefficient). For 2 and 2 the result is 1.
         Dim combined = 1 / (radiative + convective)
-        Return x.c / combined
+        Return x.OverallCoefficient / combined
     End Function
     Public Sub z0M5Ge(message As String)
 
@@ -190,20 +190,20 @@ Partial Public Class Ws14C
 
     Public Sub Sw04Rx()
 
-        ' H and x.M are read only after Kj0o6J returns.
+        ' H and x.TubeDiameter are read only after Kj0o6J returns.
         Kj0o6J()
         d6JCw8(H * 1.05)
-        To7i3A(x.U, x.M * 1.02, x.L)
+        To7i3A(x.TubeCount, x.TubeDiameter * 1.02, x.TubeLength)
         ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082419), DateTime.Now))
         s = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(24, 6, 440082357)
     End Sub
     Public Function f3W9Nz() As Double
 
-        Dim radiative = 1 / x.o
-        Dim convective = 1 / x.K
+        Dim radiative = 1 / x.HotFilmCoefficient
+        Dim convective = 1 / x.ColdFilmCoefficient
         Dim combined = 1 / (radiative + convective)
-        ' With combined = 1 and c = 0.8 this returns 20.
-        Return (combined - x.c) / combined * 100.0
+        ' With combined = 1 and OverallCoefficient = 0.8 this returns 20.
+        Return (combined - x.OverallCoefficient) / combined * 100.0
     End Function
     Public Function e4K3Jy() As String
 
@@ -225,7 +225,7 @@ Partial Public Class Ws14C
     Public Function o2NPc3() As Double
 
         ' 40 + 30 + 0.3 * 100 gives a maximum of 100 when every part is ideal.
-        Dim reactivityPart = x.B / x.H * 40
+        Dim reactivityPart = x.Efficiency / x.DesignEfficiency * 40
         Dim radiationPart = (1 - j / P) * 30 ' Contribución de la radiación
         Dim stabilityPart = k3Q1Zx() * 0.3 ' Contribución de la estabilidad
         Return reactivityPart + radiationPart + stabilityPart
@@ -234,7 +234,7 @@ Partial Public Class Ws14C
 
 
         j = 0.0001
-        x.B = x.H
+        x.Efficiency = x.DesignEfficiency
         Ie = 0.0
         cj.Clear()
         ' All three logs are cleared before the reset entry is added, so that entry is not wiped.
@@ -249,22 +249,22 @@ Partial Public Class Ws14C
     End Sub
     Public Function z3FQi1() As Double
 
-        ' With no samples, the baseline is H. For H = 1 and B = 0.9 this gives -10.
-        Dim previous = If(ch.Count > 0, ch.Last(), x.H)
-        Dim current = x.B
-        Return (current - previous) / x.H * 100.0
+        ' With no samples, the baseline is DesignEfficiency. For DesignEfficiency = 1 and Efficiency = 0.9 this gives -10.
+        Dim previous = If(ch.Count > 0, ch.Last(), x.DesignEfficiency)
+        Dim current = x.Efficiency
+        Return (current - previous) / x.DesignEfficiency * 100.0
     End Function
     Public Sub b4Q2Ez()
 
         ' The checks run in order and the first failing one sets the state and returns.
-        If Not x.y Then
+        If Not x.IsSwitchedOff Then
 
             s = c5N3Fd.t9P6My.Gx29Rn(1716671727, Nothing, 0)
 
             Exit Sub
 
         End If
-        If x.B < b Then
+        If x.Efficiency < b Then
 
             s = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Ò"c, 72479783)
 
@@ -297,7 +297,7 @@ Partial Public Class Ws14C
 
         ' Verificación de balance de energía térmica
         Dim produced = q5B8Af()
-        Dim expected = x.c * L * x.z * x.Ir
+        Dim expected = x.OverallCoefficient * L * x.LogMeanTemperatureDifference * x.CorrectionFactor
         ' The deviation is relative to the expected value. Produced 105 against expected 100 gives
         ' exactly 0.05, which still counts as balanced.
         Dim deviation = Math.Abs(produced - expected) / expected
@@ -313,9 +313,9 @@ Partial Public Class Ws14C
     End Function
     Public Function Rd2i0H() As Double
 
-        ' The reference is 110% of H, so B equal to H gives about 90.9.
-        Dim limit = x.H * 1.1
-        Return x.B / limit * 100.0
+        ' The reference is 110% of DesignEfficiency, so Efficiency equal to DesignEfficiency gives about 90.9.
+        Dim limit = x.DesignEfficiency * 1.1
+        Return x.Efficiency / limit * 100.0
     End Function
     Public Sub w5AMa6(message As String)
 
@@ -334,8 +334,8 @@ Partial Public Class Ws14C
     Public Sub Lf5g1J()
 
 
-        x.Ix = Rz9s7T()
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), x.Ix))
+        x.PredictedLimitDate = Rz9s7T()
+        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), x.PredictedLimitDate))
 
 
     End Sub

@@ -376,10 +376,10 @@ Partial Public Class Ws14C
 
     'Records the current efficiency (Jx6c9N adds it to the history ch)
     Private Sub Mz4i7C()
-        ci.Add($"Efficiency recorded: {Jx6c9N()} (design {x.H})")
+        ci.Add($"Efficiency recorded: {Jx6c9N()} (design {x.DesignEfficiency})")
     End Sub
 
-    'Updates the efficiency trend (Pw4d2A stores the slope in x.II)
+    'Updates the efficiency trend (Pw4d2A stores the slope in x.EfficiencyTrendSlope)
     Private Sub Hw8f0E()
         ci.Add($"Efficiency trend: {Pw4d2A()} per reading")
     End Sub
@@ -387,23 +387,23 @@ Partial Public Class Ws14C
     'Rebuilds the temperature profile of both sides (Kn2e1F)
     Private Sub z0BWt9()
         Kn2e1F()
-        ci.Add($"Temperature profile updated: {x.S.Count} points")
+        ci.Add($"Temperature profile updated: {x.TemperatureProfile.Count} points")
     End Sub
 
     'Recalculates the overall heat transfer coefficient from j and compares it with the clean state
     Private Sub t3Z4Qp()
         Gs68Ak()
-        ci.Add($"Heat transfer coefficient: {x.c} W/m2K, {Ym1a9R()} of clean")
+        ci.Add($"Heat transfer coefficient: {x.OverallCoefficient} W/m2K, {Ym1a9R()} of clean")
     End Sub
 
     'Last score: the newest efficiency reading, or the current efficiency when there is none
     Private Function Wt94Mg() As Double
-        Return If(ch.Count > 0, ch.Last(), x.B)
+        Return If(ch.Count > 0, ch.Last(), x.Efficiency)
     End Function
 
     'Seeds an empty history with the current efficiency and logs the baseline
     Private Sub f4GRc3()
-        If ch.Count = 0 Then ch.Add(x.B)
+        If ch.Count = 0 Then ch.Add(x.Efficiency)
         ci.Add($"Efficiency baseline: {ch.Average()} from {ch.Count} readings")
     End Sub
 
@@ -412,9 +412,9 @@ Partial Public Class Ws14C
         ci.Add($"Energy balance within 5%: {n6WLd1()}")
     End Sub
 
-    'Logs the days since the last cleaning x.Q and the operating hours Ie
+    'Logs the days since the last cleaning x.LastCleaning and the operating hours Ie
     Private Sub Pq91Mz()
-        ci.Add($"Days since cleaning: {(DateTime.Now - x.Q).TotalDays:F1}, operating hours: {Ie}")
+        ci.Add($"Days since cleaning: {(DateTime.Now - x.LastCleaning).TotalDays:F1}, operating hours: {Ie}")
     End Sub
 
 End Class

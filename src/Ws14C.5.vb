@@ -14,7 +14,7 @@ Partial Public Class Ws14C
 
         Dim observed As Double() = ch.ToArray()
         Dim baseline As Double() = Enumerable.Repeat(j, length).ToArray()
-        Dim target As Double() = Enumerable.Repeat(x.v + x.w, length).ToArray()
+        Dim target As Double() = Enumerable.Repeat(x.HotPressureLoss + x.ColdPressureLoss, length).ToArray()
 
         Dim metric As New m4S1H(Of Double(), Double(), Double)(
             Function(values, references)
@@ -39,12 +39,12 @@ Partial Public Class Ws14C
             New Action(AddressOf o5S8Py),
             New Action(AddressOf Lf5g1J)
             }
-        ' Steps run in order, with a one-second block after each. The first step that leaves x.B
+        ' Steps run in order, with a one-second block after each. The first step that leaves x.Efficiency
         ' below 0.48 ends the run, so Xp1z9H is never reached.
         For Each stepAction In steps
             stepAction.Invoke()
             System.Threading.Thread.Sleep(1000)
-            If x.B < 0.48 Then
+            If x.Efficiency < 0.48 Then
                 w5AMa6(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "V"c, 72478833))
                 Return
             End If
@@ -56,8 +56,8 @@ Partial Public Class Ws14C
     Public Sub p5J1As()
         Dim temperature As Double = 1000
         Dim coolingRate As Double = 0.95
-        Dim current As Double = x.c
-        Dim currentScore As Double = x.B
+        Dim current As Double = x.OverallCoefficient
+        Dim currentScore As Double = x.Efficiency
         Dim rng As New Random()
         ' Cooling from 1000 by 0.95 per pass gives about 135 passes, and each pass applies and
         ' scores one candidate.
@@ -87,8 +87,8 @@ Partial Public Class Ws14C
     End Sub
 
     Public Function q2E7Qw() As Double
-        Dim distanceScore As Double = Max(x.r, x.I) / v
-        Dim spreadScore As Double = Max(x.F, x.d) / 5
+        Dim distanceScore As Double = Max(x.HotInlet, x.ColdOutlet) / v
+        Dim spreadScore As Double = Max(x.HotVelocity, x.ColdVelocity) / 5
         Dim ratioScore As Double = j / P
         ' The weights sum to 1, but the parts are not clamped. Distance 250, spread 2.5 and j
         ' 0.001 each give 0.5, for a score of 0.5.
@@ -108,7 +108,7 @@ Partial Public Class Ws14C
         ' The floor is b. For mean 1.0 and deviation 0.3, mean - 2σ is 0.4, so the bound becomes
         ' 0.6.
         Dim lowerBound As Double = Max(b, mean - 2 * stdDev)
-        If lowerBound > x.H * 0.95 Then
+        If lowerBound > x.DesignEfficiency * 0.95 Then
             w5AMa6(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 4, Nothing, 1371685466), lowerBound))
         Else
             z0M5Ge(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t8DZs6), 4, Nothing, 1371685490), lowerBound))
@@ -168,9 +168,9 @@ Partial Public Class Ws14C
     End Sub
 
     Public Function Zz31Tq() As Double
-        Dim spreadScore As Double = Max(x.F, x.d) / 5
+        Dim spreadScore As Double = Max(x.HotVelocity, x.ColdVelocity) / 5
         Dim fixedScore As Double = 0.1
-        ' The fixed part adds 0.03, so exceeding b needs max(F, d) above about 4.07.
+        ' The fixed part adds 0.03, so exceeding b needs max(HotVelocity, ColdVelocity) above about 4.07.
         Dim score As Double = 0.7 * spreadScore + 0.3 * fixedScore
         If score > b Then
             s = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Xk07Wa), 3, Nothing, 1371685581)
@@ -200,11 +200,11 @@ Partial Public Class Ws14C
         Dim mode As String = T
         Select Case mode
             Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(x8C2W(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
-                m1G0Pg(x.x * 1.1, N * 1.1)
+                m1G0Pg(x.HotMassFlow * 1.1, N * 1.1)
                 Ne4z1F()
                 x0M9Nd()
             Case c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "5"c, 72478878)
-                m1G0Pg(x.x * 1.05, N * 1.05)
+                m1G0Pg(x.HotMassFlow * 1.05, N * 1.05)
             Case Else
                 s2TLn1()
         End Select
@@ -213,7 +213,7 @@ Partial Public Class Ws14C
 
     Public Function f7HNp5() As Double
         Dim factors As New Dictionary(Of String, Double) From {
-            {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(12, 2, 440079725), x.B / x.H},
+            {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(12, 2, 440079725), x.Efficiency / x.DesignEfficiency},
             {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10L, 658948840, 1), 1 - j / P},
             {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658949002, 6), k3Q1Zx() / 100},
             {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(23, 6, 440079849), z1S3Af() / 100}
@@ -233,10 +233,10 @@ Partial Public Class Ws14C
     Public Function Gp5r3H(periods As Integer) As Dictionary(Of String, Double)
         Dim projection As New Dictionary(Of String, Double)
         Dim rate As Double = j2EYi0()
-        projection.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(2, 6, 440079721), x.B + rate * periods)
+        projection.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(2, 6, 440079721), x.Efficiency + rate * periods)
         ' Growth is O per period, so 10 periods scale the value by 1.10.
         projection.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658948841, 0), p9GPc1() * (1 + periods * O))
-        projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), x.G * (1 + rate * periods * 0.05))
+        projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), x.Duty * (1 + rate * periods * 0.05))
         z0M5Ge(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.k9J0Yr), 3, Nothing, 1371685584), periods))
         Return projection
     End Function
@@ -244,7 +244,7 @@ Partial Public Class Ws14C
     'Start-up step 2: recalculates and logs duty and pressure losses
     Private Sub i7EDp3()
         Nq68Fr()
-        ci.Add($"Start-up: duty {x.G} W, pressure losses {x.v} / {x.w} Pa")
+        ci.Add($"Start-up: duty {x.Duty} W, pressure losses {x.HotPressureLoss} / {x.ColdPressureLoss} Pa")
     End Sub
 
     'Start-up step 3: records the efficiency and evaluates fouling
@@ -263,7 +263,7 @@ Partial Public Class Ws14C
     Private Function Wm03By() As Double
         Dim elasticModulus As Double = 200000000000.0 '[Pa]
         Dim expansion As Double = 0.000012 '[1/K]
-        Return elasticModulus * expansion * (x.r - W)
+        Return elasticModulus * expansion * (x.HotInlet - W)
     End Function
 
     'Sensitivity adjuster: scales the heat transfer area L
@@ -273,7 +273,7 @@ Partial Public Class Ws14C
 
     'Sensitivity adjuster: scales the hot-side mass flow and recalculates
     Private Sub Sk5b6N(ByVal factor As Double)
-        x.x *= factor
+        x.HotMassFlow *= factor
         Tj6m1C()
     End Sub
 
@@ -290,7 +290,7 @@ Partial Public Class Ws14C
 
     'Total pressure loss of both sides [Pa]
     Private Function p9GPc1() As Double
-        Return x.v + x.w
+        Return x.HotPressureLoss + x.ColdPressureLoss
     End Function
 
 End Class

@@ -39,7 +39,7 @@ Partial Public Class Ws14C
     Private Ie As Double
     Private s As String 'poslední hlášení
     Private cj As List(Of String) 'záznam chyb
-    Private x As New c5N3Fd.g9ZWr3.w8XEi6.Fb43Sd()
+    Private x As New c5N3Fd.g9ZWr3.w8XEi6.ExchangerState()
 
     '//////////////////////////////////////////////////////////////////////////////////////////
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -50,8 +50,8 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Sub New()
         ch = New List(Of Double)
-        ' x.S must exist before Kn2e1F clears and fills it.
-        x.S = New Dictionary(Of Integer, Double)
+        ' x.TemperatureProfile must exist before Kn2e1F clears and fills it.
+        x.TemperatureProfile = New Dictionary(Of Integer, Double)
         ci = New List(Of String)
         cj = New List(Of String)
     End Sub
@@ -67,12 +67,12 @@ Partial Public Class Ws14C
 
         Dim stepIndex As Integer = 0
         Do While stepIndex <= 9
-            ' Seeds ten values x.H, x.H−0.01 … x.H−0.09, reusing O as the step, so x.B ends at
-            ' x.H−0.09.
-            ch.Add(x.H - stepIndex * O)
+            ' Seeds ten values x.DesignEfficiency, x.DesignEfficiency−0.01 … x.DesignEfficiency−0.09, reusing O as the step, so x.Efficiency ends at
+            ' x.DesignEfficiency−0.09.
+            ch.Add(x.DesignEfficiency - stepIndex * O)
             stepIndex = stepIndex + 1
         Loop
-        x.B = ch.Last
+        x.Efficiency = ch.Last
 
     End Sub
 
@@ -81,26 +81,26 @@ Partial Public Class Ws14C
     ''' </summary>
     Private Sub Tj6m1C()
         'Prandtlova čísla
-        x.T = Tw3c1E(Ia, x.E, IO)
-        ' Cold Prandtl uses x.A, which Ny61Fr stores as the cold heat capacity.
-        x.J = Tw3c1E(x.A, Iv, Im)
+        x.HotPrandtl = Tw3c1E(Ia, x.HotViscosity, IO)
+        ' Cold Prandtl uses x.ColdHeatCapacity, which Ny61Fr stores as the cold heat capacity.
+        x.ColdPrandtl = Tw3c1E(x.ColdHeatCapacity, Iv, Im)
         'rychlosti proudění
-        x.F = Mq47Pb(x.x, Ib, x.U, x.M)
-        x.d = Mq47Pb(N, IP, x.U, x.M)
+        x.HotVelocity = Mq47Pb(x.HotMassFlow, Ib, x.TubeCount, x.TubeDiameter)
+        x.ColdVelocity = Mq47Pb(N, IP, x.TubeCount, x.TubeDiameter)
         'Reynoldsova čísla
-        IW = r5L8Xg(Ib, x.F, x.M, x.E)
-        [IF] = r5L8Xg(IP, x.d, x.M, Iv)
+        IW = r5L8Xg(Ib, x.HotVelocity, x.TubeDiameter, x.HotViscosity)
+        [IF] = r5L8Xg(IP, x.ColdVelocity, x.TubeDiameter, Iv)
         'Nusseltova čísla
-        [IS] = c8P4Fk(IW, x.T)
-        [IN] = c8P4Fk([IF], x.J)
+        [IS] = c8P4Fk(IW, x.HotPrandtl)
+        [IN] = c8P4Fk([IF], x.ColdPrandtl)
         'součinitele přestupu tepla
-        x.o = Qq9n4J([IS], IO, x.M)
-        x.K = Qq9n4J([IN], Im, x.M)
+        x.HotFilmCoefficient = Qq9n4J([IS], IO, x.TubeDiameter)
+        x.ColdFilmCoefficient = Qq9n4J([IN], Im, x.TubeDiameter)
         'střední logaritmický teplotní rozdíl a opravný faktor
-        x.z = b2G1Qd()
-        x.Ir = q2FTr3()
+        x.LogMeanTemperatureDifference = b2G1Qd()
+        x.CorrectionFactor = q2FTr3()
         'tepelný výkon
-        x.G = q5B8Af()
+        x.Duty = q5B8Af()
         Gs68Ak() 'součinitel prostupu tepla [W/m2.K]
     End Sub
 
@@ -153,7 +153,7 @@ Partial Public Class Ws14C
     'střední logaritmický teplotní rozdíl
     Private Function b2G1Qd() As Double
         Dim result As Double
-        Dim firstDifference As Double = x.r - x.I
+        Dim firstDifference As Double = x.HotInlet - x.ColdOutlet
         Dim secondDifference As Double = G - W
         ' When the two end differences agree within 0.0001 the log-mean formula becomes 0/0, so
         ' the first difference is used as is.
@@ -171,10 +171,10 @@ Partial Public Class Ws14C
     'opravný faktor teplotního rozdílu
     Private Function q2FTr3() As Double
         Dim result As Double
-        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need x.r,
-        ' G, W and x.I set beforehand.
-        Dim ratio As Double = (x.r - G) / (x.I - W)
-        Dim effectiveness As Double = (x.I - W) / (x.r - W)
+        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need x.HotInlet,
+        ' G, W and x.ColdOutlet set beforehand.
+        Dim ratio As Double = (x.HotInlet - G) / (x.ColdOutlet - W)
+        Dim effectiveness As Double = (x.ColdOutlet - W) / (x.HotInlet - W)
         Dim isUnitRatio As Boolean = Math.Abs(ratio - 1) < 0.0001
         If isUnitRatio Then
             ' At ratio 1 the form below is 0/0; its limit puts effectiveness/(1 − effectiveness) in
@@ -192,17 +192,17 @@ Partial Public Class Ws14C
 
     'průměrný tepelný výkon obou stran
     Private Function q5B8Af() As Double
-        Dim hotSide As Double = x.x * Ia * (x.r - G)
-        Dim coldSide As Double = N * x.A * (x.I - W)
+        Dim hotSide As Double = x.HotMassFlow * Ia * (x.HotInlet - G)
+        Dim coldSide As Double = N * x.ColdHeatCapacity * (x.ColdOutlet - W)
         ' Duty is the mean of the hot and cold heat balances, so a mismatch between them is split
         ' evenly.
         Return (hotSide + coldSide) / 2
     End Function
 
     Private Sub Gs68Ak()
-        ' The film resistances and j are summed in series, so raising j always lowers x.c.
-        Dim totalResistance As Double = 1 / x.o + 1 / x.K + j
-        x.c = 1 / totalResistance
+        ' The film resistances and j are summed in series, so raising j always lowers x.OverallCoefficient.
+        Dim totalResistance As Double = 1 / x.HotFilmCoefficient + 1 / x.ColdFilmCoefficient + j
+        x.OverallCoefficient = 1 / totalResistance
     End Sub
 
     ''' <summary>
@@ -231,8 +231,8 @@ Partial Public Class Ws14C
     End Function
 
     Private Sub Rb9s7S()
-        x.v = n5LPj6(x.x, Ib, x.F, x.L, x.M, x.E)
-        x.w = n5LPj6(N, IP, x.d, x.L, x.M, Iv)
+        x.HotPressureLoss = n5LPj6(x.HotMassFlow, Ib, x.HotVelocity, x.TubeLength, x.TubeDiameter, x.HotViscosity)
+        x.ColdPressureLoss = n5LPj6(N, IP, x.ColdVelocity, x.TubeLength, x.TubeDiameter, Iv)
     End Sub
 
     ''' <summary>
@@ -240,45 +240,45 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Function Jx6c9N() As Double
         ' Efficiency is the measured duty over the duty U·A·LMTD·F would predict.
-        x.B = x.G / (x.c * L * x.z * x.Ir)
-        ch.Add(x.B)
+        x.Efficiency = x.Duty / (x.OverallCoefficient * L * x.LogMeanTemperatureDifference * x.CorrectionFactor)
+        ch.Add(x.Efficiency)
 
         ' History keeps at most the newest 100 values, dropping the oldest.
         If ch.Count > 100 Then
             ch.RemoveAt(0)
         End If
 
-        Return x.B
+        Return x.Efficiency
     End Function
 
     ''' <summary>
     ''' vyhodnoť tepelný odpor zanesení a porovnej jej s mezní hodnotou
     ''' </summary>
     Public Function z8WPw5() As Boolean
-        Dim cleanCoefficient As Double = 1 / (1 / x.o + 1 / x.K)
+        Dim cleanCoefficient As Double = 1 / (1 / x.HotFilmCoefficient + 1 / x.ColdFilmCoefficient)
 
-        ' 1/x.c already holds the j used in the last Gs68Ak call, so this result tracks the j in
+        ' 1/x.OverallCoefficient already holds the j used in the last Gs68Ak call, so this result tracks the j in
         ' force at that recalculation.
-        j = 1 / x.c - 1 / cleanCoefficient
+        j = 1 / x.OverallCoefficient - 1 / cleanCoefficient
 
-        ' The limit is checked against the resistance the measured duty shows: x.G over
+        ' The limit is checked against the resistance the measured duty shows: x.Duty over
         ' L·LMTD·F is the coefficient met, less the clean films' resistance.
-        Return L * x.z * x.Ir / x.G - 1 / cleanCoefficient > P
+        Return L * x.LogMeanTemperatureDifference * x.CorrectionFactor / x.Duty - 1 / cleanCoefficient > P
     End Function
 
     ''' <summary>
     ''' Předpověď extrému.
     ''' </summary>
     Public Function Rz9s7T() As DateTime
-        Dim decline As Double = x.H - x.B
+        Dim decline As Double = x.DesignEfficiency - x.Efficiency
         ' Days until efficiency reaches R (0.75) at the rate implied by decline spread over Ie
         ' days; the date is always 7 to 90 days ahead. A rise counts as no decline.
-        Dim days As Double = (x.B - R) / (Math.Max(0, decline) / Ie)
+        Dim days As Double = (x.Efficiency - R) / (Math.Max(0, decline) / Ie)
         ' No decline over no hours (0/0) gives no rate, so the full 90 days apply.
         If Double.IsNaN(days) Then days = 90
-        x.Ix = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
+        x.PredictedLimitDate = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
 
-        Return x.Ix
+        Return x.PredictedLimitDate
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -302,12 +302,12 @@ Partial Public Class Ws14C
 
         Else
 
-            x.r = hotInlet
+            x.HotInlet = hotInlet
             G = hotOutlet
             W = coldInlet
-            x.I = coldOutlet
+            x.ColdOutlet = coldOutlet
 
-            ' Must run before Rb9s7S, which reads the velocities x.F and x.d set here.
+            ' Must run before Rb9s7S, which reads the velocities x.HotVelocity and x.ColdVelocity set here.
             Tj6m1C() 'kalkulace výstupu.
             Rb9s7S() 'tlakové ztráty.
 
@@ -333,13 +333,13 @@ Partial Public Class Ws14C
     ''' vypni systém
     ''' </summary>
     Public Sub Dd02Mm()
-        ' Shutdown is refused unless Zt12Yp holds; the error is logged and x.y stays unchanged.
+        ' Shutdown is refused unless Zt12Yp holds; the error is logged and x.IsSwitchedOff stays unchanged.
         If Not Zt12Yp() Then
             Aa1c4T("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
             Exit Sub
         End If
 
-        x.y = True
+        x.IsSwitchedOff = True
         Ie = 0
 
         s = "Systém Vypnut."
@@ -350,7 +350,7 @@ Partial Public Class Ws14C
     ''' zapni systém
     ''' </summary>
     Public Sub p2ALy1()
-        x.y = False
+        x.IsSwitchedOff = False
         s = "Systém Zapnut."
         ci.Add(String.Format("[Exception] Systém Zapnut: {0}", DateTime.Now))
     End Sub
@@ -360,8 +360,8 @@ Partial Public Class Ws14C
     ''' </summary>
     Private Function Zt12Yp() As Boolean
         ' Both flows must be at least O, the hot side must cool, the cold side must warm, and area
-        ' and x.c must be positive.
-        Return x.x >= O AndAlso N >= O AndAlso x.r > G AndAlso x.I > W AndAlso L > 0 AndAlso x.c > 0
+        ' and x.OverallCoefficient must be positive.
+        Return x.HotMassFlow >= O AndAlso N >= O AndAlso x.HotInlet > G AndAlso x.ColdOutlet > W AndAlso L > 0 AndAlso x.OverallCoefficient > 0
 
     End Function
 
@@ -383,11 +383,11 @@ Partial Public Class Ws14C
     ''' <param name="coldConductivity">tepelná vodivost studené strany</param>
     Public Sub Ny61Fr(ByVal hotHeatCapacity As Double, ByVal coldHeatCapacity As Double, ByVal hotDensity As Double, ByVal coldDensity As Double, ByVal hotViscosity As Double, ByVal coldViscosity As Double, ByVal hotConductivity As Double, ByVal coldConductivity As Double)
         Ia = hotHeatCapacity
-        x.A = coldHeatCapacity
+        x.ColdHeatCapacity = coldHeatCapacity
 
         Ib = hotDensity
         IP = coldDensity
-        x.E = hotViscosity
+        x.HotViscosity = hotViscosity
         Iv = coldViscosity
         IO = hotConductivity
         Im = coldConductivity
@@ -414,9 +414,9 @@ Partial Public Class Ws14C
 
         ' Least-squares slope per history entry; e.g. 0.90, 0.88, 0.86 gives −0.02. Fewer than two
         ' entries return 0 before this division.
-        x.II = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
+        x.EfficiencyTrendSlope = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
 
-        Return x.II
+        Return x.EfficiencyTrendSlope
 
     End Function
 
@@ -430,13 +430,13 @@ Partial Public Class Ws14C
         report.AppendLine(String.Format("Interval:| {0} |", DateTime.Now))
         report.AppendLine(String.Format("Stav Systému:| {0} |", T))
 
-        report.AppendLine(String.Format("q1: {0}", x.B))
+        report.AppendLine(String.Format("q1: {0}", x.Efficiency))
         report.AppendLine(String.Format("q1 Diff: {0}", j))
 
-        report.AppendLine(String.Format("Účinnost (n):| {0} | Stupňů", x.G))
-        report.AppendLine(String.Format("Zamáštění (pt3): {0}", x.z))
+        report.AppendLine(String.Format("Účinnost (n):| {0} | Stupňů", x.Duty))
+        report.AppendLine(String.Format("Zamáštění (pt3): {0}", x.LogMeanTemperatureDifference))
 
-        report.AppendLine(String.Format("Poslední Diagnóza:| {0} |", x.Ix))
+        report.AppendLine(String.Format("Poslední Diagnóza:| {0} |", x.PredictedLimitDate))
 
         report.AppendLine(String.Format("Prognóza Extrému:| {0} | Dní", Ie))
         report.AppendLine(String.Format("exception:| {0} |", s))
@@ -449,16 +449,16 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Sub Kn2e1F()
         ' Dictionary.Add throws on an existing key, so the profile must be cleared first.
-        x.S.Clear()
+        x.TemperatureProfile.Clear()
         Dim steps As Integer = 10 'počet kalkulací
         ' Ten steps give 11 points per side: keys 0–10 run hot inlet to outlet, keys 11–21 run
         ' cold inlet to outlet.
-        Dim hotStep As Double = (x.r - G) / steps
-        Dim coldStep As Double = (x.I - W) / steps
+        Dim hotStep As Double = (x.HotInlet - G) / steps
+        Dim coldStep As Double = (x.ColdOutlet - W) / steps
 
         For index As Integer = 0 To steps
-            x.S.Add(index, x.r - index * hotStep)
-            x.S.Add(index + steps + 1, W + index * coldStep)
+            x.TemperatureProfile.Add(index, x.HotInlet - index * hotStep)
+            x.TemperatureProfile.Add(index + steps + 1, W + index * coldStep)
         Next
 
 
@@ -468,9 +468,9 @@ Partial Public Class Ws14C
     ''' vyhodnoť stupeň zanešení
     ''' </summary>
     Public Function r2D4Cd() As Double
-        Dim efficiencyLoss As Double = (x.H - x.B) / x.H
+        Dim efficiencyLoss As Double = (x.DesignEfficiency - x.Efficiency) / x.DesignEfficiency
         Dim resistanceRatio As Double = j / P
-        Dim elapsed As TimeSpan = DateTime.Now - x.Q
+        Dim elapsed As TimeSpan = DateTime.Now - x.LastCleaning
         Dim ageRatio As Double = elapsed.TotalDays / 90
         ' Weights 0.4/0.4/0.2 with age scaled to 90 days; loss 0.1, ratio 0.5 and 45 days give
         ' 0.34. The score has no upper cap.
@@ -491,8 +491,8 @@ Partial Public Class Ws14C
     ''' </summary>
     ''' <param name="value">nová hodnota</param>
     Public Sub d6JCw8(ByVal value As Double)
-        ' Value must lie in (0, x.N]; otherwise H is left unchanged.
-        If value <= 0 Or value > x.N Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
+        ' Value must lie in (0, x.ShellDiameter]; otherwise H is left unchanged.
+        If value <= 0 Or value > x.ShellDiameter Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
         H = value
         Tj6m1C() 'kalkulace výstupu.
@@ -505,11 +505,11 @@ Partial Public Class Ws14C
     '//////////////////////////////////////////////////////////////////////////
 
     Private Function Co16Nx() As Double
-        ' Flow area is π/4 times (x.N² − x.U·x.M²), and H is used as the diameter for Reynolds and
+        ' Flow area is π/4 times (x.ShellDiameter² − x.TubeCount·x.TubeDiameter²), and H is used as the diameter for Reynolds and
         ' Nusselt.
-        Dim velocity As Double = N / (IP * (Math.Pow(x.N, 2) - x.U * Math.Pow(x.M, 2)) * m / 4)
+        Dim velocity As Double = N / (IP * (Math.Pow(x.ShellDiameter, 2) - x.TubeCount * Math.Pow(x.TubeDiameter, 2)) * m / 4)
         Dim reynolds As Double = r5L8Xg(IP, velocity, H, Iv)
-        Dim nusselt As Double = c8P4Fk(reynolds, x.J)
+        Dim nusselt As Double = c8P4Fk(reynolds, x.ColdPrandtl)
         Return nusselt * Im / H
     End Function
 
@@ -524,11 +524,11 @@ Partial Public Class Ws14C
         If tubeCount <= 0 Or diameter <= 0 Or length <= 0 Then
             Aa1c4T("")
         Else
-            x.U = tubeCount
-            x.M = diameter
-            x.L = length
+            x.TubeCount = tubeCount
+            x.TubeDiameter = diameter
+            x.TubeLength = length
             ' Area is n·π·d·l; 10 tubes of 0.02 m by 2 m give about 1.257 m2.
-            L = x.U * m * x.M * x.L
+            L = x.TubeCount * m * x.TubeDiameter * x.TubeLength
 
             Tj6m1C() 'kalkulace výstupu.
             ci.Add(String.Format("", DateTime.Now))

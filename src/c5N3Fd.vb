@@ -58,12 +58,12 @@ Namespace Global.c5N3Fd
                 Public i As Date?
             End Structure
 
-            Public Class Fb43Sd
-                Public S As Dictionary(Of Integer, Double)
-                Public U As Integer
-                Public Ix, Q As Date
-                Public y As Boolean
-                Public H, B, T, J, A, F, x, M, d, E, o, K, z, Ir, G, c, r, I, v, w, L, N, II As Double
+            Public Class ExchangerState
+                Public TemperatureProfile As Dictionary(Of Integer, Double)
+                Public TubeCount As Integer
+                Public PredictedLimitDate, LastCleaning As Date
+                Public IsSwitchedOff As Boolean
+                Public DesignEfficiency, Efficiency, HotPrandtl, ColdPrandtl, ColdHeatCapacity, HotVelocity, HotMassFlow, TubeDiameter, ColdVelocity, HotViscosity, HotFilmCoefficient, ColdFilmCoefficient, LogMeanTemperatureDifference, CorrectionFactor, Duty, OverallCoefficient, HotInlet, ColdOutlet, HotPressureLoss, ColdPressureLoss, TubeLength, ShellDiameter, EfficiencyTrendSlope As Double
             End Class
 
             Public Class Lp2g9N
