@@ -11,46 +11,46 @@ Partial Public Class Ws14C
 
         ' The same min-of-two-limits formula appears in Qn29Hc and t3SKc5, so a change here must
         ' be made in all three.
-        solidMaxFlow = x.HotMassFlow * Ia
-        hydraulicMaxFlow = N * x.ColdHeatCapacity
+        solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
+        hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
         'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
         'solids amout outFlow
-        result = max * (x.HotInlet - W)
-        ' Only a zero divisor is caught. It is zero when x.HotInlet equals W or either flow limit is
+        result = max * (Exchanger.HotInlet - ColdInlet)
+        ' Only a zero divisor is caught. It is zero when Exchanger.HotInlet equals ColdInlet or either flow limit is
         ' zero, for example after Xp1z9H, and the result is then 0 instead of infinity.
         If result <> 0 Then
-            Return x.Duty / result
+            Return Exchanger.Duty / result
         End If
         Return 0
     End Function
     
     Public Sub x0M9Nd()
 
-        ' j must be set before the next line, because it is added to the reciprocal sum.
-        j = 0.0001
-        x.LastCleaning = Date.Now
-        ' This is a reciprocal sum, so the result stays below 1/j. For example, x.HotFilmCoefficient = 2, x.ColdFilmCoefficient = 2
-        ' and j = 0.0001 give 1/(0.5 + 0.5 + 0.0001) = 0.9999.
-        x.OverallCoefficient = 1 / (1 / x.HotFilmCoefficient + 1 / x.ColdFilmCoefficient + j)
-        x.Efficiency = x.DesignEfficiency
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658950514, 0), DateTime.Now))
+        ' FoulingResistance must be set before the next line, because it is added to the reciprocal sum.
+        FoulingResistance = 0.0001
+        Exchanger.LastCleaning = Date.Now
+        ' This is a reciprocal sum, so the result stays below 1/FoulingResistance. For example, Exchanger.HotFilmCoefficient = 2, Exchanger.ColdFilmCoefficient = 2
+        ' and FoulingResistance = 0.0001 give 1/(0.5 + 0.5 + 0.0001) = 0.9999.
+        Exchanger.OverallCoefficient = 1 / (1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient + FoulingResistance)
+        Exchanger.Efficiency = Exchanger.DesignEfficiency
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658950514, 0), DateTime.Now))
         Rz9s7T()
 
     End Sub
     Public Sub Dn03Bt(ByVal amount As Double)
 
-        ' A negative amount is rejected before it is added, so Ie never decreases through this
+        ' A negative amount is rejected before it is added, so OperatingHours never decreases through this
         ' method.
         If amount < 0 Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(8, 1, 440081231))
             Return
         End If
-        Ie += amount
-        ' s is only replaced once the total passes 8760, and it is not reset here when the total
+        OperatingHours += amount
+        ' LastMessage is only replaced once the total passes 8760, and it is not reset here when the total
         ' is lower.
-        If Ie > 8760 Then
-            s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950573, 7)
+        If OperatingHours > 8760 Then
+            LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950573, 7)
         End If
 
     End Sub
@@ -59,8 +59,8 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder
 
         sb.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716671306, Nothing, 7))
-        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671346, Nothing, 1), ci.Count))
-        For Each dd As String In ci
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671346, Nothing, 1), EventLog.Count))
+        For Each dd As String In EventLog
             sb.AppendLine(dd)
         Next
         Return sb.ToString
@@ -73,12 +73,12 @@ Partial Public Class Ws14C
 
         'outFlow can be limited by:
         'solidMaxFlow   = updatedConcentration * sludgeIn
-        solidMaxFlow = x.HotMassFlow * Ia
+        solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
         'hydraulicMaxFlow   = overflow rate * thickIn
-        hydraulicMaxFlow = N * x.ColdHeatCapacity
+        hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
         'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        Return x.OverallCoefficient * L / max
+        Return Exchanger.OverallCoefficient * HeatTransferArea / max
     End Function
     Public Sub g4EPi2(ByVal sludgeType As String)
 
@@ -87,37 +87,37 @@ Partial Public Class Ws14C
             Return
         End If
 
-        T = sludgeType
+        OperatingMode = sludgeType
 
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, "«"c, 72482332), T, DateTime.Now))
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, "«"c, 72482332), OperatingMode, DateTime.Now))
 
 
     End Sub
     Public Function i9Z2Mc() As Boolean
 
-        Return (G < x.ColdOutlet)
+        Return (HotOutlet < Exchanger.ColdOutlet)
 
     End Function
     Public Sub Ht6g9R(ByVal concentration As Double)
 
-        If concentration <= 0 Or concentration < x.TubeDiameter * x.TubeCount Then
+        If concentration <= 0 Or concentration < Exchanger.TubeDiameter * Exchanger.TubeCount Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
             Return
         Else
 
-            x.ShellDiameter = concentration
+            Exchanger.ShellDiameter = concentration
             Tj6m1C()
-            ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), x.ShellDiameter, DateTime.Now))
+            EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), Exchanger.ShellDiameter, DateTime.Now))
 
         End If
 
     End Sub
     Public Function Jk48Mj() As Double
 
-        ' T must already be set by g4EPi2, since ToLower on Nothing throws. The match ignores case
+        ' OperatingMode must already be set by g4EPi2, since ToLower on Nothing throws. The match ignores case
         ' and the first match wins, so the order of these checks matters.
-        If T.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
-        If T.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.i3N9Hz), 0, Nothing, 1371688267)) Then Return 0.8
+        If OperatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
+        If OperatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.i3N9Hz), 0, Nothing, 1371688267)) Then Return 0.8
 
         Return 0.9
 
@@ -126,12 +126,12 @@ Partial Public Class Ws14C
 
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 6, Nothing, 1371688282))
-        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 0, Nothing, 1371688299), x.Efficiency, b))
-        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670617, Nothing, 7), j, P))
-        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 7, 440081309), x.HotPressureLoss))
-        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(28, 6, 440081021), x.ColdPressureLoss))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 0, Nothing, 1371688299), Exchanger.Efficiency, b))
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670617, Nothing, 7), FoulingResistance, FoulingResistanceLimit))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 7, 440081309), Exchanger.HotPressureLoss))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(28, 6, 440081021), Exchanger.ColdPressureLoss))
         sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(14, 7, 440080988), i9Z2Mc))
-        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950360, 5), s))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950360, 5), LastMessage))
 
         Return sb.ToString
     End Function
@@ -139,13 +139,13 @@ Partial Public Class Ws14C
 
         'assume sand depth is just enough for c/c or sludge piping
         'aging is influenced by mole over soil section related to week
-        Dim depthRatio As Double = j / Ie 'm3/m3 = m
-        ' This local W hides the field W. For j = 0.0001 and Ie = 10, 0.002 / 0.00001 / 24 = 8.33.
-        Dim W As Double = P / depthRatio / 24
+        Dim foulingRate As Double = FoulingResistance / OperatingHours 'm3/m3 = m
+        ' For FoulingResistance = 0.0001 and OperatingHours = 10, 0.002 / 0.00001 / 24 = 8.33.
+        Dim days As Double = FoulingResistanceLimit / foulingRate / 24
 
-        ' The result is clamped to 7..90 and CInt rounds, so 8.33 gives 8. When Ie is 0,
-        ' depthRatio is infinite, W becomes 0 and the result is 7.
-        Return CInt(Math.Max(7, Math.Min(90, W)))
+        ' The result is clamped to 7..90 and CInt rounds, so 8.33 gives 8. When OperatingHours is 0,
+        ' foulingRate is infinite, days becomes 0 and the result is 7.
+        Return CInt(Math.Max(7, Math.Min(90, days)))
 
     End Function
     Public Sub s2TLn1()
@@ -156,44 +156,44 @@ Partial Public Class Ws14C
         z8WPw5()
         Rz9s7T()
         Kn2e1F()
-        s = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "|"c, 72482567)
+        LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "|"c, 72482567)
 
     End Sub
     Public Function e4S0Cy() As Double
 
-        Return x.Duty / (x.OverallCoefficient * x.LogMeanTemperatureDifference * x.CorrectionFactor)
+        Return Exchanger.Duty / (Exchanger.OverallCoefficient * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor)
     End Function
     Public Sub Kj0o6J()
 
-        Dim tempRangeHi As Double = x.OverallCoefficient
-        Dim tempTheta As Double = L
+        Dim tempRangeHi As Double = Exchanger.OverallCoefficient
+        Dim tempTheta As Double = HeatTransferArea
 
         ' The originals are saved first so they can be restored if the depth check below fails.
-        x.OverallCoefficient *= 1.1
-        L *= 1.05
+        Exchanger.OverallCoefficient *= 1.1
+        HeatTransferArea *= 1.05
 
         Jx6c9N()
 
-        If x.Efficiency > x.DesignEfficiency * 1.2 Then
+        If Exchanger.Efficiency > Exchanger.DesignEfficiency * 1.2 Then
             'depth control
-            x.OverallCoefficient = tempRangeHi
-            L = tempTheta
+            Exchanger.OverallCoefficient = tempRangeHi
+            HeatTransferArea = tempTheta
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
         Else
-            ci.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 6, Nothing, 1371688238), DateTime.Now))
+            EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 6, Nothing, 1371688238), DateTime.Now))
         End If
 
     End Sub
     Public Sub z5RBt3(ByVal temperature As Double)
 
         ' Density falls by 0.017 per degree from 998 at 20 degrees, so 30 degrees gives 997.83.
-        Ib = 998 - 0.017 * (temperature - 20) 'kg/m3
-        IP = 998 - 0.017 * (temperature - 20) 'kg/m3
+        HotDensity = 998 - 0.017 * (temperature - 20) 'kg/m3
+        ColdDensity = 998 - 0.017 * (temperature - 20) 'kg/m3
         ' At 30 degrees this gives 0.001 * exp(-0.2) = 0.000819.
-        x.HotViscosity = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
-        Iv = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
-        IO = b + 0.001 * (temperature - 20)
-        Im = b + 0.001 * (temperature - 20)
+        Exchanger.HotViscosity = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
+        ColdViscosity = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
+        HotConductivity = b + 0.001 * (temperature - 20)
+        ColdConductivity = b + 0.001 * (temperature - 20)
         ' Tj6m1C runs last so it sees the updated temperature values.
         Tj6m1C()
 
@@ -203,7 +203,7 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13L, 658950898, 1))
 
-        For Each dd As KeyValuePair(Of Integer, Double) In x.TemperatureProfile
+        For Each dd As KeyValuePair(Of Integer, Double) In Exchanger.TemperatureProfile
             sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "5"c, 72482688), dd.Key, dd.Value))
         Next
 
@@ -212,11 +212,11 @@ Partial Public Class Ws14C
     Public Function z4DQt3() As Double
 
         Dim sandDepth As Double = 1000
-        ' With j = 0.0001 this is 0.0001 / 0.002 * 500 = 25.
-        Dim compactionDepth As Double = j / P * v  'm3/m3 X year
-        ' For x.DesignEfficiency = 0.05 and x.Efficiency = 0.04 this gives 60. x.DesignEfficiency can only be set within (0, 1] through
+        ' With FoulingResistance = 0.0001 this is 0.0001 / 0.002 * 500 = 25.
+        Dim compactionDepth As Double = FoulingResistance / FoulingResistanceLimit * InletTemperatureLimit  'm3/m3 X year
+        ' For Exchanger.DesignEfficiency = 0.05 and Exchanger.Efficiency = 0.04 this gives 60. Exchanger.DesignEfficiency can only be set within (0, 1] through
         ' Qo92Zw.
-        Dim ageing As Double = (x.DesignEfficiency - x.Efficiency) / x.DesignEfficiency * 300
+        Dim ageing As Double = (Exchanger.DesignEfficiency - Exchanger.Efficiency) / Exchanger.DesignEfficiency * 300
 
         Return sandDepth + compactionDepth + ageing
 
@@ -224,16 +224,16 @@ Partial Public Class Ws14C
     Public Sub m1G0Pg(ByVal solidVelocity As Double, ByVal overflowRate As Double)
 
         ' The limit value 0.01 itself is accepted.
-        If solidVelocity < O Or overflowRate < O Then
+        If solidVelocity < MinimumFlow Or overflowRate < MinimumFlow Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "ª"c, 72482715)) ' Very low velocities (<0.01 m/s) are not accepted
             Return
         End If
 
-        x.HotMassFlow = solidVelocity
-        N = overflowRate
+        Exchanger.HotMassFlow = solidVelocity
+        ColdMassFlow = overflowRate
         Tj6m1C()
         Rb9s7S()
-        ci.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670713, Nothing, 2), DateTime.Now))
+        EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670713, Nothing, 2), DateTime.Now))
 
     End Sub
     Public Function t3SKc5() As Double
@@ -242,26 +242,26 @@ Partial Public Class Ws14C
         Dim hydraulicMaxFlow As Double
         Dim max As Double
 
-        solidMaxFlow = x.HotMassFlow * Ia
-        hydraulicMaxFlow = N * x.ColdHeatCapacity
+        solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
+        hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        Return max * (x.HotInlet - W)
+        Return max * (Exchanger.HotInlet - ColdInlet)
 
     End Function
     Public Sub Xp1z9H()
 
         p2ALy1()
         ' Zeroing both inputs makes both flow limits 0, so f3DTg7 and t3SKc5 return 0.
-        x.HotMassFlow = 0
-        N = 0
-        s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950983, 3)
-        ci.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 4, Nothing, 1371688368), DateTime.Now))
+        Exchanger.HotMassFlow = 0
+        ColdMassFlow = 0
+        LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950983, 3)
+        EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 4, Nothing, 1371688368), DateTime.Now))
 
     End Sub
     Public Function Gb8y3E() As Double
 
-        ' For example, x.Efficiency = 0.045 and x.DesignEfficiency = 0.05 give 10.
-        Return (Math.Abs(x.Efficiency - x.DesignEfficiency) / x.DesignEfficiency * 100)
+        ' For example, Exchanger.Efficiency = 0.045 and Exchanger.DesignEfficiency = 0.05 give 10.
+        Return (Math.Abs(Exchanger.Efficiency - Exchanger.DesignEfficiency) / Exchanger.DesignEfficiency * 100)
 
     End Function
     Public Sub Qo92Zw(ByVal solidPercent As Double)
@@ -271,13 +271,13 @@ Partial Public Class Ws14C
             Return
         End If
 
-        x.DesignEfficiency = solidPercent
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), x.DesignEfficiency, DateTime.Now))
+        Exchanger.DesignEfficiency = solidPercent
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), Exchanger.DesignEfficiency, DateTime.Now))
 
     End Sub
     Public Function Rx63Hw() As Double
 
-        Return j / L
+        Return FoulingResistance / HeatTransferArea
 
     End Function
     Public Function Ay61Kj() As String
@@ -285,15 +285,15 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder
 
         sb.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716670758, Nothing, 4))
-        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670802, Nothing, 5), cj.Count))
-        For Each dd As String In cj
+        sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670802, Nothing, 5), ErrorLog.Count))
+        For Each dd As String In ErrorLog
             sb.AppendLine(dd)
         Next
         Return sb.ToString
     End Function
     Public Function Fe4i3P() As Double
 
-        Return x.OverallCoefficient * L * x.LogMeanTemperatureDifference * x.CorrectionFactor 'kg/h
+        Return Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor 'kg/h
 
     End Function
     Public Function g7T1Na() As Boolean
@@ -304,12 +304,12 @@ Partial Public Class Ws14C
         End If
 
         ' The checks run in order, and only the first failure is logged.
-        If j > 0.0016 Then
+        If FoulingResistance > 0.0016 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716670832, Nothing, 5))
             Return False
         End If
 
-        If x.Efficiency < b Then
+        If Exchanger.Efficiency < b Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "^"c, 72480901))
             Return False
         End If
@@ -337,23 +337,23 @@ Partial Public Class Ws14C
     End Function
     Public Sub c5XQj4(ByVal flowRate As Double)
 
-        ' L keeps its old value on rejection, and Rx63Hw divides by L.
+        ' HeatTransferArea keeps its old value on rejection, and Rx63Hw divides by HeatTransferArea.
         If flowRate <= 0 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Flowrate cannot be equal to or less than zero
             Return
         End If
 
-        L = flowRate
+        HeatTransferArea = flowRate
         Tj6m1C()
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, "ñ"c, 72481254), L, DateTime.Now))
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, "ñ"c, 72481254), HeatTransferArea, DateTime.Now))
 
     End Sub
     Public Sub o6C8Rd()
 
-        ' Ib and IP come from z5RBt3, so that must run first for the temperature to count.
-        x.HotVelocity = Mq47Pb(x.HotMassFlow, Ib, x.TubeCount, x.TubeDiameter)
-        x.ColdVelocity = Mq47Pb(N, IP, x.TubeCount, x.TubeDiameter)
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))
+        ' HotDensity and ColdDensity come from z5RBt3, so that must run first for the temperature to count.
+        Exchanger.HotVelocity = Mq47Pb(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        Exchanger.ColdVelocity = Mq47Pb(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))
 
     End Sub
 

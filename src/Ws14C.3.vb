@@ -6,33 +6,33 @@ Partial Public Class Ws14C
 
         Dim builder As New Text.StringBuilder
         builder.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(s9Z5X.Yq5x9.i9ECz), 1, Nothing, 1371687674))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.c7XRb4), 1, Nothing, 1371687553), x.IsSwitchedOff))
-        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), s))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), x.Efficiency))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672220, Nothing, 7), j))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.c7XRb4), 1, Nothing, 1371687553), Exchanger.IsSwitchedOff))
+        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), LastMessage))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), Exchanger.Efficiency))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672220, Nothing, 7), FoulingResistance))
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(7, ChrW(&H15), 72481233), Rs4x7M()))
-        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), x.PredictedLimitDate))
+        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), Exchanger.PredictedLimitDate))
         Return builder.ToString
     End Function
     Public Function a1DFr9() As Double
 
 
-        Return n5LPj6(x.HotMassFlow, Ib, x.HotVelocity, x.TubeLength, x.TubeDiameter, x.HotViscosity)
+        Return n5LPj6(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
     End Function
     Public Function d4Z9Gp() As Double
 
-        Dim factor = N / (IP * (x.ShellDiameter ^ 2 - x.TubeCount * x.TubeDiameter ^ 2) * m / 4)
+        Dim factor = ColdMassFlow / (ColdDensity * (Exchanger.ShellDiameter ^ 2 - Exchanger.TubeCount * Exchanger.TubeDiameter ^ 2) * Pi / 4)
 
 
-        Return n5LPj6(N, IP, factor, x.ShellDiameter, H, Iv)
+        Return n5LPj6(ColdMassFlow, ColdDensity, factor, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
     End Function
     Public Sub r0M7Kz(value As Double)
 
         If value <= 0 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672202, Nothing, 8))
         Else
-            x.OverallCoefficient = value
-            ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), x.OverallCoefficient, DateTime.Now))
+            Exchanger.OverallCoefficient = value
+            EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), Exchanger.OverallCoefficient, DateTime.Now))
         End If
     End Sub
     Public Function j2EYi0() As Double
@@ -40,53 +40,53 @@ Partial Public Class Ws14C
 
         ' With fewer than two samples there is no difference to average, so the trend is reported
         ' as zero.
-        If ch.Count < 2 Then Return 0.0
+        If EfficiencyHistory.Count < 2 Then Return 0.0
 
         Dim differences = New List(Of Double)()
         ' The average of consecutive differences equals (last - first) / (count - 1). For samples
         ' 1, 3, 6 the differences are 2 and 3, giving 2.5.
-        For index As Integer = 1 To ch.Count - 1
-            differences.Add(ch(index) - ch(index - 1))
+        For index As Integer = 1 To EfficiencyHistory.Count - 1
+            differences.Add(EfficiencyHistory(index) - EfficiencyHistory(index - 1))
         Next
         Return differences.Average()
     End Function
     Public Sub m2N1Ak()
 
-        Dim ratio = j / Ie
+        Dim ratio = FoulingResistance / OperatingHours
 
         Dim aboveLimit As Boolean = ratio > 0.00000022831050228310502
         If aboveLimit Then
-            s = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(21, 4, 440081536)
+            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(21, 4, 440081536)
 
         Else
-            s = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "="c, 72481339)
+            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "="c, 72481339)
         End If
 
 
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "%"c, 72481303), DateTime.Now))
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "%"c, 72481303), DateTime.Now))
     End Sub
     Public Function k3Q1Zx() As Double
 
         ' The log count stops counting once it reaches 50 entries. From then on the log term adds
         ' nothing, and with an empty log it adds the full 20 points.
-        Dim logFactor = Math.Min(1.0, cj.Count / 50.0)
-        Dim stability = x.Efficiency / x.DesignEfficiency ' Factor de estabilidad
-        Dim radiation = 1 - j / P ' Factor de radiación
+        Dim logFactor = Math.Min(1.0, ErrorLog.Count / 50.0)
+        Dim stability = Exchanger.Efficiency / Exchanger.DesignEfficiency ' Factor de estabilidad
+        Dim radiation = 1 - FoulingResistance / FoulingResistanceLimit ' Factor de radiación
         ' The weights 0.5, 0.3 and 0.2 sum to 1. Factors of 1, 1 and an empty log therefore give
         ' exactly 100.
         Return (stability * 0.5 + radiation * 0.3 + (1 - logFactor) * 0.2) * 100.0
     End Function
     Public Sub p5C9Lr(value As Double)
 
-        ' Values from 0 to P inclusive are accepted. A rejected value leaves j unchanged and skips
+        ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves FoulingResistance unchanged and skips
         ' Gs68Ak.
-        If value < 0 Or value > P Then
+        If value < 0 Or value > FoulingResistanceLimit Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(27, 4, 440082279))
         Else
-            j = value
+            FoulingResistance = value
             Gs68Ak()
 
-            ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951340, 5), j, DateTime.Now))
+            EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951340, 5), FoulingResistance, DateTime.Now))
         End If
     End Sub
     Public Function Ai13Wb() As Integer
@@ -100,22 +100,22 @@ Partial Public Class Ws14C
     Public Sub o4JFe9()
 
 
-        ' Efficiency and j are set before Gs68Ak runs, so it works with the restored values.
-        x.Efficiency = x.DesignEfficiency
-        j = 0.0001
+        ' Efficiency and FoulingResistance are set before Gs68Ak runs, so it works with the restored values.
+        Exchanger.Efficiency = Exchanger.DesignEfficiency
+        FoulingResistance = 0.0001
         Gs68Ak()
 
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951376, 0), DateTime.Now))
-        s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(3L, 658951408, 3)
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951376, 0), DateTime.Now))
+        LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(3L, 658951408, 3)
 
 
     End Sub
     Public Function b0Y5Rz() As Double
 
-        Dim stability = x.Efficiency / x.DesignEfficiency ' Factor de estabilidad
-        Dim radiation = 1 - j / P ' Factor de radiación
-        ' The stress factor reaches 0 when x.HotPressureLoss + x.ColdPressureLoss totals 100000 and goes negative above that.
-        Dim stress = 1 - (x.HotPressureLoss + x.ColdPressureLoss) / 100000.0 ' Factor de estrés
+        Dim stability = Exchanger.Efficiency / Exchanger.DesignEfficiency ' Factor de estabilidad
+        Dim radiation = 1 - FoulingResistance / FoulingResistanceLimit ' Factor de radiación
+        ' The stress factor reaches 0 when Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss totals 100000 and goes negative above that.
+        Dim stress = 1 - (Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss) / 100000.0 ' Factor de estrés
 
         Return (stability * 0.5 + radiation * 0.3 + stress * 0.2) * 100.0 ' Porcentaje
     End Function
@@ -125,28 +125,28 @@ Partial Public Class Ws14C
         builder.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2L, 658951497, 4))
 
 
-        For index As Integer = 0 To ch.Count - 1
-            builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672333, Nothing, 2), index + 1, ch(index)))
+        For index As Integer = 0 To EfficiencyHistory.Count - 1
+            builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672333, Nothing, 2), index + 1, EfficiencyHistory(index)))
         Next
 
         Return builder.ToString
     End Function
     Public Function t7BTf0() As Double
 
-        Dim nominal = x.Duty * Ie * 0.0001
-        Dim decay = z4DQt3() * (Ie / (24 * 365))
+        Dim nominal = Exchanger.Duty * OperatingHours * 0.0001
+        Dim decay = z4DQt3() * (OperatingHours / (24 * 365))
         Return nominal + decay
     End Function
     Public Function Wt7i1F() As Boolean
 
-        Dim reactivityOk = x.Efficiency >= b
-        ' Strict comparison, so j equal to P fails this check while b4Q2Ez does not flag it.
-        Dim radiationOk = j < P
-        Dim stressOk As Boolean = x.HotPressureLoss < 100000 AndAlso x.ColdPressureLoss < 100000
+        Dim reactivityOk = Exchanger.Efficiency >= b
+        ' Strict comparison, so FoulingResistance equal to FoulingResistanceLimit fails this check while b4Q2Ez does not flag it.
+        Dim radiationOk = FoulingResistance < FoulingResistanceLimit
+        Dim stressOk As Boolean = Exchanger.HotPressureLoss < 100000 AndAlso Exchanger.ColdPressureLoss < 100000
 
 
         If reactivityOk AndAlso radiationOk AndAlso stressOk Then
-            s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951570, 4)
+            LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951570, 4)
 
 
             Return True
@@ -158,52 +158,52 @@ Partial Public Class Ws14C
     End Function
     Public Function Ym1a9R() As Double
 
-        Dim radiative = 1 / x.HotFilmCoefficient
-        Dim convective = 1 / x.ColdFilmCoefficient
+        Dim radiative = 1 / Exchanger.HotFilmCoefficient
+        Dim convective = 1 / Exchanger.ColdFilmCoefficient
         ' Combines both terms as HotFilmCoefficient*ColdFilmCoefficient/(HotFilmCoefficient+ColdFilmCoefficient). For 2 and 2 the result is 1.
         Dim combined = 1 / (radiative + convective)
-        Return x.OverallCoefficient / combined
+        Return Exchanger.OverallCoefficient / combined
     End Function
     Public Sub z0M5Ge(message As String)
 
-        ci.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670981, Nothing, 1), DateTime.Now, message))
+        EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670981, Nothing, 1), DateTime.Now, message))
 
 
         ' Mantener el log manejable
-        If ci.Count > 100 Then
-            ci.RemoveAt(0)
+        If EventLog.Count > 100 Then
+            EventLog.RemoveAt(0)
         End If
     End Sub
     Public Function Pf87Bs() As Double
 
         ' Central differences need a sample on each side, so at least three samples are required.
-        If ch.Count < 3 Then Return 0.0
+        If EfficiencyHistory.Count < 3 Then Return 0.0
 
         Dim total = 0.0
         ' For samples 1, 2, 4, 7 the terms are (4-1)/2 = 1.5 and (7-2)/2 = 2.5, so the result is 4
         ' / 2 = 2.
-        For index As Integer = 2 To ch.Count - 1
-            total += (ch(index) - ch(index - 2)) / 2.0
+        For index As Integer = 2 To EfficiencyHistory.Count - 1
+            total += (EfficiencyHistory(index) - EfficiencyHistory(index - 2)) / 2.0
         Next
-        Return total / (ch.Count - 2)
+        Return total / (EfficiencyHistory.Count - 2)
     End Function
 
     Public Sub Sw04Rx()
 
-        ' H and x.TubeDiameter are read only after Kj0o6J returns.
+        ' ShellHydraulicDiameter and Exchanger.TubeDiameter are read only after Kj0o6J returns.
         Kj0o6J()
-        d6JCw8(H * 1.05)
-        To7i3A(x.TubeCount, x.TubeDiameter * 1.02, x.TubeLength)
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082419), DateTime.Now))
-        s = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(24, 6, 440082357)
+        d6JCw8(ShellHydraulicDiameter * 1.05)
+        To7i3A(Exchanger.TubeCount, Exchanger.TubeDiameter * 1.02, Exchanger.TubeLength)
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082419), DateTime.Now))
+        LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(24, 6, 440082357)
     End Sub
     Public Function f3W9Nz() As Double
 
-        Dim radiative = 1 / x.HotFilmCoefficient
-        Dim convective = 1 / x.ColdFilmCoefficient
+        Dim radiative = 1 / Exchanger.HotFilmCoefficient
+        Dim convective = 1 / Exchanger.ColdFilmCoefficient
         Dim combined = 1 / (radiative + convective)
         ' With combined = 1 and OverallCoefficient = 0.8 this returns 20.
-        Return (combined - x.OverallCoefficient) / combined * 100.0
+        Return (combined - Exchanger.OverallCoefficient) / combined * 100.0
     End Function
     Public Function e4K3Jy() As String
 
@@ -225,67 +225,67 @@ Partial Public Class Ws14C
     Public Function o2NPc3() As Double
 
         ' 40 + 30 + 0.3 * 100 gives a maximum of 100 when every part is ideal.
-        Dim reactivityPart = x.Efficiency / x.DesignEfficiency * 40
-        Dim radiationPart = (1 - j / P) * 30 ' Contribución de la radiación
+        Dim reactivityPart = Exchanger.Efficiency / Exchanger.DesignEfficiency * 40
+        Dim radiationPart = (1 - FoulingResistance / FoulingResistanceLimit) * 30 ' Contribución de la radiación
         Dim stabilityPart = k3Q1Zx() * 0.3 ' Contribución de la estabilidad
         Return reactivityPart + radiationPart + stabilityPart
     End Function
     Public Sub g7XBy6()
 
 
-        j = 0.0001
-        x.Efficiency = x.DesignEfficiency
-        Ie = 0.0
-        cj.Clear()
+        FoulingResistance = 0.0001
+        Exchanger.Efficiency = Exchanger.DesignEfficiency
+        OperatingHours = 0.0
+        ErrorLog.Clear()
         ' All three logs are cleared before the reset entry is added, so that entry is not wiped.
-        ci.Clear()
-        ch.Clear()
+        EventLog.Clear()
+        EfficiencyHistory.Clear()
 
         Pt28W()
 
-        s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658951618, 1)
+        LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658951618, 1)
 
-        ci.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Pp1y6(Of ,)), 0, Nothing, 1371687154), DateTime.Now))
+        EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Pp1y6(Of ,)), 0, Nothing, 1371687154), DateTime.Now))
     End Sub
     Public Function z3FQi1() As Double
 
         ' With no samples, the baseline is DesignEfficiency. For DesignEfficiency = 1 and Efficiency = 0.9 this gives -10.
-        Dim previous = If(ch.Count > 0, ch.Last(), x.DesignEfficiency)
-        Dim current = x.Efficiency
-        Return (current - previous) / x.DesignEfficiency * 100.0
+        Dim previous = If(EfficiencyHistory.Count > 0, EfficiencyHistory.Last(), Exchanger.DesignEfficiency)
+        Dim current = Exchanger.Efficiency
+        Return (current - previous) / Exchanger.DesignEfficiency * 100.0
     End Function
     Public Sub b4Q2Ez()
 
         ' The checks run in order and the first failing one sets the state and returns.
-        If Not x.IsSwitchedOff Then
+        If Not Exchanger.IsSwitchedOff Then
 
-            s = c5N3Fd.t9P6My.Gx29Rn(1716671727, Nothing, 0)
-
-            Exit Sub
-
-        End If
-        If x.Efficiency < b Then
-
-            s = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Ò"c, 72479783)
+            LastMessage = c5N3Fd.t9P6My.Gx29Rn(1716671727, Nothing, 0)
 
             Exit Sub
 
         End If
-        If j > P Then
+        If Exchanger.Efficiency < b Then
 
-            s = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951932, 7)
+            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Ò"c, 72479783)
+
+            Exit Sub
+
+        End If
+        If FoulingResistance > FoulingResistanceLimit Then
+
+            LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951932, 7)
 
             Exit Sub
 
         End If
 
 
-        s = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "³"c, 72481831)
+        LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "³"c, 72481831)
     End Sub
     Public Function Wi30Xd() As Double
 
         Dim count = 0.0
-        For Each entry In ci
+        For Each entry In EventLog
             If entry.Contains(c5N3Fd.t9P6My.Gx29Rn(1716671775, Nothing, 1)) Or
                 entry.Contains(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, ChrW(&H9C), 72479804)) Then
                 count += 1.0
@@ -297,7 +297,7 @@ Partial Public Class Ws14C
 
         ' Verificación de balance de energía térmica
         Dim produced = q5B8Af()
-        Dim expected = x.OverallCoefficient * L * x.LogMeanTemperatureDifference * x.CorrectionFactor
+        Dim expected = Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor
         ' The deviation is relative to the expected value. Produced 105 against expected 100 gives
         ' exactly 0.05, which still counts as balanced.
         Dim deviation = Math.Abs(produced - expected) / expected
@@ -314,28 +314,28 @@ Partial Public Class Ws14C
     Public Function Rd2i0H() As Double
 
         ' The reference is 110% of DesignEfficiency, so Efficiency equal to DesignEfficiency gives about 90.9.
-        Dim limit = x.DesignEfficiency * 1.1
-        Return x.Efficiency / limit * 100.0
+        Dim limit = Exchanger.DesignEfficiency * 1.1
+        Return Exchanger.Efficiency / limit * 100.0
     End Function
     Public Sub w5AMa6(message As String)
 
-        cj.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670976, Nothing, 4), DateTime.Now, message))
+        ErrorLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670976, Nothing, 4), DateTime.Now, message))
 
         ' Mantener el log manejable
-        If cj.Count > 100 Then
-            cj.RemoveAt(0)
+        If ErrorLog.Count > 100 Then
+            ErrorLog.RemoveAt(0)
         End If
     End Sub
     Public Function Xg56Ee() As Double
 
 
-        Return Ie - Wi30Xd()
+        Return OperatingHours - Wi30Xd()
     End Function
     Public Sub Lf5g1J()
 
 
-        x.PredictedLimitDate = Rz9s7T()
-        ci.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), x.PredictedLimitDate))
+        Exchanger.PredictedLimitDate = Rz9s7T()
+        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), Exchanger.PredictedLimitDate))
 
 
     End Sub

@@ -29,7 +29,7 @@ Partial Public Class Ws14C
 
         ' DateTime.Now is local time and is formatted with the current culture, so the same moment
         ' can produce different log text on different machines.
-        ci.Add($"System initialized: {DateTime.Now}")
+        EventLog.Add($"System initialized: {DateTime.Now}")
 
     End Sub
 
@@ -56,7 +56,7 @@ Partial Public Class Ws14C
         Hw8f0E()
         z0BWt9()
 
-        ci.Add($"Model loaded: {DateTime.Now}")
+        EventLog.Add($"Model loaded: {DateTime.Now}")
 
     End Sub
 
@@ -77,7 +77,7 @@ Partial Public Class Ws14C
         Lf5g1J()
         Hw8f0E()
 
-        ci.Add($"Model initialized: {DateTime.Now}")
+        EventLog.Add($"Model initialized: {DateTime.Now}")
 
     End Sub
 
@@ -106,7 +106,7 @@ Partial Public Class Ws14C
         ' entry below.
         i2P5Mc()
 
-        ci.Add($"Detection baseline initialized: {DateTime.Now}")
+        EventLog.Add($"Detection baseline initialized: {DateTime.Now}")
 
     End Sub
 
@@ -127,7 +127,7 @@ Partial Public Class Ws14C
         Pq91Mz()
         z0BWt9()
 
-        ci.Add($"Chronology analysis initialized: {DateTime.Now}")
+        EventLog.Add($"Chronology analysis initialized: {DateTime.Now}")
 
     End Sub
 
@@ -155,7 +155,7 @@ Partial Public Class Ws14C
         Hw8f0E()
         z0BWt9()
 
-        ci.Add($"Trend analysis initialized: {DateTime.Now}")
+        EventLog.Add($"Trend analysis initialized: {DateTime.Now}")
 
     End Sub
 
@@ -182,7 +182,7 @@ Partial Public Class Ws14C
         Pt06Mk()
         i2P5Mc()
 
-        ci.Add($"Anomaly detection initialized: {DateTime.Now}")
+        EventLog.Add($"Anomaly detection initialized: {DateTime.Now}")
 
     End Sub
 
@@ -204,7 +204,7 @@ Partial Public Class Ws14C
         f4GRc3()
         i2P5Mc()
 
-        ci.Add($"Outlier detection initialized: {DateTime.Now}")
+        EventLog.Add($"Outlier detection initialized: {DateTime.Now}")
 
     End Sub
 
@@ -223,7 +223,7 @@ Partial Public Class Ws14C
         m2N1Ak()
         f4GRc3()
 
-        ci.Add($"Temporal analysis configured: {DateTime.Now}")
+        EventLog.Add($"Temporal analysis configured: {DateTime.Now}")
 
     End Sub
 
@@ -250,7 +250,7 @@ Partial Public Class Ws14C
         z0BWt9()
         Ay73Sq()
 
-        ci.Add($"Query processing initialized: {DateTime.Now}")
+        EventLog.Add($"Query processing initialized: {DateTime.Now}")
 
     End Sub
 
@@ -278,7 +278,7 @@ Partial Public Class Ws14C
         Pt06Mk()
         g2H0Kn()
 
-        ci.Add($"Query handling initialized: {DateTime.Now}")
+        EventLog.Add($"Query handling initialized: {DateTime.Now}")
 
     End Sub
 
@@ -304,7 +304,7 @@ Partial Public Class Ws14C
         Hw8f0E()
         Ma3t5S()
 
-        ci.Add($"Model pipeline initialized: {DateTime.Now}")
+        EventLog.Add($"Model pipeline initialized: {DateTime.Now}")
 
     End Sub
 
@@ -330,24 +330,24 @@ Partial Public Class Ws14C
         Lg43Pz()
         Ak5e9C()
 
-        ci.Add($"Chronology and trend analysis initialized: {DateTime.Now}")
+        EventLog.Add($"Chronology and trend analysis initialized: {DateTime.Now}")
 
     End Sub
 
     'Report time stamp and data source: the current time and the efficiency readings held
     Private Function o6J7Eq() As String
-        Return $"{DateTime.Now} ({ch.Count} efficiency readings)"
+        Return $"{DateTime.Now} ({EfficiencyHistory.Count} efficiency readings)"
     End Function
 
     'Status: cleaning required when the fouling evaluation (z8WPw5) exceeds the limit, plus the last message
     Private Function t0SXj1() As String
         Dim state As String = If(z8WPw5(), "Cleaning required", "In operation")
-        Return $"{state} ({s})"
+        Return $"{state} ({LastMessage})"
     End Function
 
     'Monitoring status: readings held and days left until the efficiency limit (Rz9s7T)
     Private Function w3A7Pk() As String
-        Return $"{ch.Count} readings, efficiency limit in {(Rz9s7T() - DateTime.Now).TotalDays:F0} days"
+        Return $"{EfficiencyHistory.Count} readings, efficiency limit in {(Rz9s7T() - DateTime.Now).TotalDays:F0} days"
     End Function
 
     'Trend: mean efficiency change per reading (j2EYi0) and its direction
@@ -363,10 +363,10 @@ Partial Public Class Ws14C
         Rb9s7S()
     End Sub
 
-    'Evaluates fouling against its limit P (z8WPw5 reads the resistance the measured duty shows) and logs j
+    'Evaluates fouling against its limit FoulingResistanceLimit (z8WPw5 reads the resistance the measured duty shows) and logs FoulingResistance
     Private Sub o5S8Py()
         Dim exceeded As Boolean = z8WPw5()
-        ci.Add($"Fouling resistance: {j} (limit {P}, exceeded: {exceeded})")
+        EventLog.Add($"Fouling resistance: {FoulingResistance} (limit {FoulingResistanceLimit}, exceeded: {exceeded})")
     End Sub
 
     'Quality rating in percent: 100 less the deviation from design efficiency (Gb8y3E)
@@ -374,47 +374,47 @@ Partial Public Class Ws14C
         Return 100 - Gb8y3E()
     End Function
 
-    'Records the current efficiency (Jx6c9N adds it to the history ch)
+    'Records the current efficiency (Jx6c9N adds it to EfficiencyHistory)
     Private Sub Mz4i7C()
-        ci.Add($"Efficiency recorded: {Jx6c9N()} (design {x.DesignEfficiency})")
+        EventLog.Add($"Efficiency recorded: {Jx6c9N()} (design {Exchanger.DesignEfficiency})")
     End Sub
 
-    'Updates the efficiency trend (Pw4d2A stores the slope in x.EfficiencyTrendSlope)
+    'Updates the efficiency trend (Pw4d2A stores the slope in Exchanger.EfficiencyTrendSlope)
     Private Sub Hw8f0E()
-        ci.Add($"Efficiency trend: {Pw4d2A()} per reading")
+        EventLog.Add($"Efficiency trend: {Pw4d2A()} per reading")
     End Sub
 
     'Rebuilds the temperature profile of both sides (Kn2e1F)
     Private Sub z0BWt9()
         Kn2e1F()
-        ci.Add($"Temperature profile updated: {x.TemperatureProfile.Count} points")
+        EventLog.Add($"Temperature profile updated: {Exchanger.TemperatureProfile.Count} points")
     End Sub
 
-    'Recalculates the overall heat transfer coefficient from j and compares it with the clean state
+    'Recalculates the overall heat transfer coefficient from FoulingResistance and compares it with the clean state
     Private Sub t3Z4Qp()
         Gs68Ak()
-        ci.Add($"Heat transfer coefficient: {x.OverallCoefficient} W/m2K, {Ym1a9R()} of clean")
+        EventLog.Add($"Heat transfer coefficient: {Exchanger.OverallCoefficient} W/m2K, {Ym1a9R()} of clean")
     End Sub
 
     'Last score: the newest efficiency reading, or the current efficiency when there is none
     Private Function Wt94Mg() As Double
-        Return If(ch.Count > 0, ch.Last(), x.Efficiency)
+        Return If(EfficiencyHistory.Count > 0, EfficiencyHistory.Last(), Exchanger.Efficiency)
     End Function
 
     'Seeds an empty history with the current efficiency and logs the baseline
     Private Sub f4GRc3()
-        If ch.Count = 0 Then ch.Add(x.Efficiency)
-        ci.Add($"Efficiency baseline: {ch.Average()} from {ch.Count} readings")
+        If EfficiencyHistory.Count = 0 Then EfficiencyHistory.Add(Exchanger.Efficiency)
+        EventLog.Add($"Efficiency baseline: {EfficiencyHistory.Average()} from {EfficiencyHistory.Count} readings")
     End Sub
 
     'Checks the energy balance for a bias (n6WLd1 logs a deviation above 5%)
     Private Sub r4Y6Kt()
-        ci.Add($"Energy balance within 5%: {n6WLd1()}")
+        EventLog.Add($"Energy balance within 5%: {n6WLd1()}")
     End Sub
 
-    'Logs the days since the last cleaning x.LastCleaning and the operating hours Ie
+    'Logs the days since the last cleaning (Exchanger.LastCleaning) and the OperatingHours
     Private Sub Pq91Mz()
-        ci.Add($"Days since cleaning: {(DateTime.Now - x.LastCleaning).TotalDays:F1}, operating hours: {Ie}")
+        EventLog.Add($"Days since cleaning: {(DateTime.Now - Exchanger.LastCleaning).TotalDays:F1}, operating hours: {OperatingHours}")
     End Sub
 
 End Class

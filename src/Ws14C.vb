@@ -3,43 +3,43 @@ Imports System.Text
 Partial Public Class Ws14C
     'Výměník pro kapalinové chlazení - sledování zanášení
 
-    Private Const a As Double = 4186 'měrná tepelná kapacita vody [J/kgK]
-    Private Const I As Double = 9.81 'tíhové zrychlení [m/s2]
+    Private Const WaterHeatCapacity As Double = 4186 'měrná tepelná kapacita vody [J/kgK]
+    Private Const Gravity As Double = 9.81 'tíhové zrychlení [m/s2]
     Private Const b As Double = 0.6
-    Private Const P As Double = 0.002 'mezní tepelný odpor zanesení [m2.K/W]
-    Private Const R As Double = 0.75 'mezní účinnost
-    Private Const v As Double = 500.0 'mezní hodnota vstupních teplot
-    Private Const O As Double = 0.01 'minimální hodnota průtoku
-    Private Const m As Double = 3.14159265358979
+    Private Const FoulingResistanceLimit As Double = 0.002 'mezní tepelný odpor zanesení [m2.K/W]
+    Private Const EfficiencyLimit As Double = 0.75 'mezní účinnost
+    Private Const InletTemperatureLimit As Double = 500.0 'mezní hodnota vstupních teplot
+    Private Const MinimumFlow As Double = 0.01 'minimální hodnota průtoku
+    Private Const Pi As Double = 3.14159265358979
 
     'konfigurace systému
-    Private G As Double 'teplota teplé strany na výstupu
-    Private W As Double 'teplota studené strany na vstupu
-    Private N As Double 'hmotnostní průtok studené strany
-    Private L As Double 'teplosměnná plocha [m2]
-    Private j As Double 'tepelný odpor zanesení [m2.K/W]
-    Private T As String 'stav systému
+    Private HotOutlet As Double 'teplota teplé strany na výstupu
+    Private ColdInlet As Double 'teplota studené strany na vstupu
+    Private ColdMassFlow As Double 'hmotnostní průtok studené strany
+    Private HeatTransferArea As Double 'teplosměnná plocha [m2]
+    Private FoulingResistance As Double 'tepelný odpor zanesení [m2.K/W]
+    Private OperatingMode As String 'stav systému
 
-    Private H As Double
-    Private ch As List(Of Double) 'historie účinnosti
-    Private ci As List(Of String) 'záznam událostí
+    Private ShellHydraulicDiameter As Double
+    Private EfficiencyHistory As List(Of Double) 'historie účinnosti
+    Private EventLog As List(Of String) 'záznam událostí
 
     'vlastnosti kapalin a průběžně kalkulované hodnoty
-    Private Ia As Double 'měrná tepelná kapacita teplé strany
-    Private Ib As Double 'hustota teplé strany
-    Private IP As Double 'hustota studené strany
-    Private Iv As Double 'viskozita studené strany
-    Private IO As Double 'tepelná vodivost teplé strany
-    Private Im As Double 'tepelná vodivost studené strany
-    Private IW As Double 'Reynoldsovo číslo teplé strany
-    Private [IF] As Double 'Reynoldsovo číslo studené strany
-    Private [IS] As Double 'Nusseltovo číslo teplé strany
-    Private [IN] As Double 'Nusseltovo číslo studené strany
+    Private HotHeatCapacity As Double 'měrná tepelná kapacita teplé strany
+    Private HotDensity As Double 'hustota teplé strany
+    Private ColdDensity As Double 'hustota studené strany
+    Private ColdViscosity As Double 'viskozita studené strany
+    Private HotConductivity As Double 'tepelná vodivost teplé strany
+    Private ColdConductivity As Double 'tepelná vodivost studené strany
+    Private HotReynolds As Double 'Reynoldsovo číslo teplé strany
+    Private ColdReynolds As Double 'Reynoldsovo číslo studené strany
+    Private HotNusselt As Double 'Nusseltovo číslo teplé strany
+    Private ColdNusselt As Double 'Nusseltovo číslo studené strany
     Private Ik As Double
-    Private Ie As Double
-    Private s As String 'poslední hlášení
-    Private cj As List(Of String) 'záznam chyb
-    Private x As New c5N3Fd.g9ZWr3.w8XEi6.ExchangerState()
+    Private OperatingHours As Double
+    Private LastMessage As String 'poslední hlášení
+    Private ErrorLog As List(Of String) 'záznam chyb
+    Private Exchanger As New c5N3Fd.g9ZWr3.w8XEi6.ExchangerState()
 
     '//////////////////////////////////////////////////////////////////////////////////////////
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -49,11 +49,11 @@ Partial Public Class Ws14C
     ''' inicializace
     ''' </summary>
     Public Sub New()
-        ch = New List(Of Double)
-        ' x.TemperatureProfile must exist before Kn2e1F clears and fills it.
-        x.TemperatureProfile = New Dictionary(Of Integer, Double)
-        ci = New List(Of String)
-        cj = New List(Of String)
+        EfficiencyHistory = New List(Of Double)
+        ' Exchanger.TemperatureProfile must exist before Kn2e1F clears and fills it.
+        Exchanger.TemperatureProfile = New Dictionary(Of Integer, Double)
+        EventLog = New List(Of String)
+        ErrorLog = New List(Of String)
     End Sub
 
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -67,12 +67,12 @@ Partial Public Class Ws14C
 
         Dim stepIndex As Integer = 0
         Do While stepIndex <= 9
-            ' Seeds ten values x.DesignEfficiency, x.DesignEfficiency−0.01 … x.DesignEfficiency−0.09, reusing O as the step, so x.Efficiency ends at
-            ' x.DesignEfficiency−0.09.
-            ch.Add(x.DesignEfficiency - stepIndex * O)
+            ' Seeds ten values Exchanger.DesignEfficiency, Exchanger.DesignEfficiency−0.01 … Exchanger.DesignEfficiency−0.09, reusing MinimumFlow as the step, so Exchanger.Efficiency ends at
+            ' Exchanger.DesignEfficiency−0.09.
+            EfficiencyHistory.Add(Exchanger.DesignEfficiency - stepIndex * MinimumFlow)
             stepIndex = stepIndex + 1
         Loop
-        x.Efficiency = ch.Last
+        Exchanger.Efficiency = EfficiencyHistory.Last
 
     End Sub
 
@@ -81,26 +81,26 @@ Partial Public Class Ws14C
     ''' </summary>
     Private Sub Tj6m1C()
         'Prandtlova čísla
-        x.HotPrandtl = Tw3c1E(Ia, x.HotViscosity, IO)
-        ' Cold Prandtl uses x.ColdHeatCapacity, which Ny61Fr stores as the cold heat capacity.
-        x.ColdPrandtl = Tw3c1E(x.ColdHeatCapacity, Iv, Im)
+        Exchanger.HotPrandtl = Tw3c1E(HotHeatCapacity, Exchanger.HotViscosity, HotConductivity)
+        ' Cold Prandtl uses Exchanger.ColdHeatCapacity, which Ny61Fr stores as the cold heat capacity.
+        Exchanger.ColdPrandtl = Tw3c1E(Exchanger.ColdHeatCapacity, ColdViscosity, ColdConductivity)
         'rychlosti proudění
-        x.HotVelocity = Mq47Pb(x.HotMassFlow, Ib, x.TubeCount, x.TubeDiameter)
-        x.ColdVelocity = Mq47Pb(N, IP, x.TubeCount, x.TubeDiameter)
+        Exchanger.HotVelocity = Mq47Pb(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        Exchanger.ColdVelocity = Mq47Pb(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
         'Reynoldsova čísla
-        IW = r5L8Xg(Ib, x.HotVelocity, x.TubeDiameter, x.HotViscosity)
-        [IF] = r5L8Xg(IP, x.ColdVelocity, x.TubeDiameter, Iv)
+        HotReynolds = r5L8Xg(HotDensity, Exchanger.HotVelocity, Exchanger.TubeDiameter, Exchanger.HotViscosity)
+        ColdReynolds = r5L8Xg(ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeDiameter, ColdViscosity)
         'Nusseltova čísla
-        [IS] = c8P4Fk(IW, x.HotPrandtl)
-        [IN] = c8P4Fk([IF], x.ColdPrandtl)
+        HotNusselt = c8P4Fk(HotReynolds, Exchanger.HotPrandtl)
+        ColdNusselt = c8P4Fk(ColdReynolds, Exchanger.ColdPrandtl)
         'součinitele přestupu tepla
-        x.HotFilmCoefficient = Qq9n4J([IS], IO, x.TubeDiameter)
-        x.ColdFilmCoefficient = Qq9n4J([IN], Im, x.TubeDiameter)
+        Exchanger.HotFilmCoefficient = Qq9n4J(HotNusselt, HotConductivity, Exchanger.TubeDiameter)
+        Exchanger.ColdFilmCoefficient = Qq9n4J(ColdNusselt, ColdConductivity, Exchanger.TubeDiameter)
         'střední logaritmický teplotní rozdíl a opravný faktor
-        x.LogMeanTemperatureDifference = b2G1Qd()
-        x.CorrectionFactor = q2FTr3()
+        Exchanger.LogMeanTemperatureDifference = b2G1Qd()
+        Exchanger.CorrectionFactor = q2FTr3()
         'tepelný výkon
-        x.Duty = q5B8Af()
+        Exchanger.Duty = q5B8Af()
         Gs68Ak() 'součinitel prostupu tepla [W/m2.K]
     End Sub
 
@@ -124,7 +124,7 @@ Partial Public Class Ws14C
     Private Function Mq47Pb(ByVal massFlow As Double, ByVal density As Double, ByVal tubeCount As Integer, ByVal diameter As Double) As Double
         ' Velocity is volume flow over total tube cross-section; 1 kg/s, 1000 kg/m3, 10 tubes of
         ' 0.02 m gives about 0.318 m/s.
-        Return massFlow / density / (tubeCount * (m * Math.Pow(diameter, 2)) / 4)
+        Return massFlow / density / (tubeCount * (Pi * Math.Pow(diameter, 2)) / 4)
     End Function
 
     'Reynoldsovo číslo
@@ -153,8 +153,8 @@ Partial Public Class Ws14C
     'střední logaritmický teplotní rozdíl
     Private Function b2G1Qd() As Double
         Dim result As Double
-        Dim firstDifference As Double = x.HotInlet - x.ColdOutlet
-        Dim secondDifference As Double = G - W
+        Dim firstDifference As Double = Exchanger.HotInlet - Exchanger.ColdOutlet
+        Dim secondDifference As Double = HotOutlet - ColdInlet
         ' When the two end differences agree within 0.0001 the log-mean formula becomes 0/0, so
         ' the first difference is used as is.
         If Math.Abs(firstDifference - secondDifference) < 0.0001 Then
@@ -171,10 +171,10 @@ Partial Public Class Ws14C
     'opravný faktor teplotního rozdílu
     Private Function q2FTr3() As Double
         Dim result As Double
-        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need x.HotInlet,
-        ' G, W and x.ColdOutlet set beforehand.
-        Dim ratio As Double = (x.HotInlet - G) / (x.ColdOutlet - W)
-        Dim effectiveness As Double = (x.ColdOutlet - W) / (x.HotInlet - W)
+        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need Exchanger.HotInlet,
+        ' HotOutlet, ColdInlet and Exchanger.ColdOutlet set beforehand.
+        Dim ratio As Double = (Exchanger.HotInlet - HotOutlet) / (Exchanger.ColdOutlet - ColdInlet)
+        Dim effectiveness As Double = (Exchanger.ColdOutlet - ColdInlet) / (Exchanger.HotInlet - ColdInlet)
         Dim isUnitRatio As Boolean = Math.Abs(ratio - 1) < 0.0001
         If isUnitRatio Then
             ' At ratio 1 the form below is 0/0; its limit puts effectiveness/(1 − effectiveness) in
@@ -192,17 +192,17 @@ Partial Public Class Ws14C
 
     'průměrný tepelný výkon obou stran
     Private Function q5B8Af() As Double
-        Dim hotSide As Double = x.HotMassFlow * Ia * (x.HotInlet - G)
-        Dim coldSide As Double = N * x.ColdHeatCapacity * (x.ColdOutlet - W)
+        Dim hotSide As Double = Exchanger.HotMassFlow * HotHeatCapacity * (Exchanger.HotInlet - HotOutlet)
+        Dim coldSide As Double = ColdMassFlow * Exchanger.ColdHeatCapacity * (Exchanger.ColdOutlet - ColdInlet)
         ' Duty is the mean of the hot and cold heat balances, so a mismatch between them is split
         ' evenly.
         Return (hotSide + coldSide) / 2
     End Function
 
     Private Sub Gs68Ak()
-        ' The film resistances and j are summed in series, so raising j always lowers x.OverallCoefficient.
-        Dim totalResistance As Double = 1 / x.HotFilmCoefficient + 1 / x.ColdFilmCoefficient + j
-        x.OverallCoefficient = 1 / totalResistance
+        ' The film resistances and FoulingResistance are summed in series, so raising FoulingResistance always lowers Exchanger.OverallCoefficient.
+        Dim totalResistance As Double = 1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient + FoulingResistance
+        Exchanger.OverallCoefficient = 1 / totalResistance
     End Sub
 
     ''' <summary>
@@ -231,8 +231,8 @@ Partial Public Class Ws14C
     End Function
 
     Private Sub Rb9s7S()
-        x.HotPressureLoss = n5LPj6(x.HotMassFlow, Ib, x.HotVelocity, x.TubeLength, x.TubeDiameter, x.HotViscosity)
-        x.ColdPressureLoss = n5LPj6(N, IP, x.ColdVelocity, x.TubeLength, x.TubeDiameter, Iv)
+        Exchanger.HotPressureLoss = n5LPj6(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
+        Exchanger.ColdPressureLoss = n5LPj6(ColdMassFlow, ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, ColdViscosity)
     End Sub
 
     ''' <summary>
@@ -240,45 +240,45 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Function Jx6c9N() As Double
         ' Efficiency is the measured duty over the duty U·A·LMTD·F would predict.
-        x.Efficiency = x.Duty / (x.OverallCoefficient * L * x.LogMeanTemperatureDifference * x.CorrectionFactor)
-        ch.Add(x.Efficiency)
+        Exchanger.Efficiency = Exchanger.Duty / (Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor)
+        EfficiencyHistory.Add(Exchanger.Efficiency)
 
         ' History keeps at most the newest 100 values, dropping the oldest.
-        If ch.Count > 100 Then
-            ch.RemoveAt(0)
+        If EfficiencyHistory.Count > 100 Then
+            EfficiencyHistory.RemoveAt(0)
         End If
 
-        Return x.Efficiency
+        Return Exchanger.Efficiency
     End Function
 
     ''' <summary>
     ''' vyhodnoť tepelný odpor zanesení a porovnej jej s mezní hodnotou
     ''' </summary>
     Public Function z8WPw5() As Boolean
-        Dim cleanCoefficient As Double = 1 / (1 / x.HotFilmCoefficient + 1 / x.ColdFilmCoefficient)
+        Dim cleanCoefficient As Double = 1 / (1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient)
 
-        ' 1/x.OverallCoefficient already holds the j used in the last Gs68Ak call, so this result tracks the j in
+        ' 1/Exchanger.OverallCoefficient already holds the FoulingResistance used in the last Gs68Ak call, so this result tracks the FoulingResistance in
         ' force at that recalculation.
-        j = 1 / x.OverallCoefficient - 1 / cleanCoefficient
+        FoulingResistance = 1 / Exchanger.OverallCoefficient - 1 / cleanCoefficient
 
-        ' The limit is checked against the resistance the measured duty shows: x.Duty over
-        ' L·LMTD·F is the coefficient met, less the clean films' resistance.
-        Return L * x.LogMeanTemperatureDifference * x.CorrectionFactor / x.Duty - 1 / cleanCoefficient > P
+        ' The limit is checked against the resistance the measured duty shows: Exchanger.Duty over
+        ' HeatTransferArea·LMTD·F is the coefficient met, less the clean films' resistance.
+        Return HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor / Exchanger.Duty - 1 / cleanCoefficient > FoulingResistanceLimit
     End Function
 
     ''' <summary>
     ''' Předpověď extrému.
     ''' </summary>
     Public Function Rz9s7T() As DateTime
-        Dim decline As Double = x.DesignEfficiency - x.Efficiency
-        ' Days until efficiency reaches R (0.75) at the rate implied by decline spread over Ie
+        Dim decline As Double = Exchanger.DesignEfficiency - Exchanger.Efficiency
+        ' Days until efficiency reaches EfficiencyLimit (0.75) at the rate implied by decline spread over OperatingHours
         ' days; the date is always 7 to 90 days ahead. A rise counts as no decline.
-        Dim days As Double = (x.Efficiency - R) / (Math.Max(0, decline) / Ie)
+        Dim days As Double = (Exchanger.Efficiency - EfficiencyLimit) / (Math.Max(0, decline) / OperatingHours)
         ' No decline over no hours (0/0) gives no rate, so the full 90 days apply.
         If Double.IsNaN(days) Then days = 90
-        x.PredictedLimitDate = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
+        Exchanger.PredictedLimitDate = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
 
-        Return x.PredictedLimitDate
+        Return Exchanger.PredictedLimitDate
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -294,24 +294,24 @@ Partial Public Class Ws14C
     ''' <param name="coldOutlet">studená strana na výstupu</param>
     Public Sub Zf3a9J(ByVal hotInlet As Double, ByVal hotOutlet As Double, ByVal coldInlet As Double, ByVal coldOutlet As Double)
         'maximální hodnoty jsou omezeny
-        If hotInlet > v Or coldInlet > v Then
+        If hotInlet > InletTemperatureLimit Or coldInlet > InletTemperatureLimit Then
 
-            ' Only the two inlets are limited to v; on rejection all four temperatures keep their
+            ' Only the two inlets are limited to InletTemperatureLimit; on rejection all four temperatures keep their
             ' previous values.
             Aa1c4T("Mimo rozsah!")
 
         Else
 
-            x.HotInlet = hotInlet
-            G = hotOutlet
-            W = coldInlet
-            x.ColdOutlet = coldOutlet
+            Exchanger.HotInlet = hotInlet
+            Me.HotOutlet = hotOutlet
+            Me.ColdInlet = coldInlet
+            Exchanger.ColdOutlet = coldOutlet
 
-            ' Must run before Rb9s7S, which reads the velocities x.HotVelocity and x.ColdVelocity set here.
+            ' Must run before Rb9s7S, which reads the velocities Exchanger.HotVelocity and Exchanger.ColdVelocity set here.
             Tj6m1C() 'kalkulace výstupu.
             Rb9s7S() 'tlakové ztráty.
 
-            s = "Ok"
+            LastMessage = "Ok"
 
         End If
 
@@ -322,27 +322,27 @@ Partial Public Class Ws14C
     ''' </summary>
     ''' <param name="od"></param>
     Private Sub Aa1c4T(ByVal od As String)
-        cj.Add(String.Format("[{0}] od: {1}", DateTime.Now, od))
+        ErrorLog.Add(String.Format("[{0}] od: {1}", DateTime.Now, od))
         ' Error log keeps the newest 50 entries.
-        If cj.Count > 50 Then cj.RemoveAt(0)
+        If ErrorLog.Count > 50 Then ErrorLog.RemoveAt(0)
 
-        s = String.Format("[Error] od: {0}", od)
+        LastMessage = String.Format("[Error] od: {0}", od)
     End Sub
 
     ''' <summary>
     ''' vypni systém
     ''' </summary>
     Public Sub Dd02Mm()
-        ' Shutdown is refused unless Zt12Yp holds; the error is logged and x.IsSwitchedOff stays unchanged.
+        ' Shutdown is refused unless Zt12Yp holds; the error is logged and Exchanger.IsSwitchedOff stays unchanged.
         If Not Zt12Yp() Then
             Aa1c4T("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
             Exit Sub
         End If
 
-        x.IsSwitchedOff = True
-        Ie = 0
+        Exchanger.IsSwitchedOff = True
+        OperatingHours = 0
 
-        s = "Systém Vypnut."
+        LastMessage = "Systém Vypnut."
 
     End Sub
 
@@ -350,18 +350,18 @@ Partial Public Class Ws14C
     ''' zapni systém
     ''' </summary>
     Public Sub p2ALy1()
-        x.IsSwitchedOff = False
-        s = "Systém Zapnut."
-        ci.Add(String.Format("[Exception] Systém Zapnut: {0}", DateTime.Now))
+        Exchanger.IsSwitchedOff = False
+        LastMessage = "Systém Zapnut."
+        EventLog.Add(String.Format("[Exception] Systém Zapnut: {0}", DateTime.Now))
     End Sub
 
     ''' <summary>
     ''' je připraven k výpočtu
     ''' </summary>
     Private Function Zt12Yp() As Boolean
-        ' Both flows must be at least O, the hot side must cool, the cold side must warm, and area
-        ' and x.OverallCoefficient must be positive.
-        Return x.HotMassFlow >= O AndAlso N >= O AndAlso x.HotInlet > G AndAlso x.ColdOutlet > W AndAlso L > 0 AndAlso x.OverallCoefficient > 0
+        ' Both flows must be at least MinimumFlow, the hot side must cool, the cold side must warm, and area
+        ' and Exchanger.OverallCoefficient must be positive.
+        Return Exchanger.HotMassFlow >= MinimumFlow AndAlso ColdMassFlow >= MinimumFlow AndAlso Exchanger.HotInlet > HotOutlet AndAlso Exchanger.ColdOutlet > ColdInlet AndAlso HeatTransferArea > 0 AndAlso Exchanger.OverallCoefficient > 0
 
     End Function
 
@@ -382,15 +382,15 @@ Partial Public Class Ws14C
     ''' <param name="hotConductivity">tepelná vodivost teplé strany</param>
     ''' <param name="coldConductivity">tepelná vodivost studené strany</param>
     Public Sub Ny61Fr(ByVal hotHeatCapacity As Double, ByVal coldHeatCapacity As Double, ByVal hotDensity As Double, ByVal coldDensity As Double, ByVal hotViscosity As Double, ByVal coldViscosity As Double, ByVal hotConductivity As Double, ByVal coldConductivity As Double)
-        Ia = hotHeatCapacity
-        x.ColdHeatCapacity = coldHeatCapacity
+        Me.HotHeatCapacity = hotHeatCapacity
+        Exchanger.ColdHeatCapacity = coldHeatCapacity
 
-        Ib = hotDensity
-        IP = coldDensity
-        x.HotViscosity = hotViscosity
-        Iv = coldViscosity
-        IO = hotConductivity
-        Im = coldConductivity
+        Me.HotDensity = hotDensity
+        Me.ColdDensity = coldDensity
+        Exchanger.HotViscosity = hotViscosity
+        Me.ColdViscosity = coldViscosity
+        Me.HotConductivity = hotConductivity
+        Me.ColdConductivity = coldConductivity
         Tj6m1C() 'kalkulace výstupu.
     End Sub
 
@@ -398,25 +398,25 @@ Partial Public Class Ws14C
     ''' Vyhodnoť trend účinnosti lineární regresí
     ''' </summary>
     Public Function Pw4d2A() As Double
-        If ch.Count < 2 Then Return 0
+        If EfficiencyHistory.Count < 2 Then Return 0
         Dim sumX As Double = 0
         Dim sumY As Double = 0
         Dim sumXY As Double = 0
         Dim sumXX As Double = 0
 
-        Dim count As Integer = ch.Count
+        Dim count As Integer = EfficiencyHistory.Count
         For index As Integer = 0 To count - 1
             sumX += index
-            sumY += ch(index)
-            sumXY += index * ch(index)
+            sumY += EfficiencyHistory(index)
+            sumXY += index * EfficiencyHistory(index)
             sumXX += index * index
         Next
 
         ' Least-squares slope per history entry; e.g. 0.90, 0.88, 0.86 gives −0.02. Fewer than two
         ' entries return 0 before this division.
-        x.EfficiencyTrendSlope = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
+        Exchanger.EfficiencyTrendSlope = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
 
-        Return x.EfficiencyTrendSlope
+        Return Exchanger.EfficiencyTrendSlope
 
     End Function
 
@@ -428,18 +428,18 @@ Partial Public Class Ws14C
 
         report.AppendLine("_")
         report.AppendLine(String.Format("Interval:| {0} |", DateTime.Now))
-        report.AppendLine(String.Format("Stav Systému:| {0} |", T))
+        report.AppendLine(String.Format("Stav Systému:| {0} |", OperatingMode))
 
-        report.AppendLine(String.Format("q1: {0}", x.Efficiency))
-        report.AppendLine(String.Format("q1 Diff: {0}", j))
+        report.AppendLine(String.Format("q1: {0}", Exchanger.Efficiency))
+        report.AppendLine(String.Format("q1 Diff: {0}", FoulingResistance))
 
-        report.AppendLine(String.Format("Účinnost (n):| {0} | Stupňů", x.Duty))
-        report.AppendLine(String.Format("Zamáštění (pt3): {0}", x.LogMeanTemperatureDifference))
+        report.AppendLine(String.Format("Účinnost (n):| {0} | Stupňů", Exchanger.Duty))
+        report.AppendLine(String.Format("Zamáštění (pt3): {0}", Exchanger.LogMeanTemperatureDifference))
 
-        report.AppendLine(String.Format("Poslední Diagnóza:| {0} |", x.PredictedLimitDate))
+        report.AppendLine(String.Format("Poslední Diagnóza:| {0} |", Exchanger.PredictedLimitDate))
 
-        report.AppendLine(String.Format("Prognóza Extrému:| {0} | Dní", Ie))
-        report.AppendLine(String.Format("exception:| {0} |", s))
+        report.AppendLine(String.Format("Prognóza Extrému:| {0} | Dní", OperatingHours))
+        report.AppendLine(String.Format("exception:| {0} |", LastMessage))
 
         Return report.ToString()
     End Function
@@ -449,16 +449,16 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Sub Kn2e1F()
         ' Dictionary.Add throws on an existing key, so the profile must be cleared first.
-        x.TemperatureProfile.Clear()
+        Exchanger.TemperatureProfile.Clear()
         Dim steps As Integer = 10 'počet kalkulací
         ' Ten steps give 11 points per side: keys 0–10 run hot inlet to outlet, keys 11–21 run
         ' cold inlet to outlet.
-        Dim hotStep As Double = (x.HotInlet - G) / steps
-        Dim coldStep As Double = (x.ColdOutlet - W) / steps
+        Dim hotStep As Double = (Exchanger.HotInlet - HotOutlet) / steps
+        Dim coldStep As Double = (Exchanger.ColdOutlet - ColdInlet) / steps
 
         For index As Integer = 0 To steps
-            x.TemperatureProfile.Add(index, x.HotInlet - index * hotStep)
-            x.TemperatureProfile.Add(index + steps + 1, W + index * coldStep)
+            Exchanger.TemperatureProfile.Add(index, Exchanger.HotInlet - index * hotStep)
+            Exchanger.TemperatureProfile.Add(index + steps + 1, ColdInlet + index * coldStep)
         Next
 
 
@@ -468,9 +468,9 @@ Partial Public Class Ws14C
     ''' vyhodnoť stupeň zanešení
     ''' </summary>
     Public Function r2D4Cd() As Double
-        Dim efficiencyLoss As Double = (x.DesignEfficiency - x.Efficiency) / x.DesignEfficiency
-        Dim resistanceRatio As Double = j / P
-        Dim elapsed As TimeSpan = DateTime.Now - x.LastCleaning
+        Dim efficiencyLoss As Double = (Exchanger.DesignEfficiency - Exchanger.Efficiency) / Exchanger.DesignEfficiency
+        Dim resistanceRatio As Double = FoulingResistance / FoulingResistanceLimit
+        Dim elapsed As TimeSpan = DateTime.Now - Exchanger.LastCleaning
         Dim ageRatio As Double = elapsed.TotalDays / 90
         ' Weights 0.4/0.4/0.2 with age scaled to 90 days; loss 0.1, ratio 0.5 and 45 days give
         ' 0.34. The score has no upper cap.
@@ -481,9 +481,9 @@ Partial Public Class Ws14C
     ''' Nová násada
     ''' </summary>
     Public Sub g1XRp2()
-        ch.Clear()
+        EfficiencyHistory.Clear()
         Pt28W()
-        ci.Add(String.Format("[Pauza] Mod: Praskméno (Nt4): {0}", DateTime.Now))
+        EventLog.Add(String.Format("[Pauza] Mod: Praskméno (Nt4): {0}", DateTime.Now))
     End Sub
 
     ''' <summary>
@@ -491,13 +491,13 @@ Partial Public Class Ws14C
     ''' </summary>
     ''' <param name="value">nová hodnota</param>
     Public Sub d6JCw8(ByVal value As Double)
-        ' Value must lie in (0, x.ShellDiameter]; otherwise H is left unchanged.
-        If value <= 0 Or value > x.ShellDiameter Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
+        ' Value must lie in (0, Exchanger.ShellDiameter]; otherwise ShellHydraulicDiameter is left unchanged.
+        If value <= 0 Or value > Exchanger.ShellDiameter Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
-        H = value
+        ShellHydraulicDiameter = value
         Tj6m1C() 'kalkulace výstupu.
 
-        ci.Add(String.Format("[End] Kontrola: {0}, Interval: {1}", H, DateTime.Now))
+        EventLog.Add(String.Format("[End] Kontrola: {0}, Interval: {1}", ShellHydraulicDiameter, DateTime.Now))
 
     End Sub
 
@@ -505,12 +505,12 @@ Partial Public Class Ws14C
     '//////////////////////////////////////////////////////////////////////////
 
     Private Function Co16Nx() As Double
-        ' Flow area is π/4 times (x.ShellDiameter² − x.TubeCount·x.TubeDiameter²), and H is used as the diameter for Reynolds and
+        ' Flow area is π/4 times (Exchanger.ShellDiameter² − Exchanger.TubeCount·Exchanger.TubeDiameter²), and ShellHydraulicDiameter is used as the diameter for Reynolds and
         ' Nusselt.
-        Dim velocity As Double = N / (IP * (Math.Pow(x.ShellDiameter, 2) - x.TubeCount * Math.Pow(x.TubeDiameter, 2)) * m / 4)
-        Dim reynolds As Double = r5L8Xg(IP, velocity, H, Iv)
-        Dim nusselt As Double = c8P4Fk(reynolds, x.ColdPrandtl)
-        Return nusselt * Im / H
+        Dim velocity As Double = ColdMassFlow / (ColdDensity * (Math.Pow(Exchanger.ShellDiameter, 2) - Exchanger.TubeCount * Math.Pow(Exchanger.TubeDiameter, 2)) * Pi / 4)
+        Dim reynolds As Double = r5L8Xg(ColdDensity, velocity, ShellHydraulicDiameter, ColdViscosity)
+        Dim nusselt As Double = c8P4Fk(reynolds, Exchanger.ColdPrandtl)
+        Return nusselt * ColdConductivity / ShellHydraulicDiameter
     End Function
 
     ''' <summary>
@@ -524,14 +524,14 @@ Partial Public Class Ws14C
         If tubeCount <= 0 Or diameter <= 0 Or length <= 0 Then
             Aa1c4T("")
         Else
-            x.TubeCount = tubeCount
-            x.TubeDiameter = diameter
-            x.TubeLength = length
+            Exchanger.TubeCount = tubeCount
+            Exchanger.TubeDiameter = diameter
+            Exchanger.TubeLength = length
             ' Area is n·π·d·l; 10 tubes of 0.02 m by 2 m give about 1.257 m2.
-            L = x.TubeCount * m * x.TubeDiameter * x.TubeLength
+            HeatTransferArea = Exchanger.TubeCount * Pi * Exchanger.TubeDiameter * Exchanger.TubeLength
 
             Tj6m1C() 'kalkulace výstupu.
-            ci.Add(String.Format("", DateTime.Now))
+            EventLog.Add(String.Format("", DateTime.Now))
         End If
     End Sub
 
