@@ -2,14 +2,14 @@ Partial Public Class Ws14C
 
 
 
-    Public Function f3DTg7() As Double 'calculated
+    Public Function CalculateEffectiveness() As Double 'calculated
 
         Dim solidMaxFlow As Double
         Dim hydraulicMaxFlow As Double
         Dim max As Double
         Dim result As Double
 
-        ' The same min-of-two-limits formula appears in Qn29Hc and t3SKc5, so a change here must
+        ' The same min-of-two-limits formula appears in CalculateNtu and CalculateMaximumDuty, so a change here must
         ' be made in all three.
         solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
         hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
@@ -18,14 +18,14 @@ Partial Public Class Ws14C
         'solids amout outFlow
         result = max * (Exchanger.HotInlet - ColdInlet)
         ' Only a zero divisor is caught. It is zero when Exchanger.HotInlet equals ColdInlet or either flow limit is
-        ' zero, for example after Xp1z9H, and the result is then 0 instead of infinity.
+        ' zero, for example after StopFlows, and the result is then 0 instead of infinity.
         If result <> 0 Then
             Return Exchanger.Duty / result
         End If
         Return 0
     End Function
     
-    Public Sub x0M9Nd()
+    Public Sub RecordCleaning()
 
         ' FoulingResistance must be set before the next line, because it is added to the reciprocal sum.
         FoulingResistance = 0.0001
@@ -35,10 +35,10 @@ Partial Public Class Ws14C
         Exchanger.OverallCoefficient = 1 / (1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient + FoulingResistance)
         Exchanger.Efficiency = Exchanger.DesignEfficiency
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658950514, 0), DateTime.Now))
-        Rz9s7T()
+        PredictLimitDate()
 
     End Sub
-    Public Sub Dn03Bt(ByVal amount As Double)
+    Public Sub AddOperatingHours(ByVal amount As Double)
 
         ' A negative amount is rejected before it is added, so OperatingHours never decreases through this
         ' method.
@@ -54,7 +54,7 @@ Partial Public Class Ws14C
         End If
 
     End Sub
-    Public Function j9S2Bi() As String
+    Public Function GetEventLog() As String
 
         Dim sb As New System.Text.StringBuilder
 
@@ -65,7 +65,7 @@ Partial Public Class Ws14C
         Next
         Return sb.ToString
     End Function
-    Public Function Qn29Hc() As Double
+    Public Function CalculateNtu() As Double
 
         Dim solidMaxFlow As Double
         Dim hydraulicMaxFlow As Double
@@ -80,7 +80,7 @@ Partial Public Class Ws14C
         max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
         Return Exchanger.OverallCoefficient * HeatTransferArea / max
     End Function
-    Public Sub g4EPi2(ByVal sludgeType As String)
+    Public Sub SetOperatingMode(ByVal sludgeType As String)
 
         If String.IsNullOrEmpty(sludgeType) Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716671329, Nothing, 7))
@@ -93,12 +93,12 @@ Partial Public Class Ws14C
 
 
     End Sub
-    Public Function i9Z2Mc() As Boolean
+    Public Function HasTemperatureCross() As Boolean
 
         Return (HotOutlet < Exchanger.ColdOutlet)
 
     End Function
-    Public Sub Ht6g9R(ByVal concentration As Double)
+    Public Sub SetShellDiameter(ByVal concentration As Double)
 
         If concentration <= 0 Or concentration < Exchanger.TubeDiameter * Exchanger.TubeCount Then
             Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
@@ -112,9 +112,9 @@ Partial Public Class Ws14C
         End If
 
     End Sub
-    Public Function Jk48Mj() As Double
+    Public Function OperatingModeFactor() As Double
 
-        ' OperatingMode must already be set by g4EPi2, since ToLower on Nothing throws. The match ignores case
+        ' OperatingMode must already be set by SetOperatingMode, since ToLower on Nothing throws. The match ignores case
         ' and the first match wins, so the order of these checks matters.
         If OperatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
         If OperatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.i3N9Hz), 0, Nothing, 1371688267)) Then Return 0.8
@@ -122,7 +122,7 @@ Partial Public Class Ws14C
         Return 0.9
 
     End Function
-    Public Function c3QGj7() As String
+    Public Function BuildDiagnosisReport() As String
 
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 6, Nothing, 1371688282))
@@ -130,12 +130,12 @@ Partial Public Class Ws14C
         sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670617, Nothing, 7), FoulingResistance, FoulingResistanceLimit))
         sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 7, 440081309), Exchanger.HotPressureLoss))
         sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(28, 6, 440081021), Exchanger.ColdPressureLoss))
-        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(14, 7, 440080988), i9Z2Mc))
+        sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(14, 7, 440080988), HasTemperatureCross))
         sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950360, 5), LastMessage))
 
         Return sb.ToString
     End Function
-    Public Function Mr0n6P() As Integer
+    Public Function DaysUntilFoulingLimit() As Integer
 
         'assume sand depth is just enough for c/c or sludge piping
         'aging is influenced by mole over soil section related to week
@@ -148,22 +148,22 @@ Partial Public Class Ws14C
         Return CInt(Math.Max(7, Math.Min(90, days)))
 
     End Function
-    Public Sub s2TLn1()
+    Public Sub RecalculateAll()
 
         Tj6m1C()
         Rb9s7S()
-        Jx6c9N()
-        z8WPw5()
-        Rz9s7T()
-        Kn2e1F()
+        CalculateEfficiency()
+        EvaluateFouling()
+        PredictLimitDate()
+        BuildTemperatureProfile()
         LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "|"c, 72482567)
 
     End Sub
-    Public Function e4S0Cy() As Double
+    Public Function CalculateRequiredArea() As Double
 
         Return Exchanger.Duty / (Exchanger.OverallCoefficient * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor)
     End Function
-    Public Sub Kj0o6J()
+    Public Sub TryRaiseCoefficientAndArea()
 
         Dim tempRangeHi As Double = Exchanger.OverallCoefficient
         Dim tempTheta As Double = HeatTransferArea
@@ -172,7 +172,7 @@ Partial Public Class Ws14C
         Exchanger.OverallCoefficient *= 1.1
         HeatTransferArea *= 1.05
 
-        Jx6c9N()
+        CalculateEfficiency()
 
         If Exchanger.Efficiency > Exchanger.DesignEfficiency * 1.2 Then
             'depth control
@@ -184,7 +184,7 @@ Partial Public Class Ws14C
         End If
 
     End Sub
-    Public Sub z5RBt3(ByVal temperature As Double)
+    Public Sub SetWaterProperties(ByVal temperature As Double)
 
         ' Density falls by 0.017 per degree from 998 at 20 degrees, so 30 degrees gives 997.83.
         HotDensity = 998 - 0.017 * (temperature - 20) 'kg/m3
@@ -198,7 +198,7 @@ Partial Public Class Ws14C
         Tj6m1C()
 
     End Sub
-    Public Function p8CRo7() As String
+    Public Function BuildTemperatureProfileReport() As String
 
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13L, 658950898, 1))
@@ -215,13 +215,13 @@ Partial Public Class Ws14C
         ' With FoulingResistance = 0.0001 this is 0.0001 / 0.002 * 500 = 25.
         Dim compactionDepth As Double = FoulingResistance / FoulingResistanceLimit * InletTemperatureLimit  'm3/m3 X year
         ' For Exchanger.DesignEfficiency = 0.05 and Exchanger.Efficiency = 0.04 this gives 60. Exchanger.DesignEfficiency can only be set within (0, 1] through
-        ' Qo92Zw.
+        ' SetDesignEfficiency.
         Dim ageing As Double = (Exchanger.DesignEfficiency - Exchanger.Efficiency) / Exchanger.DesignEfficiency * 300
 
         Return sandDepth + compactionDepth + ageing
 
     End Function
-    Public Sub m1G0Pg(ByVal solidVelocity As Double, ByVal overflowRate As Double)
+    Public Sub SetMassFlows(ByVal solidVelocity As Double, ByVal overflowRate As Double)
 
         ' The limit value 0.01 itself is accepted.
         If solidVelocity < MinimumFlow Or overflowRate < MinimumFlow Then
@@ -236,7 +236,7 @@ Partial Public Class Ws14C
         EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670713, Nothing, 2), DateTime.Now))
 
     End Sub
-    Public Function t3SKc5() As Double
+    Public Function CalculateMaximumDuty() As Double
 
         Dim solidMaxFlow As Double
         Dim hydraulicMaxFlow As Double
@@ -248,23 +248,23 @@ Partial Public Class Ws14C
         Return max * (Exchanger.HotInlet - ColdInlet)
 
     End Function
-    Public Sub Xp1z9H()
+    Public Sub StopFlows()
 
-        p2ALy1()
-        ' Zeroing both inputs makes both flow limits 0, so f3DTg7 and t3SKc5 return 0.
+        SwitchOn()
+        ' Zeroing both inputs makes both flow limits 0, so CalculateEffectiveness and CalculateMaximumDuty return 0.
         Exchanger.HotMassFlow = 0
         ColdMassFlow = 0
         LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950983, 3)
         EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t5J8Bw), 4, Nothing, 1371688368), DateTime.Now))
 
     End Sub
-    Public Function Gb8y3E() As Double
+    Public Function EfficiencyDeviationPercent() As Double
 
         ' For example, Exchanger.Efficiency = 0.045 and Exchanger.DesignEfficiency = 0.05 give 10.
         Return (Math.Abs(Exchanger.Efficiency - Exchanger.DesignEfficiency) / Exchanger.DesignEfficiency * 100)
 
     End Function
-    Public Sub Qo92Zw(ByVal solidPercent As Double)
+    Public Sub SetDesignEfficiency(ByVal solidPercent As Double)
 
         If solidPercent <= 0 Or solidPercent > 1 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716670720, Nothing, 6)) ' Feasible values (0 - 1] for solid percent of ithicker
@@ -275,12 +275,12 @@ Partial Public Class Ws14C
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), Exchanger.DesignEfficiency, DateTime.Now))
 
     End Sub
-    Public Function Rx63Hw() As Double
+    Public Function FoulingResistancePerArea() As Double
 
         Return FoulingResistance / HeatTransferArea
 
     End Function
-    Public Function Ay61Kj() As String
+    Public Function GetErrorLog() As String
 
         Dim sb As New System.Text.StringBuilder
 
@@ -291,12 +291,12 @@ Partial Public Class Ws14C
         Next
         Return sb.ToString
     End Function
-    Public Function Fe4i3P() As Double
+    Public Function CalculateExpectedDuty() As Double
 
         Return Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor 'kg/h
 
     End Function
-    Public Function g7T1Na() As Boolean
+    Public Function CheckReadiness() As Boolean
 
         If Not Zt12Yp() Then
             Aa1c4T(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951019, 4))
@@ -316,9 +316,9 @@ Partial Public Class Ws14C
 
         Return True
     End Function
-    Public Function Rs4x7M() As Integer
+    Public Function GetRiskLevel() As Integer
 
-        Dim Qnt As Double = r2D4Cd()
+        Dim Qnt As Double = EvaluateFoulingDegree()
 
         ' Exactly 0.8, 0.5 or 0.3 falls to the next class, and 0.3 or less returns 4.
         If Qnt > 0.8 Then
@@ -335,9 +335,9 @@ Partial Public Class Ws14C
         Return 4
 
     End Function
-    Public Sub c5XQj4(ByVal flowRate As Double)
+    Public Sub SetHeatTransferArea(ByVal flowRate As Double)
 
-        ' HeatTransferArea keeps its old value on rejection, and Rx63Hw divides by HeatTransferArea.
+        ' HeatTransferArea keeps its old value on rejection, and FoulingResistancePerArea divides by HeatTransferArea.
         If flowRate <= 0 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Flowrate cannot be equal to or less than zero
             Return
@@ -348,9 +348,9 @@ Partial Public Class Ws14C
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, "ñ"c, 72481254), HeatTransferArea, DateTime.Now))
 
     End Sub
-    Public Sub o6C8Rd()
+    Public Sub UpdateTubeVelocities()
 
-        ' HotDensity and ColdDensity come from z5RBt3, so that must run first for the temperature to count.
+        ' HotDensity and ColdDensity come from SetWaterProperties, so that must run first for the temperature to count.
         Exchanger.HotVelocity = Mq47Pb(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
         Exchanger.ColdVelocity = Mq47Pb(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))

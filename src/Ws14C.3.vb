@@ -2,7 +2,7 @@ Partial Public Class Ws14C
 
 
 #Region "Métodos y Funciones"
-    Public Function Jw0g5Y() As String
+    Public Function BuildSummaryReport() As String
 
         Dim builder As New Text.StringBuilder
         builder.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(s9Z5X.Yq5x9.i9ECz), 1, Nothing, 1371687674))
@@ -10,23 +10,23 @@ Partial Public Class Ws14C
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), LastMessage))
         builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), Exchanger.Efficiency))
         builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672220, Nothing, 7), FoulingResistance))
-        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(7, ChrW(&H15), 72481233), Rs4x7M()))
+        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(7, ChrW(&H15), 72481233), GetRiskLevel()))
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), Exchanger.PredictedLimitDate))
         Return builder.ToString
     End Function
-    Public Function a1DFr9() As Double
+    Public Function CalculateHotPressureLoss() As Double
 
 
         Return n5LPj6(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
     End Function
-    Public Function d4Z9Gp() As Double
+    Public Function CalculateShellPressureLoss() As Double
 
         Dim factor = ColdMassFlow / (ColdDensity * (Exchanger.ShellDiameter ^ 2 - Exchanger.TubeCount * Exchanger.TubeDiameter ^ 2) * Pi / 4)
 
 
         Return n5LPj6(ColdMassFlow, ColdDensity, factor, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
     End Function
-    Public Sub r0M7Kz(value As Double)
+    Public Sub SetOverallCoefficient(value As Double)
 
         If value <= 0 Then
             Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672202, Nothing, 8))
@@ -35,7 +35,7 @@ Partial Public Class Ws14C
             EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), Exchanger.OverallCoefficient, DateTime.Now))
         End If
     End Sub
-    Public Function j2EYi0() As Double
+    Public Function MeanEfficiencyChange() As Double
 
 
         ' With fewer than two samples there is no difference to average, so the trend is reported
@@ -50,7 +50,7 @@ Partial Public Class Ws14C
         Next
         Return differences.Average()
     End Function
-    Public Sub m2N1Ak()
+    Public Sub CheckFoulingRate()
 
         Dim ratio = FoulingResistance / OperatingHours
 
@@ -76,7 +76,7 @@ Partial Public Class Ws14C
         ' exactly 100.
         Return (stability * 0.5 + radiation * 0.3 + (1 - logFactor) * 0.2) * 100.0
     End Function
-    Public Sub p5C9Lr(value As Double)
+    Public Sub SetFoulingResistance(value As Double)
 
         ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves FoulingResistance unchanged and skips
         ' Gs68Ak.
@@ -92,12 +92,12 @@ Partial Public Class Ws14C
     Public Function Ai13Wb() As Integer
 
 
-        Dim factor = r2D4Cd()
+        Dim factor = EvaluateFoulingDegree()
         ' The result is clamped to 7..90. A factor of 0.5 gives 60, and a factor of 0.1 would give
         ' 300, so it becomes 90.
         Return CInt(Math.Max(7.0, Math.Min(90.0, 30 / factor)))
     End Function
-    Public Sub o4JFe9()
+    Public Sub RestoreCleanState()
 
 
         ' Efficiency and FoulingResistance are set before Gs68Ak runs, so it works with the restored values.
@@ -119,7 +119,7 @@ Partial Public Class Ws14C
 
         Return (stability * 0.5 + radiation * 0.3 + stress * 0.2) * 100.0 ' Porcentaje
     End Function
-    Public Function Ys0i3X() As String
+    Public Function BuildEfficiencyHistoryReport() As String
 
         Dim builder As New Text.StringBuilder
         builder.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2L, 658951497, 4))
@@ -137,10 +137,10 @@ Partial Public Class Ws14C
         Dim decay = z4DQt3() * (OperatingHours / (24 * 365))
         Return nominal + decay
     End Function
-    Public Function Wt7i1F() As Boolean
+    Public Function CheckOperatingLimits() As Boolean
 
         Dim reactivityOk = Exchanger.Efficiency >= b
-        ' Strict comparison, so FoulingResistance equal to FoulingResistanceLimit fails this check while b4Q2Ez does not flag it.
+        ' Strict comparison, so FoulingResistance equal to FoulingResistanceLimit fails this check while EvaluateStatus does not flag it.
         Dim radiationOk = FoulingResistance < FoulingResistanceLimit
         Dim stressOk As Boolean = Exchanger.HotPressureLoss < 100000 AndAlso Exchanger.ColdPressureLoss < 100000
 
@@ -156,7 +156,7 @@ Partial Public Class Ws14C
             Return False
         End If
     End Function
-    Public Function Ym1a9R() As Double
+    Public Function CoefficientRatioToClean() As Double
 
         Dim radiative = 1 / Exchanger.HotFilmCoefficient
         Dim convective = 1 / Exchanger.ColdFilmCoefficient
@@ -164,7 +164,7 @@ Partial Public Class Ws14C
         Dim combined = 1 / (radiative + convective)
         Return Exchanger.OverallCoefficient / combined
     End Function
-    Public Sub z0M5Ge(message As String)
+    Public Sub LogEvent(message As String)
 
         EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670981, Nothing, 1), DateTime.Now, message))
 
@@ -174,7 +174,7 @@ Partial Public Class Ws14C
             EventLog.RemoveAt(0)
         End If
     End Sub
-    Public Function Pf87Bs() As Double
+    Public Function MeanCentralEfficiencyChange() As Double
 
         ' Central differences need a sample on each side, so at least three samples are required.
         If EfficiencyHistory.Count < 3 Then Return 0.0
@@ -188,16 +188,16 @@ Partial Public Class Ws14C
         Return total / (EfficiencyHistory.Count - 2)
     End Function
 
-    Public Sub Sw04Rx()
+    Public Sub ScaleUpExchanger()
 
-        ' ShellHydraulicDiameter and Exchanger.TubeDiameter are read only after Kj0o6J returns.
-        Kj0o6J()
-        d6JCw8(ShellHydraulicDiameter * 1.05)
-        To7i3A(Exchanger.TubeCount, Exchanger.TubeDiameter * 1.02, Exchanger.TubeLength)
+        ' ShellHydraulicDiameter and Exchanger.TubeDiameter are read only after TryRaiseCoefficientAndArea returns.
+        TryRaiseCoefficientAndArea()
+        SetShellHydraulicDiameter(ShellHydraulicDiameter * 1.05)
+        SetTubeGeometry(Exchanger.TubeCount, Exchanger.TubeDiameter * 1.02, Exchanger.TubeLength)
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082419), DateTime.Now))
         LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(24, 6, 440082357)
     End Sub
-    Public Function f3W9Nz() As Double
+    Public Function CoefficientLossPercent() As Double
 
         Dim radiative = 1 / Exchanger.HotFilmCoefficient
         Dim convective = 1 / Exchanger.ColdFilmCoefficient
@@ -205,20 +205,20 @@ Partial Public Class Ws14C
         ' With combined = 1 and OverallCoefficient = 0.8 this returns 20.
         Return (combined - Exchanger.OverallCoefficient) / combined * 100.0
     End Function
-    Public Function e4K3Jy() As String
+    Public Function BuildFullReport() As String
 
         Dim builder As New Text.StringBuilder
 
         builder.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716672428, Nothing, 4))
 
-        builder.AppendLine(z0LMk8())
-        builder.AppendLine(j9S2Bi())
+        builder.AppendLine(BuildStatusReport())
+        builder.AppendLine(GetEventLog())
 
-        builder.AppendLine(Ay61Kj())
-        builder.AppendLine(p8CRo7())
+        builder.AppendLine(GetErrorLog())
+        builder.AppendLine(BuildTemperatureProfileReport())
 
-        builder.AppendLine(Jw0g5Y())
-        builder.AppendLine(Ys0i3X())
+        builder.AppendLine(BuildSummaryReport())
+        builder.AppendLine(BuildEfficiencyHistoryReport())
 
         Return builder.ToString
     End Function
@@ -230,7 +230,7 @@ Partial Public Class Ws14C
         Dim stabilityPart = k3Q1Zx() * 0.3 ' Contribución de la estabilidad
         Return reactivityPart + radiationPart + stabilityPart
     End Function
-    Public Sub g7XBy6()
+    Public Sub ResetAll()
 
 
         FoulingResistance = 0.0001
@@ -247,14 +247,14 @@ Partial Public Class Ws14C
 
         EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Pp1y6(Of ,)), 0, Nothing, 1371687154), DateTime.Now))
     End Sub
-    Public Function z3FQi1() As Double
+    Public Function EfficiencyChangePercent() As Double
 
         ' With no samples, the baseline is DesignEfficiency. For DesignEfficiency = 1 and Efficiency = 0.9 this gives -10.
         Dim previous = If(EfficiencyHistory.Count > 0, EfficiencyHistory.Last(), Exchanger.DesignEfficiency)
         Dim current = Exchanger.Efficiency
         Return (current - previous) / Exchanger.DesignEfficiency * 100.0
     End Function
-    Public Sub b4Q2Ez()
+    Public Sub EvaluateStatus()
 
         ' The checks run in order and the first failing one sets the state and returns.
         If Not Exchanger.IsSwitchedOff Then
@@ -293,7 +293,7 @@ Partial Public Class Ws14C
         Next
         Return count
     End Function
-    Public Function n6WLd1() As Boolean
+    Public Function CheckEnergyBalance() As Boolean
 
         ' Verificación de balance de energía térmica
         Dim produced = q5B8Af()
@@ -317,7 +317,7 @@ Partial Public Class Ws14C
         Dim limit = Exchanger.DesignEfficiency * 1.1
         Return Exchanger.Efficiency / limit * 100.0
     End Function
-    Public Sub w5AMa6(message As String)
+    Public Sub LogError(message As String)
 
         ErrorLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670976, Nothing, 4), DateTime.Now, message))
 
@@ -331,10 +331,10 @@ Partial Public Class Ws14C
 
         Return OperatingHours - Wi30Xd()
     End Function
-    Public Sub Lf5g1J()
+    Public Sub UpdatePrognosis()
 
 
-        Exchanger.PredictedLimitDate = Rz9s7T()
+        Exchanger.PredictedLimitDate = PredictLimitDate()
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), Exchanger.PredictedLimitDate))
 
 

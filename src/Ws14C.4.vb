@@ -1,7 +1,7 @@
 Partial Public Class Ws14C
 
     'Generates comprehensive risk assessment report
-    Public Function Zm9g1P() As String
+    Public Function BuildRiskAssessmentReport() As String
 
         ' Every report calls the figures again rather than reusing stored values. Numbers and
         ' dates are formatted with the current culture.
@@ -12,7 +12,7 @@ Partial Public Class Ws14C
 
         'Detailed assessment breakdown
         sb.AppendLine($"Status: {t0SXj1()}")
-        sb.AppendLine($"Risk Level: {Rs4x7M()}")
+        sb.AppendLine($"Risk Level: {GetRiskLevel()}")
         sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
         sb.AppendLine($"Trend: {Xy8d5L()}")
 
@@ -21,11 +21,11 @@ Partial Public Class Ws14C
     End Function
 
     'Sets up the assessment environment
-    Public Sub Pt06Mk()
+    Public Sub SetUpAssessment()
 
         Nq68Fr()
         o5S8Py()
-        Sw04Rx()
+        ScaleUpExchanger()
 
         ' DateTime.Now is local time and is formatted with the current culture, so the same moment
         ' can produce different log text on different machines.
@@ -34,11 +34,11 @@ Partial Public Class Ws14C
     End Sub
 
     'Returns detailed diagnostic log
-    Public Function s6Y1Dc() As String
+    Public Function BuildDiagnosticLog() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("DIAGNOSTIC LOG")
-        sb.AppendLine($"Last Score: {r2D4Cd()}")
+        sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
         sb.AppendLine($"Model Version: {k3Q1Zx()}")
 
         sb.AppendLine($"Data Source: {o6J7Eq()}")
@@ -50,7 +50,7 @@ Partial Public Class Ws14C
     End Function
 
     'Initializes model parameters and configuration
-    Public Sub i2P5Mc()
+    Public Sub InitializeModel()
 
         Mz4i7C()
         Hw8f0E()
@@ -61,10 +61,10 @@ Partial Public Class Ws14C
     End Sub
 
     'Calculates combined risk score using weighted factors
-    Public Function Fa2t9C() As Double
-        Dim score As Double = z3FQi1()
-        ' A larger r2D4Cd() lowers certainty. If r2D4Cd() is above 1, certainty becomes negative.
-        Dim certainty As Double = 1.0 - r2D4Cd()
+    Public Function CalculateCombinedRisk() As Double
+        Dim score As Double = EfficiencyChangePercent()
+        ' A larger EvaluateFoulingDegree() lowers certainty. If EvaluateFoulingDegree() is above 1, certainty becomes negative.
+        Dim certainty As Double = 1.0 - EvaluateFoulingDegree()
 
         ' The weights add up to 1, so inputs in 0..1 give a result in 0..1. For example, score 0.5
         ' and certainty 0.8 give 0.3 + 0.32 = 0.62.
@@ -72,9 +72,9 @@ Partial Public Class Ws14C
     End Function
 
     'Loads and initializes model components
-    Public Sub Ct76Hy()
+    Public Sub LoadModel()
         t3Z4Qp()
-        Lf5g1J()
+        UpdatePrognosis()
         Hw8f0E()
 
         EventLog.Add($"Model initialized: {DateTime.Now}")
@@ -82,7 +82,7 @@ Partial Public Class Ws14C
     End Sub
 
     'Generates change history report
-    Public Function Hr9b5Q() As String
+    Public Function BuildChangeHistoryReport() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("CHANGE HISTORY")
@@ -98,32 +98,32 @@ Partial Public Class Ws14C
     End Function
 
     'Establishes baseline for anomaly detection
-    Public Sub Ay73Sq()
+    Public Sub EstablishBaseline()
 
         f4GRc3()
         z0BWt9()
-        ' i2P5Mc adds its own "Model loaded" entry, so that entry always comes before the baseline
+        ' InitializeModel adds its own "Model loaded" entry, so that entry always comes before the baseline
         ' entry below.
-        i2P5Mc()
+        InitializeModel()
 
         EventLog.Add($"Detection baseline initialized: {DateTime.Now}")
 
     End Sub
 
     'Calculates overall system risk from subsystems
-    Public Function c2S0Gr() As Double
+    Public Function CalculateSystemRisk() As Double
         ' The weights 0.4, 0.3 and 0.3 add up to 1. For example, 0.5, 0.2 and 0.8 give 0.2 + 0.06
         ' + 0.24 = 0.5.
         Dim versionRisk As Double = k3Q1Zx()
-        Dim scoreRisk As Double = r2D4Cd()
-        Dim levelRisk As Double = Rs4x7M()
+        Dim scoreRisk As Double = EvaluateFoulingDegree()
+        Dim levelRisk As Double = GetRiskLevel()
 
         'System risk is weighted composite
         Return (versionRisk * 0.4) + (scoreRisk * 0.3) + (levelRisk * 0.3)
     End Function
 
     'Processes dates for chronological analysis
-    Public Sub Lg43Pz()
+    Public Sub InitializeChronology()
         Pq91Mz()
         z0BWt9()
 
@@ -132,7 +132,7 @@ Partial Public Class Ws14C
     End Sub
 
     'Generates risk analysis report
-    Public Function Jb04Sf() As String
+    Public Function BuildTrendAnalysisReport() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("TREND ANALYSIS")
@@ -142,16 +142,16 @@ Partial Public Class Ws14C
         sb.AppendLine($"Monitoring Status: {g4G0Hf()}")
         sb.AppendLine($"Prediction Horizon: {w3A7Pk()}")
         sb.AppendLine($"Last Update Time: {o6J7Eq()}")
-        sb.AppendLine($"Predicted Score: {c2S0Gr()}")
+        sb.AppendLine($"Predicted Score: {CalculateSystemRisk()}")
 
         Return sb.ToString()
 
     End Function
 
     'Prepares anomaly detection system
-    Public Sub Ak5e9C()
+    Public Sub InitializeTrendAnalysis()
 
-        Ct76Hy()
+        LoadModel()
         Hw8f0E()
         z0BWt9()
 
@@ -160,56 +160,56 @@ Partial Public Class Ws14C
     End Sub
 
     'Generates feature contribution report
-    Public Function b6F3Ci() As String
+    Public Function BuildContributingFactorsReport() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("CONTRIBUTING FACTORS")
         sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
-        sb.AppendLine($"Current Quality: {r2D4Cd()}")
+        sb.AppendLine($"Current Quality: {EvaluateFoulingDegree()}")
         sb.AppendLine($"Quality Rating: {g4G0Hf()}")
 
         sb.AppendLine($"Data Source: {o6J7Eq()}")
-        sb.AppendLine($"Score Quality: {c2S0Gr()}")
+        sb.AppendLine($"Score Quality: {CalculateSystemRisk()}")
 
         Return sb.ToString()
 
     End Function
 
     'Sets up bias detection framework
-    Public Sub d3ZBz5()
+    Public Sub InitializeAnomalyDetection()
 
         r4Y6Kt()
-        Pt06Mk()
-        i2P5Mc()
+        SetUpAssessment()
+        InitializeModel()
 
         EventLog.Add($"Anomaly detection initialized: {DateTime.Now}")
 
     End Sub
 
     'Combines all metrics into overall risk confidence
-    Public Function Ey7s5F() As Double
-        ' Fa2t9C also weights z3FQi1 by 0.6, so the result is 0.84 × score + 0.16 × (1 −
-        ' r2D4Cd()). For example, score 0.5 and r2D4Cd 0.2 give Fa2t9C 0.62 and a result of 0.548.
-        Dim score As Double = z3FQi1()
-        Dim confidence As Double = Fa2t9C()
+    Public Function CalculateOverallConfidence() As Double
+        ' CalculateCombinedRisk also weights EfficiencyChangePercent by 0.6, so the result is 0.84 × score + 0.16 × (1 −
+        ' EvaluateFoulingDegree()). For example, score 0.5 and EvaluateFoulingDegree 0.2 give CalculateCombinedRisk 0.62 and a result of 0.548.
+        Dim score As Double = EfficiencyChangePercent()
+        Dim confidence As Double = CalculateCombinedRisk()
 
         'Final confidence is weighted combination
         Return (score * 0.6) + (confidence * 0.4)
     End Function
 
     'Prepares data for outlier detection
-    Public Sub Ma3t5S()
+    Public Sub InitializeOutlierDetection()
 
         Nq68Fr()
         f4GRc3()
-        i2P5Mc()
+        InitializeModel()
 
         EventLog.Add($"Outlier detection initialized: {DateTime.Now}")
 
     End Sub
 
     'Calculates current system performance score
-    Public Function y8TAf1() As Double
+    Public Function CalculatePerformanceScore() As Double
         Dim version As Double = k3Q1Zx()
         Dim quality As Double = g4G0Hf()
 
@@ -218,9 +218,9 @@ Partial Public Class Ws14C
     End Function
 
     'Configures time-based analysis parameters
-    Public Sub k6P2Yt()
+    Public Sub ConfigureTemporalAnalysis()
         Pq91Mz()
-        m2N1Ak()
+        CheckFoulingRate()
         f4GRc3()
 
         EventLog.Add($"Temporal analysis configured: {DateTime.Now}")
@@ -228,41 +228,41 @@ Partial Public Class Ws14C
     End Sub
 
     'Generates risk dashboard with key metrics
-    Public Function n8W2Jj() As String
+    Public Function BuildRiskDashboard() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("RISK DASHBOARD")
 
         sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
         sb.AppendLine($"Update Time: {o6J7Eq()}")
-        sb.AppendLine($"Last Score: {r2D4Cd()}")
-        sb.AppendLine($"Last Score Age: {y8TAf1()}")
-        sb.AppendLine($"Last Score: {Ey7s5F()}")
+        sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
+        sb.AppendLine($"Last Score Age: {CalculatePerformanceScore()}")
+        sb.AppendLine($"Last Score: {CalculateOverallConfidence()}")
 
         Return sb.ToString()
 
     End Function
 
     'Initializes query capabilities
-    Public Sub g2H0Kn()
+    Public Sub InitializeQueryProcessing()
 
         Pq91Mz()
         z0BWt9()
-        Ay73Sq()
+        EstablishBaseline()
 
         EventLog.Add($"Query processing initialized: {DateTime.Now}")
 
     End Sub
 
     'Generates enterprise risk summary report
-    Public Function Fq5c2N() As String
+    Public Function BuildEnterpriseRiskSummary() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("ENTERPRISE RISK SUMMARY")
         sb.AppendLine($"Confidence: {g4G0Hf()}")
         sb.AppendLine($"Monitoring Status: {t0SXj1()}")
-        sb.AppendLine($"Last Score Age: {y8TAf1()}")
-        sb.AppendLine($"Last Score: {Ey7s5F()}")
+        sb.AppendLine($"Last Score Age: {CalculatePerformanceScore()}")
+        sb.AppendLine($"Last Score: {CalculateOverallConfidence()}")
         sb.AppendLine($"Data Source: {Xy8d5L()}")
 
         Return sb.ToString()
@@ -270,53 +270,53 @@ Partial Public Class Ws14C
     End Function
 
     'Prepares system for request processing
-    Public Sub Ba38Fr()
+    Public Sub InitializeQueryHandling()
 
         ' Each nested call adds its own log entries first, so one call here adds six entries.
         ' z0BWt9 also runs more than once.
-        Lg43Pz()
-        Pt06Mk()
-        g2H0Kn()
+        InitializeChronology()
+        SetUpAssessment()
+        InitializeQueryProcessing()
 
         EventLog.Add($"Query handling initialized: {DateTime.Now}")
 
     End Sub
 
     'Generates risk confidence summary
-    Public Function f8K3Ai() As String
+    Public Function BuildRiskConfidenceSummary() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("RISK CONFIDENCE SUMMARY")
-        sb.AppendLine($"Overall Confidence: {Ey7s5F()}")
-        sb.AppendLine($"Risk Confidence: {Fa2t9C()}")
-        sb.AppendLine($"Risk Level: {Rs4x7M()}")
-        sb.AppendLine($"Last Score: {r2D4Cd()}")
-        sb.AppendLine($"Performance Score: {y8TAf1()}")
+        sb.AppendLine($"Overall Confidence: {CalculateOverallConfidence()}")
+        sb.AppendLine($"Risk Confidence: {CalculateCombinedRisk()}")
+        sb.AppendLine($"Risk Level: {GetRiskLevel()}")
+        sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
+        sb.AppendLine($"Performance Score: {CalculatePerformanceScore()}")
 
         Return sb.ToString()
 
     End Function
 
     'Prepares model pipeline
-    Public Sub j6RMc1()
+    Public Sub InitializeModelPipeline()
 
-        Ct76Hy()
+        LoadModel()
         Hw8f0E()
-        Ma3t5S()
+        InitializeOutlierDetection()
 
         EventLog.Add($"Model pipeline initialized: {DateTime.Now}")
 
     End Sub
 
     'Generates performance overview report
-    Public Function Nf5d0X() As String
+    Public Function BuildPerformanceOverview() As String
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("PERFORMANCE OVERVIEW")
-        sb.AppendLine($"Performance Score: {y8TAf1()}")
-        sb.AppendLine($"Last Score: {r2D4Cd()}")
+        sb.AppendLine($"Performance Score: {CalculatePerformanceScore()}")
+        sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
         sb.AppendLine($"Data Source: {o6J7Eq()}")
-        sb.AppendLine($"Risk Level: {Rs4x7M()}")
+        sb.AppendLine($"Risk Level: {GetRiskLevel()}")
         sb.AppendLine($"Model Version: {k3Q1Zx()}")
 
         Return sb.ToString()
@@ -324,11 +324,11 @@ Partial Public Class Ws14C
     End Function
 
     'Prepares chronology and trend analysis
-    Public Sub g9JXc3()
+    Public Sub InitializeChronologyAndTrendAnalysis()
 
-        ' Ak5e9C runs Ct76Hy, so a single call writes four log entries, with this one last.
-        Lg43Pz()
-        Ak5e9C()
+        ' InitializeTrendAnalysis runs LoadModel, so a single call writes four log entries, with this one last.
+        InitializeChronology()
+        InitializeTrendAnalysis()
 
         EventLog.Add($"Chronology and trend analysis initialized: {DateTime.Now}")
 
@@ -339,20 +339,20 @@ Partial Public Class Ws14C
         Return $"{DateTime.Now} ({EfficiencyHistory.Count} efficiency readings)"
     End Function
 
-    'Status: cleaning required when the fouling evaluation (z8WPw5) exceeds the limit, plus the last message
+    'Status: cleaning required when the fouling evaluation (EvaluateFouling) exceeds the limit, plus the last message
     Private Function t0SXj1() As String
-        Dim state As String = If(z8WPw5(), "Cleaning required", "In operation")
+        Dim state As String = If(EvaluateFouling(), "Cleaning required", "In operation")
         Return $"{state} ({LastMessage})"
     End Function
 
-    'Monitoring status: readings held and days left until the efficiency limit (Rz9s7T)
+    'Monitoring status: readings held and days left until the efficiency limit (PredictLimitDate)
     Private Function w3A7Pk() As String
-        Return $"{EfficiencyHistory.Count} readings, efficiency limit in {(Rz9s7T() - DateTime.Now).TotalDays:F0} days"
+        Return $"{EfficiencyHistory.Count} readings, efficiency limit in {(PredictLimitDate() - DateTime.Now).TotalDays:F0} days"
     End Function
 
-    'Trend: mean efficiency change per reading (j2EYi0) and its direction
+    'Trend: mean efficiency change per reading (MeanEfficiencyChange) and its direction
     Private Function Xy8d5L() As String
-        Dim slope As Double = j2EYi0()
+        Dim slope As Double = MeanEfficiencyChange()
         Dim direction As String = If(slope < 0, "declining", "steady or rising")
         Return $"{slope} per reading, {direction}"
     End Function
@@ -363,37 +363,37 @@ Partial Public Class Ws14C
         Rb9s7S()
     End Sub
 
-    'Evaluates fouling against its limit FoulingResistanceLimit (z8WPw5 reads the resistance the measured duty shows) and logs FoulingResistance
+    'Evaluates fouling against its limit FoulingResistanceLimit (EvaluateFouling reads the resistance the measured duty shows) and logs FoulingResistance
     Private Sub o5S8Py()
-        Dim exceeded As Boolean = z8WPw5()
+        Dim exceeded As Boolean = EvaluateFouling()
         EventLog.Add($"Fouling resistance: {FoulingResistance} (limit {FoulingResistanceLimit}, exceeded: {exceeded})")
     End Sub
 
-    'Quality rating in percent: 100 less the deviation from design efficiency (Gb8y3E)
+    'Quality rating in percent: 100 less the deviation from design efficiency (EfficiencyDeviationPercent)
     Private Function g4G0Hf() As Double
-        Return 100 - Gb8y3E()
+        Return 100 - EfficiencyDeviationPercent()
     End Function
 
-    'Records the current efficiency (Jx6c9N adds it to EfficiencyHistory)
+    'Records the current efficiency (CalculateEfficiency adds it to EfficiencyHistory)
     Private Sub Mz4i7C()
-        EventLog.Add($"Efficiency recorded: {Jx6c9N()} (design {Exchanger.DesignEfficiency})")
+        EventLog.Add($"Efficiency recorded: {CalculateEfficiency()} (design {Exchanger.DesignEfficiency})")
     End Sub
 
-    'Updates the efficiency trend (Pw4d2A stores the slope in Exchanger.EfficiencyTrendSlope)
+    'Updates the efficiency trend (FitEfficiencyTrend stores the slope in Exchanger.EfficiencyTrendSlope)
     Private Sub Hw8f0E()
-        EventLog.Add($"Efficiency trend: {Pw4d2A()} per reading")
+        EventLog.Add($"Efficiency trend: {FitEfficiencyTrend()} per reading")
     End Sub
 
-    'Rebuilds the temperature profile of both sides (Kn2e1F)
+    'Rebuilds the temperature profile of both sides (BuildTemperatureProfile)
     Private Sub z0BWt9()
-        Kn2e1F()
+        BuildTemperatureProfile()
         EventLog.Add($"Temperature profile updated: {Exchanger.TemperatureProfile.Count} points")
     End Sub
 
     'Recalculates the overall heat transfer coefficient from FoulingResistance and compares it with the clean state
     Private Sub t3Z4Qp()
         Gs68Ak()
-        EventLog.Add($"Heat transfer coefficient: {Exchanger.OverallCoefficient} W/m2K, {Ym1a9R()} of clean")
+        EventLog.Add($"Heat transfer coefficient: {Exchanger.OverallCoefficient} W/m2K, {CoefficientRatioToClean()} of clean")
     End Sub
 
     'Last score: the newest efficiency reading, or the current efficiency when there is none
@@ -407,9 +407,9 @@ Partial Public Class Ws14C
         EventLog.Add($"Efficiency baseline: {EfficiencyHistory.Average()} from {EfficiencyHistory.Count} readings")
     End Sub
 
-    'Checks the energy balance for a bias (n6WLd1 logs a deviation above 5%)
+    'Checks the energy balance for a bias (CheckEnergyBalance logs a deviation above 5%)
     Private Sub r4Y6Kt()
-        EventLog.Add($"Energy balance within 5%: {n6WLd1()}")
+        EventLog.Add($"Energy balance within 5%: {CheckEnergyBalance()}")
     End Sub
 
     'Logs the days since the last cleaning (Exchanger.LastCleaning) and the OperatingHours

@@ -3,7 +3,7 @@ Imports System.Math
 Partial Public Class Ws14C
 
 
-    Public Function e7Z0Ca() As Dictionary(Of String, Double)
+    Public Function RootMeanSquareDeviations() As Dictionary(Of String, Double)
         Dim result As New Dictionary(Of String, Double)
         Dim length As Integer = EfficiencyHistory.Count
         ' Fewer than 5 readings return an empty dictionary, so callers must not assume the keys
@@ -32,28 +32,28 @@ Partial Public Class Ws14C
         Return result
     End Function
 
-    Public Sub We0w2M()
+    Public Sub RunShutdownSequence()
         Dim steps As New List(Of Action) From {
             New Action(AddressOf Nq68Fr),
             New Action(AddressOf Mz4i7C),
             New Action(AddressOf o5S8Py),
-            New Action(AddressOf Lf5g1J)
+            New Action(AddressOf UpdatePrognosis)
             }
         ' Steps run in order, with a one-second block after each. The first step that leaves Exchanger.Efficiency
-        ' below 0.48 ends the run, so Xp1z9H is never reached.
+        ' below 0.48 ends the run, so StopFlows is never reached.
         For Each stepAction In steps
             stepAction.Invoke()
             System.Threading.Thread.Sleep(1000)
             If Exchanger.Efficiency < 0.48 Then
-                w5AMa6(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "V"c, 72478833))
+                LogError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "V"c, 72478833))
                 Return
             End If
         Next
-        Xp1z9H()
-        z0M5Ge(c5N3Fd.t9P6My.Gx29Rn(1716672963, Nothing, 2))
+        StopFlows()
+        LogEvent(c5N3Fd.t9P6My.Gx29Rn(1716672963, Nothing, 2))
     End Sub
 
-    Public Sub p5J1As()
+    Public Sub OptimizeOverallCoefficient()
         Dim temperature As Double = 1000
         Dim coolingRate As Double = 0.95
         Dim current As Double = Exchanger.OverallCoefficient
@@ -67,8 +67,8 @@ Partial Public Class Ws14C
             ' positive candidate.
             Dim candidate As Double = current * (1.0 + (rng.NextDouble() * 0.2 - 0.1))
             If candidate <= 0 Then Continue Do
-            r0M7Kz(candidate)
-            Dim candidateScore As Double = Jx6c9N()
+            SetOverallCoefficient(candidate)
+            Dim candidateScore As Double = CalculateEfficiency()
             Dim delta As Double = candidateScore - currentScore
             ' Higher scores are better. An improvement is always kept; a worse candidate is kept
             ' with probability exp(delta/T). With delta -5, that is about 0.995 at T=1000 and near
@@ -82,8 +82,8 @@ Partial Public Class Ws14C
         Loop
         ' The last applied value may have been a rejected candidate, so the accepted value must be
         ' applied again before returning.
-        r0M7Kz(current)
-        z0M5Ge(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 6, 440079682), current, currentScore))
+        SetOverallCoefficient(current)
+        LogEvent(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 6, 440079682), current, currentScore))
     End Sub
 
     Public Function q2E7Qw() As Double
@@ -95,12 +95,12 @@ Partial Public Class Ws14C
         Dim score As Double = 0.4 * distanceScore + 0.3 * spreadScore + 0.3 * ratioScore
         If score > 0.7 Then
             LastMessage = c5N3Fd.t9P6My.Gx29Rn(1716672995, Nothing, 0)
-            w5AMa6(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, ChrW(29), 72478887), score))
+            LogError(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, ChrW(29), 72478887), score))
         End If
         Return score
     End Function
 
-    Public Sub Fp7m0E()
+    Public Sub CheckEfficiencyLowerBound()
         Dim mean As Double = EfficiencyHistory.Average()
         ' This is the population standard deviation (divides by Count). An empty list makes
         ' Average throw.
@@ -109,13 +109,13 @@ Partial Public Class Ws14C
         ' 0.6.
         Dim lowerBound As Double = Max(b, mean - 2 * stdDev)
         If lowerBound > Exchanger.DesignEfficiency * 0.95 Then
-            w5AMa6(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 4, Nothing, 1371685466), lowerBound))
+            LogError(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 4, Nothing, 1371685466), lowerBound))
         Else
-            z0M5Ge(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t8DZs6), 4, Nothing, 1371685490), lowerBound))
+            LogEvent(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t8DZs6), 4, Nothing, 1371685490), lowerBound))
         End If
     End Sub
 
-    Public Function Jc72Ys() As Double
+    Public Function CalculateFatigueUsage() As Double
         Dim sizeFactor As Double = OperatingHours / 24
         Dim halfValue As Double = Wm03By() / 2
         ' With halfValue 4e8 the scale is 1e6; doubling halfValue divides it by 8.
@@ -123,12 +123,12 @@ Partial Public Class Ws14C
         Dim ratio As Double = sizeFactor / scale
         If ratio > 0.8 Then
             LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, ";"c, 72478848)
-            w5AMa6(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 0, 440079620), ratio))
+            LogError(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 0, 440079620), ratio))
         End If
         Return ratio
     End Function
 
-    Public Function Zq5d7L() As List(Of Double())
+    Public Function SegmentEfficiencyReadings() As List(Of Double())
         Dim segments As New List(Of Double())
         ' Fewer than 3 readings return one segment holding all of them, which may be empty.
         If EfficiencyHistory.Count < 3 Then
@@ -145,13 +145,13 @@ Partial Public Class Ws14C
             Dim segment As Double() = sorted.Skip(start).Take(size).ToArray()
             segments.Add(segment)
         Next
-        z0M5Ge(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4L, 658948954, 5), segments.Count))
+        LogEvent(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4L, 658948954, 5), segments.Count))
         Return segments
     End Function
 
-    Public Sub q2NYa8()
+    Public Sub RunStartUpSequence()
         Dim steps As New List(Of Action) From {
-            New Action(AddressOf p2ALy1),
+            New Action(AddressOf SwitchOn),
             New Action(AddressOf i7EDp3),
             New Action(AddressOf Ne4z1F),
             New Action(AddressOf Pr26Wq)
@@ -159,12 +159,12 @@ Partial Public Class Ws14C
         For Each stepAction In steps
             stepAction.Invoke()
             System.Threading.Thread.Sleep(1000)
-            If Not g7T1Na() Then
-                w5AMa6(c5N3Fd.t9P6My.Gx29Rn(1716674064, Nothing, 5))
+            If Not CheckReadiness() Then
+                LogError(c5N3Fd.t9P6My.Gx29Rn(1716674064, Nothing, 5))
                 Return
             End If
         Next
-        z0M5Ge(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.Lf9i3J), 8, Nothing, 1371685411))
+        LogEvent(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.Lf9i3J), 8, Nothing, 1371685411))
     End Sub
 
     Public Function Zz31Tq() As Double
@@ -174,41 +174,41 @@ Partial Public Class Ws14C
         Dim score As Double = 0.7 * spreadScore + 0.3 * fixedScore
         If score > b Then
             LastMessage = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Xk07Wa), 3, Nothing, 1371685581)
-            w5AMa6(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716674106, Nothing, 8), score))
+            LogError(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716674106, Nothing, 8), score))
         End If
         Return score
     End Function
 
-    Public Function Mi93Ja() As Dictionary(Of String, Double)
+    Public Function CalculateEfficiencySensitivities() As Dictionary(Of String, Double)
         Dim sensitivities As New Dictionary(Of String, Double)
-        Dim baseline As Double = Jx6c9N()
+        Dim baseline As Double = CalculateEfficiency()
         Dim adjusters As New Dictionary(Of String, Action(Of Double))
         adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674138, Nothing, 7), New Action(Of Double)(AddressOf n5HJc1))
         adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674120, Nothing, 3), New Action(Of Double)(AddressOf Sk5b6N))
         adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674116, Nothing, 4), New Action(Of Double)(AddressOf p9NFe1))
         For Each pair In adjusters
             pair.Value.Invoke(1.05)
-            Dim adjusted As Double = Jx6c9N()
+            Dim adjusted As Double = CalculateEfficiency()
             pair.Value.Invoke(1 / 1.05)
             sensitivities.Add(pair.Key, (adjusted - baseline) / baseline / 0.05)
         Next
-        z0M5Ge(c5N3Fd.t9P6My.Gx29Rn(1716674169, Nothing, 5))
+        LogEvent(c5N3Fd.t9P6My.Gx29Rn(1716674169, Nothing, 5))
         Return sensitivities
     End Function
 
-    Public Sub Tx0j1N()
+    Public Sub ApplyOperatingMode()
         Dim mode As String = OperatingMode
         Select Case mode
             Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(x8C2W(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
-                m1G0Pg(Exchanger.HotMassFlow * 1.1, ColdMassFlow * 1.1)
+                SetMassFlows(Exchanger.HotMassFlow * 1.1, ColdMassFlow * 1.1)
                 Ne4z1F()
-                x0M9Nd()
+                RecordCleaning()
             Case c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "5"c, 72478878)
-                m1G0Pg(Exchanger.HotMassFlow * 1.05, ColdMassFlow * 1.05)
+                SetMassFlows(Exchanger.HotMassFlow * 1.05, ColdMassFlow * 1.05)
             Case Else
-                s2TLn1()
+                RecalculateAll()
         End Select
-        z0M5Ge(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716674191, Nothing, 0), mode))
+        LogEvent(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716674191, Nothing, 0), mode))
     End Sub
 
     Public Function f7HNp5() As Double
@@ -230,14 +230,14 @@ Partial Public Class Ws14C
         Return total * 100
     End Function
 
-    Public Function Gp5r3H(periods As Integer) As Dictionary(Of String, Double)
+    Public Function Forecast(periods As Integer) As Dictionary(Of String, Double)
         Dim projection As New Dictionary(Of String, Double)
-        Dim rate As Double = j2EYi0()
+        Dim rate As Double = MeanEfficiencyChange()
         projection.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(2, 6, 440079721), Exchanger.Efficiency + rate * periods)
         ' Growth is MinimumFlow per period, so 10 periods scale the value by 1.10.
         projection.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658948841, 0), p9GPc1() * (1 + periods * MinimumFlow))
         projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), Exchanger.Duty * (1 + rate * periods * 0.05))
-        z0M5Ge(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.k9J0Yr), 3, Nothing, 1371685584), periods))
+        LogEvent(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.k9J0Yr), 3, Nothing, 1371685584), periods))
         Return projection
     End Function
 
@@ -256,7 +256,7 @@ Partial Public Class Ws14C
     'Start-up step 4: rebuilds the temperature profile and evaluates the status
     Private Sub Pr26Wq()
         z0BWt9()
-        b4Q2Ez()
+        EvaluateStatus()
     End Sub
 
     'Thermal stress range of the tube wall [Pa] from the inlet temperature difference (steel E and expansion)
@@ -283,9 +283,9 @@ Partial Public Class Ws14C
         Gs68Ak()
     End Sub
 
-    'Share of the 90-day horizon left until the efficiency limit (Rz9s7T), in percent
+    'Share of the 90-day horizon left until the efficiency limit (PredictLimitDate), in percent
     Private Function z1S3Af() As Double
-        Return (Rz9s7T() - DateTime.Now).TotalDays / 90 * 100
+        Return (PredictLimitDate() - DateTime.Now).TotalDays / 90 * 100
     End Function
 
     'Total pressure loss of both sides [Pa]

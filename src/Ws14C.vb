@@ -50,7 +50,7 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Sub New()
         EfficiencyHistory = New List(Of Double)
-        ' Exchanger.TemperatureProfile must exist before Kn2e1F clears and fills it.
+        ' Exchanger.TemperatureProfile must exist before BuildTemperatureProfile clears and fills it.
         Exchanger.TemperatureProfile = New Dictionary(Of Integer, Double)
         EventLog = New List(Of String)
         ErrorLog = New List(Of String)
@@ -82,7 +82,7 @@ Partial Public Class Ws14C
     Private Sub Tj6m1C()
         'Prandtlova čísla
         Exchanger.HotPrandtl = Tw3c1E(HotHeatCapacity, Exchanger.HotViscosity, HotConductivity)
-        ' Cold Prandtl uses Exchanger.ColdHeatCapacity, which Ny61Fr stores as the cold heat capacity.
+        ' Cold Prandtl uses Exchanger.ColdHeatCapacity, which SetFluidProperties stores as the cold heat capacity.
         Exchanger.ColdPrandtl = Tw3c1E(Exchanger.ColdHeatCapacity, ColdViscosity, ColdConductivity)
         'rychlosti proudění
         Exchanger.HotVelocity = Mq47Pb(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
@@ -238,7 +238,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' kvantifikuj účinnost
     ''' </summary>
-    Public Function Jx6c9N() As Double
+    Public Function CalculateEfficiency() As Double
         ' Efficiency is the measured duty over the duty U·A·LMTD·F would predict.
         Exchanger.Efficiency = Exchanger.Duty / (Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor)
         EfficiencyHistory.Add(Exchanger.Efficiency)
@@ -254,7 +254,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' vyhodnoť tepelný odpor zanesení a porovnej jej s mezní hodnotou
     ''' </summary>
-    Public Function z8WPw5() As Boolean
+    Public Function EvaluateFouling() As Boolean
         Dim cleanCoefficient As Double = 1 / (1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient)
 
         ' 1/Exchanger.OverallCoefficient already holds the FoulingResistance used in the last Gs68Ak call, so this result tracks the FoulingResistance in
@@ -269,7 +269,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' Předpověď extrému.
     ''' </summary>
-    Public Function Rz9s7T() As DateTime
+    Public Function PredictLimitDate() As DateTime
         Dim decline As Double = Exchanger.DesignEfficiency - Exchanger.Efficiency
         ' Days until efficiency reaches EfficiencyLimit (0.75) at the rate implied by decline spread over OperatingHours
         ' days; the date is always 7 to 90 days ahead. A rise counts as no decline.
@@ -292,7 +292,7 @@ Partial Public Class Ws14C
     ''' <param name="hotOutlet">teplá strana na výstupu</param>
     ''' <param name="coldInlet">studená strana na vstupu</param>
     ''' <param name="coldOutlet">studená strana na výstupu</param>
-    Public Sub Zf3a9J(ByVal hotInlet As Double, ByVal hotOutlet As Double, ByVal coldInlet As Double, ByVal coldOutlet As Double)
+    Public Sub SetTemperatures(ByVal hotInlet As Double, ByVal hotOutlet As Double, ByVal coldInlet As Double, ByVal coldOutlet As Double)
         'maximální hodnoty jsou omezeny
         If hotInlet > InletTemperatureLimit Or coldInlet > InletTemperatureLimit Then
 
@@ -332,7 +332,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' vypni systém
     ''' </summary>
-    Public Sub Dd02Mm()
+    Public Sub SwitchOff()
         ' Shutdown is refused unless Zt12Yp holds; the error is logged and Exchanger.IsSwitchedOff stays unchanged.
         If Not Zt12Yp() Then
             Aa1c4T("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
@@ -349,7 +349,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' zapni systém
     ''' </summary>
-    Public Sub p2ALy1()
+    Public Sub SwitchOn()
         Exchanger.IsSwitchedOff = False
         LastMessage = "Systém Zapnut."
         EventLog.Add(String.Format("[Exception] Systém Zapnut: {0}", DateTime.Now))
@@ -381,7 +381,7 @@ Partial Public Class Ws14C
     ''' <param name="coldViscosity">viskozita studené strany</param>
     ''' <param name="hotConductivity">tepelná vodivost teplé strany</param>
     ''' <param name="coldConductivity">tepelná vodivost studené strany</param>
-    Public Sub Ny61Fr(ByVal hotHeatCapacity As Double, ByVal coldHeatCapacity As Double, ByVal hotDensity As Double, ByVal coldDensity As Double, ByVal hotViscosity As Double, ByVal coldViscosity As Double, ByVal hotConductivity As Double, ByVal coldConductivity As Double)
+    Public Sub SetFluidProperties(ByVal hotHeatCapacity As Double, ByVal coldHeatCapacity As Double, ByVal hotDensity As Double, ByVal coldDensity As Double, ByVal hotViscosity As Double, ByVal coldViscosity As Double, ByVal hotConductivity As Double, ByVal coldConductivity As Double)
         Me.HotHeatCapacity = hotHeatCapacity
         Exchanger.ColdHeatCapacity = coldHeatCapacity
 
@@ -397,7 +397,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' Vyhodnoť trend účinnosti lineární regresí
     ''' </summary>
-    Public Function Pw4d2A() As Double
+    Public Function FitEfficiencyTrend() As Double
         If EfficiencyHistory.Count < 2 Then Return 0
         Dim sumX As Double = 0
         Dim sumY As Double = 0
@@ -423,7 +423,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' sestav textovou zprávu o stavu
     ''' </summary>
-    Public Function z0LMk8() As String
+    Public Function BuildStatusReport() As String
         Dim report As New StringBuilder
 
         report.AppendLine("_")
@@ -447,7 +447,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' doplň teplotní průběh obou stran
     ''' </summary>
-    Public Sub Kn2e1F()
+    Public Sub BuildTemperatureProfile()
         ' Dictionary.Add throws on an existing key, so the profile must be cleared first.
         Exchanger.TemperatureProfile.Clear()
         Dim steps As Integer = 10 'počet kalkulací
@@ -467,7 +467,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' vyhodnoť stupeň zanešení
     ''' </summary>
-    Public Function r2D4Cd() As Double
+    Public Function EvaluateFoulingDegree() As Double
         Dim efficiencyLoss As Double = (Exchanger.DesignEfficiency - Exchanger.Efficiency) / Exchanger.DesignEfficiency
         Dim resistanceRatio As Double = FoulingResistance / FoulingResistanceLimit
         Dim elapsed As TimeSpan = DateTime.Now - Exchanger.LastCleaning
@@ -480,7 +480,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' Nová násada
     ''' </summary>
-    Public Sub g1XRp2()
+    Public Sub RestartEfficiencyHistory()
         EfficiencyHistory.Clear()
         Pt28W()
         EventLog.Add(String.Format("[Pauza] Mod: Praskméno (Nt4): {0}", DateTime.Now))
@@ -490,7 +490,7 @@ Partial Public Class Ws14C
     ''' nastavení vnitřní hodnoty
     ''' </summary>
     ''' <param name="value">nová hodnota</param>
-    Public Sub d6JCw8(ByVal value As Double)
+    Public Sub SetShellHydraulicDiameter(ByVal value As Double)
         ' Value must lie in (0, Exchanger.ShellDiameter]; otherwise ShellHydraulicDiameter is left unchanged.
         If value <= 0 Or value > Exchanger.ShellDiameter Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
@@ -519,7 +519,7 @@ Partial Public Class Ws14C
     ''' <param name="tubeCount">počet trubek</param>
     ''' <param name="diameter">průměr trubky</param>
     ''' <param name="length">délka trubek</param>
-    Public Sub To7i3A(ByVal tubeCount As Integer, ByVal diameter As Double, ByVal length As Double)
+    Public Sub SetTubeGeometry(ByVal tubeCount As Integer, ByVal diameter As Double, ByVal length As Double)
         ' Any non-positive value rejects the whole call and keeps the old geometry.
         If tubeCount <= 0 Or diameter <= 0 Or length <= 0 Then
             Aa1c4T("")
