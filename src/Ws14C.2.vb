@@ -43,7 +43,7 @@ Partial Public Class Ws14C
         ' A negative amount is rejected before it is added, so OperatingHours never decreases through this
         ' method.
         If amount < 0 Then
-            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(8, 1, 440081231))
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(8, 1, 440081231))
             Return
         End If
         OperatingHours += amount
@@ -83,7 +83,7 @@ Partial Public Class Ws14C
     Public Sub SetOperatingMode(ByVal sludgeType As String)
 
         If String.IsNullOrEmpty(sludgeType) Then
-            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716671329, Nothing, 7))
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716671329, Nothing, 7))
             Return
         End If
 
@@ -101,12 +101,12 @@ Partial Public Class Ws14C
     Public Sub SetShellDiameter(ByVal concentration As Double)
 
         If concentration <= 0 Or concentration < Exchanger.TubeDiameter * Exchanger.TubeCount Then
-            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
             Return
         Else
 
             Exchanger.ShellDiameter = concentration
-            Tj6m1C()
+            RecalculateHeatTransfer()
             EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), Exchanger.ShellDiameter, DateTime.Now))
 
         End If
@@ -150,8 +150,8 @@ Partial Public Class Ws14C
     End Function
     Public Sub RecalculateAll()
 
-        Tj6m1C()
-        Rb9s7S()
+        RecalculateHeatTransfer()
+        UpdatePressureLosses()
         CalculateEfficiency()
         EvaluateFouling()
         PredictLimitDate()
@@ -178,7 +178,7 @@ Partial Public Class Ws14C
             'depth control
             Exchanger.OverallCoefficient = tempRangeHi
             HeatTransferArea = tempTheta
-            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
         Else
             EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 6, Nothing, 1371688238), DateTime.Now))
         End If
@@ -194,8 +194,8 @@ Partial Public Class Ws14C
         ColdViscosity = 0.001 * Math.Exp(-0.02 * (temperature - 20)) 'Pa*s 
         HotConductivity = b + 0.001 * (temperature - 20)
         ColdConductivity = b + 0.001 * (temperature - 20)
-        ' Tj6m1C runs last so it sees the updated temperature values.
-        Tj6m1C()
+        ' RecalculateHeatTransfer runs last so it sees the updated temperature values.
+        RecalculateHeatTransfer()
 
     End Sub
     Public Function BuildTemperatureProfileReport() As String
@@ -225,14 +225,14 @@ Partial Public Class Ws14C
 
         ' The limit value 0.01 itself is accepted.
         If solidVelocity < MinimumFlow Or overflowRate < MinimumFlow Then
-            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "ª"c, 72482715)) ' Very low velocities (<0.01 m/s) are not accepted
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "ª"c, 72482715)) ' Very low velocities (<0.01 m/s) are not accepted
             Return
         End If
 
         Exchanger.HotMassFlow = solidVelocity
         ColdMassFlow = overflowRate
-        Tj6m1C()
-        Rb9s7S()
+        RecalculateHeatTransfer()
+        UpdatePressureLosses()
         EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670713, Nothing, 2), DateTime.Now))
 
     End Sub
@@ -267,7 +267,7 @@ Partial Public Class Ws14C
     Public Sub SetDesignEfficiency(ByVal solidPercent As Double)
 
         If solidPercent <= 0 Or solidPercent > 1 Then
-            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716670720, Nothing, 6)) ' Feasible values (0 - 1] for solid percent of ithicker
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716670720, Nothing, 6)) ' Feasible values (0 - 1] for solid percent of ithicker
             Return
         End If
 
@@ -298,19 +298,19 @@ Partial Public Class Ws14C
     End Function
     Public Function CheckReadiness() As Boolean
 
-        If Not Zt12Yp() Then
-            Aa1c4T(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951019, 4))
+        If Not IsReady() Then
+            RecordError(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951019, 4))
             Return False
         End If
 
         ' The checks run in order, and only the first failure is logged.
         If FoulingResistance > 0.0016 Then
-            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716670832, Nothing, 5))
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716670832, Nothing, 5))
             Return False
         End If
 
         If Exchanger.Efficiency < b Then
-            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "^"c, 72480901))
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "^"c, 72480901))
             Return False
         End If
 
@@ -339,20 +339,20 @@ Partial Public Class Ws14C
 
         ' HeatTransferArea keeps its old value on rejection, and FoulingResistancePerArea divides by HeatTransferArea.
         If flowRate <= 0 Then
-            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Flowrate cannot be equal to or less than zero
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Flowrate cannot be equal to or less than zero
             Return
         End If
 
         HeatTransferArea = flowRate
-        Tj6m1C()
+        RecalculateHeatTransfer()
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, "ñ"c, 72481254), HeatTransferArea, DateTime.Now))
 
     End Sub
     Public Sub UpdateTubeVelocities()
 
         ' HotDensity and ColdDensity come from SetWaterProperties, so that must run first for the temperature to count.
-        Exchanger.HotVelocity = Mq47Pb(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
-        Exchanger.ColdVelocity = Mq47Pb(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        Exchanger.HotVelocity = CalculateTubeVelocity(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        Exchanger.ColdVelocity = CalculateTubeVelocity(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))
 
     End Sub

@@ -17,19 +17,19 @@ Partial Public Class Ws14C
     Public Function CalculateHotPressureLoss() As Double
 
 
-        Return n5LPj6(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
+        Return CalculatePressureLoss(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
     End Function
     Public Function CalculateShellPressureLoss() As Double
 
         Dim factor = ColdMassFlow / (ColdDensity * (Exchanger.ShellDiameter ^ 2 - Exchanger.TubeCount * Exchanger.TubeDiameter ^ 2) * Pi / 4)
 
 
-        Return n5LPj6(ColdMassFlow, ColdDensity, factor, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
+        Return CalculatePressureLoss(ColdMassFlow, ColdDensity, factor, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
     End Function
     Public Sub SetOverallCoefficient(value As Double)
 
         If value <= 0 Then
-            Aa1c4T(c5N3Fd.t9P6My.Gx29Rn(1716672202, Nothing, 8))
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716672202, Nothing, 8))
         Else
             Exchanger.OverallCoefficient = value
             EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), Exchanger.OverallCoefficient, DateTime.Now))
@@ -79,12 +79,12 @@ Partial Public Class Ws14C
     Public Sub SetFoulingResistance(value As Double)
 
         ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves FoulingResistance unchanged and skips
-        ' Gs68Ak.
+        ' UpdateOverallCoefficient.
         If value < 0 Or value > FoulingResistanceLimit Then
-            Aa1c4T(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(27, 4, 440082279))
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(27, 4, 440082279))
         Else
             FoulingResistance = value
-            Gs68Ak()
+            UpdateOverallCoefficient()
 
             EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951340, 5), FoulingResistance, DateTime.Now))
         End If
@@ -100,10 +100,10 @@ Partial Public Class Ws14C
     Public Sub RestoreCleanState()
 
 
-        ' Efficiency and FoulingResistance are set before Gs68Ak runs, so it works with the restored values.
+        ' Efficiency and FoulingResistance are set before UpdateOverallCoefficient runs, so it works with the restored values.
         Exchanger.Efficiency = Exchanger.DesignEfficiency
         FoulingResistance = 0.0001
-        Gs68Ak()
+        UpdateOverallCoefficient()
 
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951376, 0), DateTime.Now))
         LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(3L, 658951408, 3)
@@ -151,7 +151,7 @@ Partial Public Class Ws14C
 
             Return True
         Else
-            Aa1c4T(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951545, 8))
+            RecordError(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951545, 8))
 
             Return False
         End If
@@ -241,7 +241,7 @@ Partial Public Class Ws14C
         EventLog.Clear()
         EfficiencyHistory.Clear()
 
-        Pt28W()
+        SeedEfficiencyHistory()
 
         LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658951618, 1)
 
@@ -296,7 +296,7 @@ Partial Public Class Ws14C
     Public Function CheckEnergyBalance() As Boolean
 
         ' Verificación de balance de energía térmica
-        Dim produced = q5B8Af()
+        Dim produced = CalculateDuty()
         Dim expected = Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor
         ' The deviation is relative to the expected value. Produced 105 against expected 100 gives
         ' exactly 0.05, which still counts as balanced.
@@ -304,7 +304,7 @@ Partial Public Class Ws14C
 
         Dim outOfBalance As Boolean = deviation > 0.05
         If outOfBalance Then
-            Aa1c4T(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658951953, 3), deviation))
+            RecordError(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658951953, 3), deviation))
 
             Return False
         Else

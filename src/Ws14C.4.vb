@@ -8,13 +8,13 @@ Partial Public Class Ws14C
         Dim sb = New System.Text.StringBuilder()
 
         sb.AppendLine("PREDICTIVE RISK ASSESSMENT REPORT")
-        sb.AppendLine($"Generated: {o6J7Eq()}")
+        sb.AppendLine($"Generated: {ReportTimeAndSource()}")
 
         'Detailed assessment breakdown
-        sb.AppendLine($"Status: {t0SXj1()}")
+        sb.AppendLine($"Status: {StatusText()}")
         sb.AppendLine($"Risk Level: {GetRiskLevel()}")
-        sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
-        sb.AppendLine($"Trend: {Xy8d5L()}")
+        sb.AppendLine($"Monitoring Status: {MonitoringStatusText()}")
+        sb.AppendLine($"Trend: {TrendText()}")
 
         Return sb.ToString()
 
@@ -23,8 +23,8 @@ Partial Public Class Ws14C
     'Sets up the assessment environment
     Public Sub SetUpAssessment()
 
-        Nq68Fr()
-        o5S8Py()
+        RecalculateState()
+        LogFoulingEvaluation()
         ScaleUpExchanger()
 
         ' DateTime.Now is local time and is formatted with the current culture, so the same moment
@@ -41,9 +41,9 @@ Partial Public Class Ws14C
         sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
         sb.AppendLine($"Model Version: {k3Q1Zx()}")
 
-        sb.AppendLine($"Data Source: {o6J7Eq()}")
-        sb.AppendLine($"Quality Rating: {g4G0Hf()}")
-        sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
+        sb.AppendLine($"Data Source: {ReportTimeAndSource()}")
+        sb.AppendLine($"Quality Rating: {QualityRating()}")
+        sb.AppendLine($"Monitoring Status: {MonitoringStatusText()}")
 
         Return sb.ToString()
 
@@ -52,9 +52,9 @@ Partial Public Class Ws14C
     'Initializes model parameters and configuration
     Public Sub InitializeModel()
 
-        Mz4i7C()
-        Hw8f0E()
-        z0BWt9()
+        RecordEfficiency()
+        UpdateEfficiencyTrend()
+        UpdateTemperatureProfile()
 
         EventLog.Add($"Model loaded: {DateTime.Now}")
 
@@ -73,9 +73,9 @@ Partial Public Class Ws14C
 
     'Loads and initializes model components
     Public Sub LoadModel()
-        t3Z4Qp()
+        LogOverallCoefficient()
         UpdatePrognosis()
-        Hw8f0E()
+        UpdateEfficiencyTrend()
 
         EventLog.Add($"Model initialized: {DateTime.Now}")
 
@@ -87,11 +87,11 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("CHANGE HISTORY")
         sb.AppendLine($"Last Change: {Rd2i0H()}")
-        sb.AppendLine($"Current Quality: {g4G0Hf()}")
+        sb.AppendLine($"Current Quality: {QualityRating()}")
 
-        sb.AppendLine($"Monitoring Status: {t0SXj1()}")
-        sb.AppendLine($"Date of Last Score: {Xy8d5L()}")
-        sb.AppendLine($"Last Score: {Wt94Mg()}")
+        sb.AppendLine($"Monitoring Status: {StatusText()}")
+        sb.AppendLine($"Date of Last Score: {TrendText()}")
+        sb.AppendLine($"Last Score: {LastEfficiencyReading()}")
 
         Return sb.ToString()
 
@@ -100,8 +100,8 @@ Partial Public Class Ws14C
     'Establishes baseline for anomaly detection
     Public Sub EstablishBaseline()
 
-        f4GRc3()
-        z0BWt9()
+        LogEfficiencyBaseline()
+        UpdateTemperatureProfile()
         ' InitializeModel adds its own "Model loaded" entry, so that entry always comes before the baseline
         ' entry below.
         InitializeModel()
@@ -124,8 +124,8 @@ Partial Public Class Ws14C
 
     'Processes dates for chronological analysis
     Public Sub InitializeChronology()
-        Pq91Mz()
-        z0BWt9()
+        LogCleaningAge()
+        UpdateTemperatureProfile()
 
         EventLog.Add($"Chronology analysis initialized: {DateTime.Now}")
 
@@ -137,11 +137,11 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("TREND ANALYSIS")
         sb.AppendLine()
-        sb.AppendLine($"Risk Trend: {Xy8d5L()}")
+        sb.AppendLine($"Risk Trend: {TrendText()}")
 
-        sb.AppendLine($"Monitoring Status: {g4G0Hf()}")
-        sb.AppendLine($"Prediction Horizon: {w3A7Pk()}")
-        sb.AppendLine($"Last Update Time: {o6J7Eq()}")
+        sb.AppendLine($"Monitoring Status: {QualityRating()}")
+        sb.AppendLine($"Prediction Horizon: {MonitoringStatusText()}")
+        sb.AppendLine($"Last Update Time: {ReportTimeAndSource()}")
         sb.AppendLine($"Predicted Score: {CalculateSystemRisk()}")
 
         Return sb.ToString()
@@ -152,8 +152,8 @@ Partial Public Class Ws14C
     Public Sub InitializeTrendAnalysis()
 
         LoadModel()
-        Hw8f0E()
-        z0BWt9()
+        UpdateEfficiencyTrend()
+        UpdateTemperatureProfile()
 
         EventLog.Add($"Trend analysis initialized: {DateTime.Now}")
 
@@ -164,11 +164,11 @@ Partial Public Class Ws14C
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("CONTRIBUTING FACTORS")
-        sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
+        sb.AppendLine($"Monitoring Status: {MonitoringStatusText()}")
         sb.AppendLine($"Current Quality: {EvaluateFoulingDegree()}")
-        sb.AppendLine($"Quality Rating: {g4G0Hf()}")
+        sb.AppendLine($"Quality Rating: {QualityRating()}")
 
-        sb.AppendLine($"Data Source: {o6J7Eq()}")
+        sb.AppendLine($"Data Source: {ReportTimeAndSource()}")
         sb.AppendLine($"Score Quality: {CalculateSystemRisk()}")
 
         Return sb.ToString()
@@ -178,7 +178,7 @@ Partial Public Class Ws14C
     'Sets up bias detection framework
     Public Sub InitializeAnomalyDetection()
 
-        r4Y6Kt()
+        LogEnergyBalance()
         SetUpAssessment()
         InitializeModel()
 
@@ -200,8 +200,8 @@ Partial Public Class Ws14C
     'Prepares data for outlier detection
     Public Sub InitializeOutlierDetection()
 
-        Nq68Fr()
-        f4GRc3()
+        RecalculateState()
+        LogEfficiencyBaseline()
         InitializeModel()
 
         EventLog.Add($"Outlier detection initialized: {DateTime.Now}")
@@ -211,7 +211,7 @@ Partial Public Class Ws14C
     'Calculates current system performance score
     Public Function CalculatePerformanceScore() As Double
         Dim version As Double = k3Q1Zx()
-        Dim quality As Double = g4G0Hf()
+        Dim quality As Double = QualityRating()
 
         ' This is a plain average of the two inputs. For example, 0.4 and 0.8 give 0.6.
         Return (version * 0.5) + (quality * 0.5)
@@ -219,9 +219,9 @@ Partial Public Class Ws14C
 
     'Configures time-based analysis parameters
     Public Sub ConfigureTemporalAnalysis()
-        Pq91Mz()
+        LogCleaningAge()
         CheckFoulingRate()
-        f4GRc3()
+        LogEfficiencyBaseline()
 
         EventLog.Add($"Temporal analysis configured: {DateTime.Now}")
 
@@ -233,8 +233,8 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("RISK DASHBOARD")
 
-        sb.AppendLine($"Monitoring Status: {w3A7Pk()}")
-        sb.AppendLine($"Update Time: {o6J7Eq()}")
+        sb.AppendLine($"Monitoring Status: {MonitoringStatusText()}")
+        sb.AppendLine($"Update Time: {ReportTimeAndSource()}")
         sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
         sb.AppendLine($"Last Score Age: {CalculatePerformanceScore()}")
         sb.AppendLine($"Last Score: {CalculateOverallConfidence()}")
@@ -246,8 +246,8 @@ Partial Public Class Ws14C
     'Initializes query capabilities
     Public Sub InitializeQueryProcessing()
 
-        Pq91Mz()
-        z0BWt9()
+        LogCleaningAge()
+        UpdateTemperatureProfile()
         EstablishBaseline()
 
         EventLog.Add($"Query processing initialized: {DateTime.Now}")
@@ -259,11 +259,11 @@ Partial Public Class Ws14C
 
         Dim sb As New System.Text.StringBuilder()
         sb.AppendLine("ENTERPRISE RISK SUMMARY")
-        sb.AppendLine($"Confidence: {g4G0Hf()}")
-        sb.AppendLine($"Monitoring Status: {t0SXj1()}")
+        sb.AppendLine($"Confidence: {QualityRating()}")
+        sb.AppendLine($"Monitoring Status: {StatusText()}")
         sb.AppendLine($"Last Score Age: {CalculatePerformanceScore()}")
         sb.AppendLine($"Last Score: {CalculateOverallConfidence()}")
-        sb.AppendLine($"Data Source: {Xy8d5L()}")
+        sb.AppendLine($"Data Source: {TrendText()}")
 
         Return sb.ToString()
 
@@ -273,7 +273,7 @@ Partial Public Class Ws14C
     Public Sub InitializeQueryHandling()
 
         ' Each nested call adds its own log entries first, so one call here adds six entries.
-        ' z0BWt9 also runs more than once.
+        ' UpdateTemperatureProfile also runs more than once.
         InitializeChronology()
         SetUpAssessment()
         InitializeQueryProcessing()
@@ -301,7 +301,7 @@ Partial Public Class Ws14C
     Public Sub InitializeModelPipeline()
 
         LoadModel()
-        Hw8f0E()
+        UpdateEfficiencyTrend()
         InitializeOutlierDetection()
 
         EventLog.Add($"Model pipeline initialized: {DateTime.Now}")
@@ -315,7 +315,7 @@ Partial Public Class Ws14C
         sb.AppendLine("PERFORMANCE OVERVIEW")
         sb.AppendLine($"Performance Score: {CalculatePerformanceScore()}")
         sb.AppendLine($"Last Score: {EvaluateFoulingDegree()}")
-        sb.AppendLine($"Data Source: {o6J7Eq()}")
+        sb.AppendLine($"Data Source: {ReportTimeAndSource()}")
         sb.AppendLine($"Risk Level: {GetRiskLevel()}")
         sb.AppendLine($"Model Version: {k3Q1Zx()}")
 
@@ -335,85 +335,85 @@ Partial Public Class Ws14C
     End Sub
 
     'Report time stamp and data source: the current time and the efficiency readings held
-    Private Function o6J7Eq() As String
+    Private Function ReportTimeAndSource() As String
         Return $"{DateTime.Now} ({EfficiencyHistory.Count} efficiency readings)"
     End Function
 
     'Status: cleaning required when the fouling evaluation (EvaluateFouling) exceeds the limit, plus the last message
-    Private Function t0SXj1() As String
+    Private Function StatusText() As String
         Dim state As String = If(EvaluateFouling(), "Cleaning required", "In operation")
         Return $"{state} ({LastMessage})"
     End Function
 
     'Monitoring status: readings held and days left until the efficiency limit (PredictLimitDate)
-    Private Function w3A7Pk() As String
+    Private Function MonitoringStatusText() As String
         Return $"{EfficiencyHistory.Count} readings, efficiency limit in {(PredictLimitDate() - DateTime.Now).TotalDays:F0} days"
     End Function
 
     'Trend: mean efficiency change per reading (MeanEfficiencyChange) and its direction
-    Private Function Xy8d5L() As String
+    Private Function TrendText() As String
         Dim slope As Double = MeanEfficiencyChange()
         Dim direction As String = If(slope < 0, "declining", "steady or rising")
         Return $"{slope} per reading, {direction}"
     End Function
 
     'Recalculates the thermal and hydraulic state
-    Private Sub Nq68Fr()
-        Tj6m1C()
-        Rb9s7S()
+    Private Sub RecalculateState()
+        RecalculateHeatTransfer()
+        UpdatePressureLosses()
     End Sub
 
     'Evaluates fouling against its limit FoulingResistanceLimit (EvaluateFouling reads the resistance the measured duty shows) and logs FoulingResistance
-    Private Sub o5S8Py()
+    Private Sub LogFoulingEvaluation()
         Dim exceeded As Boolean = EvaluateFouling()
         EventLog.Add($"Fouling resistance: {FoulingResistance} (limit {FoulingResistanceLimit}, exceeded: {exceeded})")
     End Sub
 
     'Quality rating in percent: 100 less the deviation from design efficiency (EfficiencyDeviationPercent)
-    Private Function g4G0Hf() As Double
+    Private Function QualityRating() As Double
         Return 100 - EfficiencyDeviationPercent()
     End Function
 
     'Records the current efficiency (CalculateEfficiency adds it to EfficiencyHistory)
-    Private Sub Mz4i7C()
+    Private Sub RecordEfficiency()
         EventLog.Add($"Efficiency recorded: {CalculateEfficiency()} (design {Exchanger.DesignEfficiency})")
     End Sub
 
     'Updates the efficiency trend (FitEfficiencyTrend stores the slope in Exchanger.EfficiencyTrendSlope)
-    Private Sub Hw8f0E()
+    Private Sub UpdateEfficiencyTrend()
         EventLog.Add($"Efficiency trend: {FitEfficiencyTrend()} per reading")
     End Sub
 
     'Rebuilds the temperature profile of both sides (BuildTemperatureProfile)
-    Private Sub z0BWt9()
+    Private Sub UpdateTemperatureProfile()
         BuildTemperatureProfile()
         EventLog.Add($"Temperature profile updated: {Exchanger.TemperatureProfile.Count} points")
     End Sub
 
     'Recalculates the overall heat transfer coefficient from FoulingResistance and compares it with the clean state
-    Private Sub t3Z4Qp()
-        Gs68Ak()
+    Private Sub LogOverallCoefficient()
+        UpdateOverallCoefficient()
         EventLog.Add($"Heat transfer coefficient: {Exchanger.OverallCoefficient} W/m2K, {CoefficientRatioToClean()} of clean")
     End Sub
 
     'Last score: the newest efficiency reading, or the current efficiency when there is none
-    Private Function Wt94Mg() As Double
+    Private Function LastEfficiencyReading() As Double
         Return If(EfficiencyHistory.Count > 0, EfficiencyHistory.Last(), Exchanger.Efficiency)
     End Function
 
     'Seeds an empty history with the current efficiency and logs the baseline
-    Private Sub f4GRc3()
+    Private Sub LogEfficiencyBaseline()
         If EfficiencyHistory.Count = 0 Then EfficiencyHistory.Add(Exchanger.Efficiency)
         EventLog.Add($"Efficiency baseline: {EfficiencyHistory.Average()} from {EfficiencyHistory.Count} readings")
     End Sub
 
     'Checks the energy balance for a bias (CheckEnergyBalance logs a deviation above 5%)
-    Private Sub r4Y6Kt()
+    Private Sub LogEnergyBalance()
         EventLog.Add($"Energy balance within 5%: {CheckEnergyBalance()}")
     End Sub
 
     'Logs the days since the last cleaning (Exchanger.LastCleaning) and the OperatingHours
-    Private Sub Pq91Mz()
+    Private Sub LogCleaningAge()
         EventLog.Add($"Days since cleaning: {(DateTime.Now - Exchanger.LastCleaning).TotalDays:F1}, operating hours: {OperatingHours}")
     End Sub
 

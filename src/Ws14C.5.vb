@@ -34,9 +34,9 @@ Partial Public Class Ws14C
 
     Public Sub RunShutdownSequence()
         Dim steps As New List(Of Action) From {
-            New Action(AddressOf Nq68Fr),
-            New Action(AddressOf Mz4i7C),
-            New Action(AddressOf o5S8Py),
+            New Action(AddressOf RecalculateState),
+            New Action(AddressOf RecordEfficiency),
+            New Action(AddressOf LogFoulingEvaluation),
             New Action(AddressOf UpdatePrognosis)
             }
         ' Steps run in order, with a one-second block after each. The first step that leaves Exchanger.Efficiency
@@ -117,7 +117,7 @@ Partial Public Class Ws14C
 
     Public Function CalculateFatigueUsage() As Double
         Dim sizeFactor As Double = OperatingHours / 24
-        Dim halfValue As Double = Wm03By() / 2
+        Dim halfValue As Double = CalculateThermalStressRange() / 2
         ' With halfValue 4e8 the scale is 1e6; doubling halfValue divides it by 8.
         Dim scale As Double = 1000000 * Pow(halfValue / 400000000.0, -3)
         Dim ratio As Double = sizeFactor / scale
@@ -152,9 +152,9 @@ Partial Public Class Ws14C
     Public Sub RunStartUpSequence()
         Dim steps As New List(Of Action) From {
             New Action(AddressOf SwitchOn),
-            New Action(AddressOf i7EDp3),
-            New Action(AddressOf Ne4z1F),
-            New Action(AddressOf Pr26Wq)
+            New Action(AddressOf LogDutyAndPressureLosses),
+            New Action(AddressOf RecordEfficiencyAndFouling),
+            New Action(AddressOf UpdateProfileAndStatus)
             }
         For Each stepAction In steps
             stepAction.Invoke()
@@ -183,9 +183,9 @@ Partial Public Class Ws14C
         Dim sensitivities As New Dictionary(Of String, Double)
         Dim baseline As Double = CalculateEfficiency()
         Dim adjusters As New Dictionary(Of String, Action(Of Double))
-        adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674138, Nothing, 7), New Action(Of Double)(AddressOf n5HJc1))
-        adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674120, Nothing, 3), New Action(Of Double)(AddressOf Sk5b6N))
-        adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674116, Nothing, 4), New Action(Of Double)(AddressOf p9NFe1))
+        adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674138, Nothing, 7), New Action(Of Double)(AddressOf ScaleHeatTransferArea))
+        adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674120, Nothing, 3), New Action(Of Double)(AddressOf ScaleHotMassFlow))
+        adjusters.Add(c5N3Fd.t9P6My.Gx29Rn(1716674116, Nothing, 4), New Action(Of Double)(AddressOf ScaleFoulingResistance))
         For Each pair In adjusters
             pair.Value.Invoke(1.05)
             Dim adjusted As Double = CalculateEfficiency()
@@ -201,7 +201,7 @@ Partial Public Class Ws14C
         Select Case mode
             Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(x8C2W(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
                 SetMassFlows(Exchanger.HotMassFlow * 1.1, ColdMassFlow * 1.1)
-                Ne4z1F()
+                RecordEfficiencyAndFouling()
                 RecordCleaning()
             Case c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "5"c, 72478878)
                 SetMassFlows(Exchanger.HotMassFlow * 1.05, ColdMassFlow * 1.05)
@@ -216,7 +216,7 @@ Partial Public Class Ws14C
             {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(12, 2, 440079725), Exchanger.Efficiency / Exchanger.DesignEfficiency},
             {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10L, 658948840, 1), 1 - FoulingResistance / FoulingResistanceLimit},
             {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658949002, 6), k3Q1Zx() / 100},
-            {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(23, 6, 440079849), z1S3Af() / 100}
+            {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(23, 6, 440079849), PrognosisHorizonPercent() / 100}
             }
         Dim weights As Double() = {0.4, 0.3, 0.2, 0.1}
         Dim total As Double = 0
@@ -235,61 +235,61 @@ Partial Public Class Ws14C
         Dim rate As Double = MeanEfficiencyChange()
         projection.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(2, 6, 440079721), Exchanger.Efficiency + rate * periods)
         ' Growth is MinimumFlow per period, so 10 periods scale the value by 1.10.
-        projection.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658948841, 0), p9GPc1() * (1 + periods * MinimumFlow))
+        projection.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658948841, 0), TotalPressureLoss() * (1 + periods * MinimumFlow))
         projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), Exchanger.Duty * (1 + rate * periods * 0.05))
         LogEvent(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.k9J0Yr), 3, Nothing, 1371685584), periods))
         Return projection
     End Function
 
     'Start-up step 2: recalculates and logs duty and pressure losses
-    Private Sub i7EDp3()
-        Nq68Fr()
+    Private Sub LogDutyAndPressureLosses()
+        RecalculateState()
         EventLog.Add($"Start-up: duty {Exchanger.Duty} W, pressure losses {Exchanger.HotPressureLoss} / {Exchanger.ColdPressureLoss} Pa")
     End Sub
 
     'Start-up step 3: records the efficiency and evaluates fouling
-    Private Sub Ne4z1F()
-        Mz4i7C()
-        o5S8Py()
+    Private Sub RecordEfficiencyAndFouling()
+        RecordEfficiency()
+        LogFoulingEvaluation()
     End Sub
 
     'Start-up step 4: rebuilds the temperature profile and evaluates the status
-    Private Sub Pr26Wq()
-        z0BWt9()
+    Private Sub UpdateProfileAndStatus()
+        UpdateTemperatureProfile()
         EvaluateStatus()
     End Sub
 
     'Thermal stress range of the tube wall [Pa] from the inlet temperature difference (steel E and expansion)
-    Private Function Wm03By() As Double
+    Private Function CalculateThermalStressRange() As Double
         Dim elasticModulus As Double = 200000000000.0 '[Pa]
         Dim expansion As Double = 0.000012 '[1/K]
         Return elasticModulus * expansion * (Exchanger.HotInlet - ColdInlet)
     End Function
 
     'Sensitivity adjuster: scales the heat transfer area (HeatTransferArea)
-    Private Sub n5HJc1(ByVal factor As Double)
+    Private Sub ScaleHeatTransferArea(ByVal factor As Double)
         HeatTransferArea *= factor
     End Sub
 
     'Sensitivity adjuster: scales the hot-side mass flow and recalculates
-    Private Sub Sk5b6N(ByVal factor As Double)
+    Private Sub ScaleHotMassFlow(ByVal factor As Double)
         Exchanger.HotMassFlow *= factor
-        Tj6m1C()
+        RecalculateHeatTransfer()
     End Sub
 
     'Sensitivity adjuster: scales the fouling resistance (FoulingResistance) and recalculates the coefficient
-    Private Sub p9NFe1(ByVal factor As Double)
+    Private Sub ScaleFoulingResistance(ByVal factor As Double)
         FoulingResistance *= factor
-        Gs68Ak()
+        UpdateOverallCoefficient()
     End Sub
 
     'Share of the 90-day horizon left until the efficiency limit (PredictLimitDate), in percent
-    Private Function z1S3Af() As Double
+    Private Function PrognosisHorizonPercent() As Double
         Return (PredictLimitDate() - DateTime.Now).TotalDays / 90 * 100
     End Function
 
     'Total pressure loss of both sides [Pa]
-    Private Function p9GPc1() As Double
+    Private Function TotalPressureLoss() As Double
         Return Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss
     End Function
 

@@ -63,7 +63,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' Násada 'pozor, indexování všeobecně od nuly
     ''' </summary>
-    Private Sub Pt28W()
+    Private Sub SeedEfficiencyHistory()
 
         Dim stepIndex As Integer = 0
         Do While stepIndex <= 9
@@ -79,29 +79,29 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' přepočet tepelných a hydraulických veličin
     ''' </summary>
-    Private Sub Tj6m1C()
+    Private Sub RecalculateHeatTransfer()
         'Prandtlova čísla
-        Exchanger.HotPrandtl = Tw3c1E(HotHeatCapacity, Exchanger.HotViscosity, HotConductivity)
+        Exchanger.HotPrandtl = CalculatePrandtl(HotHeatCapacity, Exchanger.HotViscosity, HotConductivity)
         ' Cold Prandtl uses Exchanger.ColdHeatCapacity, which SetFluidProperties stores as the cold heat capacity.
-        Exchanger.ColdPrandtl = Tw3c1E(Exchanger.ColdHeatCapacity, ColdViscosity, ColdConductivity)
+        Exchanger.ColdPrandtl = CalculatePrandtl(Exchanger.ColdHeatCapacity, ColdViscosity, ColdConductivity)
         'rychlosti proudění
-        Exchanger.HotVelocity = Mq47Pb(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
-        Exchanger.ColdVelocity = Mq47Pb(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        Exchanger.HotVelocity = CalculateTubeVelocity(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        Exchanger.ColdVelocity = CalculateTubeVelocity(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
         'Reynoldsova čísla
-        HotReynolds = r5L8Xg(HotDensity, Exchanger.HotVelocity, Exchanger.TubeDiameter, Exchanger.HotViscosity)
-        ColdReynolds = r5L8Xg(ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeDiameter, ColdViscosity)
+        HotReynolds = CalculateReynolds(HotDensity, Exchanger.HotVelocity, Exchanger.TubeDiameter, Exchanger.HotViscosity)
+        ColdReynolds = CalculateReynolds(ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeDiameter, ColdViscosity)
         'Nusseltova čísla
-        HotNusselt = c8P4Fk(HotReynolds, Exchanger.HotPrandtl)
-        ColdNusselt = c8P4Fk(ColdReynolds, Exchanger.ColdPrandtl)
+        HotNusselt = CalculateNusselt(HotReynolds, Exchanger.HotPrandtl)
+        ColdNusselt = CalculateNusselt(ColdReynolds, Exchanger.ColdPrandtl)
         'součinitele přestupu tepla
-        Exchanger.HotFilmCoefficient = Qq9n4J(HotNusselt, HotConductivity, Exchanger.TubeDiameter)
-        Exchanger.ColdFilmCoefficient = Qq9n4J(ColdNusselt, ColdConductivity, Exchanger.TubeDiameter)
+        Exchanger.HotFilmCoefficient = CalculateFilmCoefficient(HotNusselt, HotConductivity, Exchanger.TubeDiameter)
+        Exchanger.ColdFilmCoefficient = CalculateFilmCoefficient(ColdNusselt, ColdConductivity, Exchanger.TubeDiameter)
         'střední logaritmický teplotní rozdíl a opravný faktor
-        Exchanger.LogMeanTemperatureDifference = b2G1Qd()
-        Exchanger.CorrectionFactor = q2FTr3()
+        Exchanger.LogMeanTemperatureDifference = CalculateLogMeanTemperatureDifference()
+        Exchanger.CorrectionFactor = CalculateCorrectionFactor()
         'tepelný výkon
-        Exchanger.Duty = q5B8Af()
-        Gs68Ak() 'součinitel prostupu tepla [W/m2.K]
+        Exchanger.Duty = CalculateDuty()
+        UpdateOverallCoefficient() 'součinitel prostupu tepla [W/m2.K]
     End Sub
 
     ''' <summary>
@@ -110,7 +110,7 @@ Partial Public Class Ws14C
     ''' <param name="heatCapacity">měrná tepelná kapacita</param>
     ''' <param name="viscosity">dynamická viskozita</param>
     ''' <param name="conductivity">tepelná vodivost</param>
-    Private Function Tw3c1E(ByVal heatCapacity As Double, ByVal viscosity As Double, ByVal conductivity As Double) As Double
+    Private Function CalculatePrandtl(ByVal heatCapacity As Double, ByVal viscosity As Double, ByVal conductivity As Double) As Double
         Return heatCapacity * viscosity / conductivity
     End Function
 
@@ -121,19 +121,19 @@ Partial Public Class Ws14C
     ''' <param name="density">hustota</param>
     ''' <param name="tubeCount">počet trubek</param>
     ''' <param name="diameter">průměr trubky</param>
-    Private Function Mq47Pb(ByVal massFlow As Double, ByVal density As Double, ByVal tubeCount As Integer, ByVal diameter As Double) As Double
+    Private Function CalculateTubeVelocity(ByVal massFlow As Double, ByVal density As Double, ByVal tubeCount As Integer, ByVal diameter As Double) As Double
         ' Velocity is volume flow over total tube cross-section; 1 kg/s, 1000 kg/m3, 10 tubes of
         ' 0.02 m gives about 0.318 m/s.
         Return massFlow / density / (tubeCount * (Pi * Math.Pow(diameter, 2)) / 4)
     End Function
 
     'Reynoldsovo číslo
-    Private Function r5L8Xg(ByVal density As Double, ByVal velocity As Double, ByVal diameter As Double, ByVal viscosity As Double) As Double
+    Private Function CalculateReynolds(ByVal density As Double, ByVal velocity As Double, ByVal diameter As Double, ByVal viscosity As Double) As Double
         Return density * velocity * diameter / viscosity
     End Function
 
     'Nusseltovo číslo
-    Private Function c8P4Fk(ByVal reynolds As Double, ByVal prandtl As Double) As Double
+    Private Function CalculateNusselt(ByVal reynolds As Double, ByVal prandtl As Double) As Double
         Dim nusselt As Double
         ' Below Reynolds 2300 the laminar constant 3.66 applies; above, the Dittus–Boelter form
         ' with Prandtl exponent 0.4.
@@ -146,12 +146,12 @@ Partial Public Class Ws14C
     End Function
 
     'součinitel přestupu tepla
-    Private Function Qq9n4J(ByVal nusselt As Double, ByVal conductivity As Double, ByVal diameter As Double) As Double
+    Private Function CalculateFilmCoefficient(ByVal nusselt As Double, ByVal conductivity As Double, ByVal diameter As Double) As Double
         Return nusselt * conductivity / diameter
     End Function
 
     'střední logaritmický teplotní rozdíl
-    Private Function b2G1Qd() As Double
+    Private Function CalculateLogMeanTemperatureDifference() As Double
         Dim result As Double
         Dim firstDifference As Double = Exchanger.HotInlet - Exchanger.ColdOutlet
         Dim secondDifference As Double = HotOutlet - ColdInlet
@@ -169,7 +169,7 @@ Partial Public Class Ws14C
 
 
     'opravný faktor teplotního rozdílu
-    Private Function q2FTr3() As Double
+    Private Function CalculateCorrectionFactor() As Double
         Dim result As Double
         ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need Exchanger.HotInlet,
         ' HotOutlet, ColdInlet and Exchanger.ColdOutlet set beforehand.
@@ -191,7 +191,7 @@ Partial Public Class Ws14C
     End Function
 
     'průměrný tepelný výkon obou stran
-    Private Function q5B8Af() As Double
+    Private Function CalculateDuty() As Double
         Dim hotSide As Double = Exchanger.HotMassFlow * HotHeatCapacity * (Exchanger.HotInlet - HotOutlet)
         Dim coldSide As Double = ColdMassFlow * Exchanger.ColdHeatCapacity * (Exchanger.ColdOutlet - ColdInlet)
         ' Duty is the mean of the hot and cold heat balances, so a mismatch between them is split
@@ -199,7 +199,7 @@ Partial Public Class Ws14C
         Return (hotSide + coldSide) / 2
     End Function
 
-    Private Sub Gs68Ak()
+    Private Sub UpdateOverallCoefficient()
         ' The film resistances and FoulingResistance are summed in series, so raising FoulingResistance always lowers Exchanger.OverallCoefficient.
         Dim totalResistance As Double = 1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient + FoulingResistance
         Exchanger.OverallCoefficient = 1 / totalResistance
@@ -214,9 +214,9 @@ Partial Public Class Ws14C
     ''' <param name="length">délka trubek</param>
     ''' <param name="diameter">průměr trubky</param>
     ''' <param name="viscosity">dynamická viskozita</param>
-    Private Function n5LPj6(ByVal massFlow As Double, ByVal density As Double, ByVal velocity As Double, ByVal length As Double, ByVal diameter As Double, ByVal viscosity As Double) As Double
+    Private Function CalculatePressureLoss(ByVal massFlow As Double, ByVal density As Double, ByVal velocity As Double, ByVal length As Double, ByVal diameter As Double, ByVal viscosity As Double) As Double
         Dim pressureLoss As Double
-        Dim reynolds As Double = r5L8Xg(density, velocity, diameter, viscosity)
+        Dim reynolds As Double = CalculateReynolds(density, velocity, diameter, viscosity)
         Dim frictionFactor As Double
         ' Laminar friction is 64/Re, otherwise Blasius; Re 10000 gives 0.0316.
         If reynolds < 2300 Then
@@ -230,9 +230,9 @@ Partial Public Class Ws14C
         Return pressureLoss
     End Function
 
-    Private Sub Rb9s7S()
-        Exchanger.HotPressureLoss = n5LPj6(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
-        Exchanger.ColdPressureLoss = n5LPj6(ColdMassFlow, ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, ColdViscosity)
+    Private Sub UpdatePressureLosses()
+        Exchanger.HotPressureLoss = CalculatePressureLoss(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
+        Exchanger.ColdPressureLoss = CalculatePressureLoss(ColdMassFlow, ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, ColdViscosity)
     End Sub
 
     ''' <summary>
@@ -257,7 +257,7 @@ Partial Public Class Ws14C
     Public Function EvaluateFouling() As Boolean
         Dim cleanCoefficient As Double = 1 / (1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient)
 
-        ' 1/Exchanger.OverallCoefficient already holds the FoulingResistance used in the last Gs68Ak call, so this result tracks the FoulingResistance in
+        ' 1/Exchanger.OverallCoefficient already holds the FoulingResistance used in the last UpdateOverallCoefficient call, so this result tracks the FoulingResistance in
         ' force at that recalculation.
         FoulingResistance = 1 / Exchanger.OverallCoefficient - 1 / cleanCoefficient
 
@@ -298,7 +298,7 @@ Partial Public Class Ws14C
 
             ' Only the two inlets are limited to InletTemperatureLimit; on rejection all four temperatures keep their
             ' previous values.
-            Aa1c4T("Mimo rozsah!")
+            RecordError("Mimo rozsah!")
 
         Else
 
@@ -307,9 +307,9 @@ Partial Public Class Ws14C
             Me.ColdInlet = coldInlet
             Exchanger.ColdOutlet = coldOutlet
 
-            ' Must run before Rb9s7S, which reads the velocities Exchanger.HotVelocity and Exchanger.ColdVelocity set here.
-            Tj6m1C() 'kalkulace výstupu.
-            Rb9s7S() 'tlakové ztráty.
+            ' Must run before UpdatePressureLosses, which reads the velocities Exchanger.HotVelocity and Exchanger.ColdVelocity set here.
+            RecalculateHeatTransfer() 'kalkulace výstupu.
+            UpdatePressureLosses() 'tlakové ztráty.
 
             LastMessage = "Ok"
 
@@ -321,7 +321,7 @@ Partial Public Class Ws14C
     ''' zaznamenej chybu
     ''' </summary>
     ''' <param name="od"></param>
-    Private Sub Aa1c4T(ByVal od As String)
+    Private Sub RecordError(ByVal od As String)
         ErrorLog.Add(String.Format("[{0}] od: {1}", DateTime.Now, od))
         ' Error log keeps the newest 50 entries.
         If ErrorLog.Count > 50 Then ErrorLog.RemoveAt(0)
@@ -333,9 +333,9 @@ Partial Public Class Ws14C
     ''' vypni systém
     ''' </summary>
     Public Sub SwitchOff()
-        ' Shutdown is refused unless Zt12Yp holds; the error is logged and Exchanger.IsSwitchedOff stays unchanged.
-        If Not Zt12Yp() Then
-            Aa1c4T("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
+        ' Shutdown is refused unless IsReady holds; the error is logged and Exchanger.IsSwitchedOff stays unchanged.
+        If Not IsReady() Then
+            RecordError("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
             Exit Sub
         End If
 
@@ -358,7 +358,7 @@ Partial Public Class Ws14C
     ''' <summary>
     ''' je připraven k výpočtu
     ''' </summary>
-    Private Function Zt12Yp() As Boolean
+    Private Function IsReady() As Boolean
         ' Both flows must be at least MinimumFlow, the hot side must cool, the cold side must warm, and area
         ' and Exchanger.OverallCoefficient must be positive.
         Return Exchanger.HotMassFlow >= MinimumFlow AndAlso ColdMassFlow >= MinimumFlow AndAlso Exchanger.HotInlet > HotOutlet AndAlso Exchanger.ColdOutlet > ColdInlet AndAlso HeatTransferArea > 0 AndAlso Exchanger.OverallCoefficient > 0
@@ -391,7 +391,7 @@ Partial Public Class Ws14C
         Me.ColdViscosity = coldViscosity
         Me.HotConductivity = hotConductivity
         Me.ColdConductivity = coldConductivity
-        Tj6m1C() 'kalkulace výstupu.
+        RecalculateHeatTransfer() 'kalkulace výstupu.
     End Sub
 
     ''' <summary>
@@ -482,7 +482,7 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Sub RestartEfficiencyHistory()
         EfficiencyHistory.Clear()
-        Pt28W()
+        SeedEfficiencyHistory()
         EventLog.Add(String.Format("[Pauza] Mod: Praskméno (Nt4): {0}", DateTime.Now))
     End Sub
 
@@ -492,10 +492,10 @@ Partial Public Class Ws14C
     ''' <param name="value">nová hodnota</param>
     Public Sub SetShellHydraulicDiameter(ByVal value As Double)
         ' Value must lie in (0, Exchanger.ShellDiameter]; otherwise ShellHydraulicDiameter is left unchanged.
-        If value <= 0 Or value > Exchanger.ShellDiameter Then Aa1c4T(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
+        If value <= 0 Or value > Exchanger.ShellDiameter Then RecordError(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
         ShellHydraulicDiameter = value
-        Tj6m1C() 'kalkulace výstupu.
+        RecalculateHeatTransfer() 'kalkulace výstupu.
 
         EventLog.Add(String.Format("[End] Kontrola: {0}, Interval: {1}", ShellHydraulicDiameter, DateTime.Now))
 
@@ -504,12 +504,12 @@ Partial Public Class Ws14C
     '//////////////////////////////////////////////////////////////////////////
     '//////////////////////////////////////////////////////////////////////////
 
-    Private Function Co16Nx() As Double
+    Private Function CalculateShellFilmCoefficient() As Double
         ' Flow area is π/4 times (Exchanger.ShellDiameter² − Exchanger.TubeCount·Exchanger.TubeDiameter²), and ShellHydraulicDiameter is used as the diameter for Reynolds and
         ' Nusselt.
         Dim velocity As Double = ColdMassFlow / (ColdDensity * (Math.Pow(Exchanger.ShellDiameter, 2) - Exchanger.TubeCount * Math.Pow(Exchanger.TubeDiameter, 2)) * Pi / 4)
-        Dim reynolds As Double = r5L8Xg(ColdDensity, velocity, ShellHydraulicDiameter, ColdViscosity)
-        Dim nusselt As Double = c8P4Fk(reynolds, Exchanger.ColdPrandtl)
+        Dim reynolds As Double = CalculateReynolds(ColdDensity, velocity, ShellHydraulicDiameter, ColdViscosity)
+        Dim nusselt As Double = CalculateNusselt(reynolds, Exchanger.ColdPrandtl)
         Return nusselt * ColdConductivity / ShellHydraulicDiameter
     End Function
 
@@ -522,7 +522,7 @@ Partial Public Class Ws14C
     Public Sub SetTubeGeometry(ByVal tubeCount As Integer, ByVal diameter As Double, ByVal length As Double)
         ' Any non-positive value rejects the whole call and keeps the old geometry.
         If tubeCount <= 0 Or diameter <= 0 Or length <= 0 Then
-            Aa1c4T("")
+            RecordError("")
         Else
             Exchanger.TubeCount = tubeCount
             Exchanger.TubeDiameter = diameter
@@ -530,7 +530,7 @@ Partial Public Class Ws14C
             ' Area is n·π·d·l; 10 tubes of 0.02 m by 2 m give about 1.257 m2.
             HeatTransferArea = Exchanger.TubeCount * Pi * Exchanger.TubeDiameter * Exchanger.TubeLength
 
-            Tj6m1C() 'kalkulace výstupu.
+            RecalculateHeatTransfer() 'kalkulace výstupu.
             EventLog.Add(String.Format("", DateTime.Now))
         End If
     End Sub
