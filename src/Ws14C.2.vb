@@ -4,23 +4,22 @@ Partial Public Class Ws14C
 
     Public Function CalculateEffectiveness() As Double 'calculated
 
-        Dim solidMaxFlow As Double
-        Dim hydraulicMaxFlow As Double
-        Dim max As Double
-        Dim result As Double
+        Dim hotCapacityRate As Double
+        Dim coldCapacityRate As Double
+        Dim minCapacityRate As Double
+        Dim maximumDuty As Double
 
         ' The same min-of-two-limits formula appears in CalculateNtu and CalculateMaximumDuty, so a change here must
         ' be made in all three.
-        solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
-        hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
-        'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
-        max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        'solids amout outFlow
-        result = max * (Exchanger.HotInlet - ColdInlet)
+        hotCapacityRate = Exchanger.HotMassFlow * HotHeatCapacity
+        coldCapacityRate = ColdMassFlow * Exchanger.ColdHeatCapacity
+        'minCapacityRate is the minimum between hotCapacityRate and coldCapacityRate
+        minCapacityRate = Math.Min(hotCapacityRate, coldCapacityRate)
+        maximumDuty = minCapacityRate * (Exchanger.HotInlet - ColdInlet)
         ' Only a zero divisor is caught. It is zero when Exchanger.HotInlet equals ColdInlet or either flow limit is
-        ' zero, for example after StopFlows, and the result is then 0 instead of infinity.
-        If result <> 0 Then
-            Return Exchanger.Duty / result
+        ' zero, for example after StopFlows, and the maximum duty is then 0 instead of infinity.
+        If maximumDuty <> 0 Then
+            Return Exchanger.Duty / maximumDuty
         End If
         Return 0
     End Function
@@ -60,34 +59,31 @@ Partial Public Class Ws14C
 
         sb.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716671306, Nothing, 7))
         sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671346, Nothing, 1), EventLog.Count))
-        For Each dd As String In EventLog
-            sb.AppendLine(dd)
+        For Each entry As String In EventLog
+            sb.AppendLine(entry)
         Next
         Return sb.ToString
     End Function
     Public Function CalculateNtu() As Double
 
-        Dim solidMaxFlow As Double
-        Dim hydraulicMaxFlow As Double
-        Dim max As Double
+        Dim hotCapacityRate As Double
+        Dim coldCapacityRate As Double
+        Dim minCapacityRate As Double
 
-        'outFlow can be limited by:
-        'solidMaxFlow   = updatedConcentration * sludgeIn
-        solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
-        'hydraulicMaxFlow   = overflow rate * thickIn
-        hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
-        'outFlow is the minimum between solidMaxFlow and hydraulicMaxFlow
-        max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        Return Exchanger.OverallCoefficient * HeatTransferArea / max
+        hotCapacityRate = Exchanger.HotMassFlow * HotHeatCapacity
+        coldCapacityRate = ColdMassFlow * Exchanger.ColdHeatCapacity
+        'minCapacityRate is the minimum between hotCapacityRate and coldCapacityRate
+        minCapacityRate = Math.Min(hotCapacityRate, coldCapacityRate)
+        Return Exchanger.OverallCoefficient * HeatTransferArea / minCapacityRate
     End Function
-    Public Sub SetOperatingMode(ByVal sludgeType As String)
+    Public Sub SetOperatingMode(ByVal mode As String)
 
-        If String.IsNullOrEmpty(sludgeType) Then
+        If String.IsNullOrEmpty(mode) Then
             RecordError(c5N3Fd.t9P6My.Gx29Rn(1716671329, Nothing, 7))
             Return
         End If
 
-        OperatingMode = sludgeType
+        OperatingMode = mode
 
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, "«"c, 72482332), OperatingMode, DateTime.Now))
 
@@ -98,14 +94,14 @@ Partial Public Class Ws14C
         Return (HotOutlet < Exchanger.ColdOutlet)
 
     End Function
-    Public Sub SetShellDiameter(ByVal concentration As Double)
+    Public Sub SetShellDiameter(ByVal shellDiameter As Double)
 
-        If concentration <= 0 Or concentration < Exchanger.TubeDiameter * Exchanger.TubeCount Then
+        If shellDiameter <= 0 Or shellDiameter < Exchanger.TubeDiameter * Exchanger.TubeCount Then
             RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ù"c, 72482381))
             Return
         Else
 
-            Exchanger.ShellDiameter = concentration
+            Exchanger.ShellDiameter = shellDiameter
             RecalculateHeatTransfer()
             EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658950735, 3), Exchanger.ShellDiameter, DateTime.Now))
 
@@ -165,8 +161,8 @@ Partial Public Class Ws14C
     End Function
     Public Sub TryRaiseCoefficientAndArea()
 
-        Dim tempRangeHi As Double = Exchanger.OverallCoefficient
-        Dim tempTheta As Double = HeatTransferArea
+        Dim savedCoefficient As Double = Exchanger.OverallCoefficient
+        Dim savedArea As Double = HeatTransferArea
 
         ' The originals are saved first so they can be restored if the depth check below fails.
         Exchanger.OverallCoefficient *= 1.1
@@ -176,8 +172,8 @@ Partial Public Class Ws14C
 
         If Exchanger.Efficiency > Exchanger.DesignEfficiency * 1.2 Then
             'depth control
-            Exchanger.OverallCoefficient = tempRangeHi
-            HeatTransferArea = tempTheta
+            Exchanger.OverallCoefficient = savedCoefficient
+            HeatTransferArea = savedArea
             RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
         Else
             EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 6, Nothing, 1371688238), DateTime.Now))
@@ -203,8 +199,8 @@ Partial Public Class Ws14C
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13L, 658950898, 1))
 
-        For Each dd As KeyValuePair(Of Integer, Double) In Exchanger.TemperatureProfile
-            sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "5"c, 72482688), dd.Key, dd.Value))
+        For Each point As KeyValuePair(Of Integer, Double) In Exchanger.TemperatureProfile
+            sb.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "5"c, 72482688), point.Key, point.Value))
         Next
 
         Return sb.ToString
@@ -221,16 +217,16 @@ Partial Public Class Ws14C
         Return sandDepth + compactionDepth + ageing
 
     End Function
-    Public Sub SetMassFlows(ByVal solidVelocity As Double, ByVal overflowRate As Double)
+    Public Sub SetMassFlows(ByVal hotMassFlow As Double, ByVal coldMassFlow As Double)
 
         ' The limit value 0.01 itself is accepted.
-        If solidVelocity < MinimumFlow Or overflowRate < MinimumFlow Then
-            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "ª"c, 72482715)) ' Very low velocities (<0.01 m/s) are not accepted
+        If hotMassFlow < MinimumFlow Or coldMassFlow < MinimumFlow Then
+            RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "ª"c, 72482715)) ' Very low mass flows (<0.01 kg/s) are not accepted
             Return
         End If
 
-        Exchanger.HotMassFlow = solidVelocity
-        ColdMassFlow = overflowRate
+        Exchanger.HotMassFlow = hotMassFlow
+        Me.ColdMassFlow = coldMassFlow
         RecalculateHeatTransfer()
         UpdatePressureLosses()
         EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670713, Nothing, 2), DateTime.Now))
@@ -238,14 +234,14 @@ Partial Public Class Ws14C
     End Sub
     Public Function CalculateMaximumDuty() As Double
 
-        Dim solidMaxFlow As Double
-        Dim hydraulicMaxFlow As Double
-        Dim max As Double
+        Dim hotCapacityRate As Double
+        Dim coldCapacityRate As Double
+        Dim minCapacityRate As Double
 
-        solidMaxFlow = Exchanger.HotMassFlow * HotHeatCapacity
-        hydraulicMaxFlow = ColdMassFlow * Exchanger.ColdHeatCapacity
-        max = Math.Min(solidMaxFlow, hydraulicMaxFlow)
-        Return max * (Exchanger.HotInlet - ColdInlet)
+        hotCapacityRate = Exchanger.HotMassFlow * HotHeatCapacity
+        coldCapacityRate = ColdMassFlow * Exchanger.ColdHeatCapacity
+        minCapacityRate = Math.Min(hotCapacityRate, coldCapacityRate)
+        Return minCapacityRate * (Exchanger.HotInlet - ColdInlet)
 
     End Function
     Public Sub StopFlows()
@@ -264,14 +260,14 @@ Partial Public Class Ws14C
         Return (Math.Abs(Exchanger.Efficiency - Exchanger.DesignEfficiency) / Exchanger.DesignEfficiency * 100)
 
     End Function
-    Public Sub SetDesignEfficiency(ByVal solidPercent As Double)
+    Public Sub SetDesignEfficiency(ByVal designEfficiency As Double)
 
-        If solidPercent <= 0 Or solidPercent > 1 Then
-            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716670720, Nothing, 6)) ' Feasible values (0 - 1] for solid percent of ithicker
+        If designEfficiency <= 0 Or designEfficiency > 1 Then
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716670720, Nothing, 6)) ' Feasible values (0 - 1] for the design efficiency
             Return
         End If
 
-        Exchanger.DesignEfficiency = solidPercent
+        Exchanger.DesignEfficiency = designEfficiency
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(1, 2, 440081775), Exchanger.DesignEfficiency, DateTime.Now))
 
     End Sub
@@ -286,8 +282,8 @@ Partial Public Class Ws14C
 
         sb.AppendLine(c5N3Fd.t9P6My.Gx29Rn(1716670758, Nothing, 4))
         sb.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670802, Nothing, 5), ErrorLog.Count))
-        For Each dd As String In ErrorLog
-            sb.AppendLine(dd)
+        For Each entry As String In ErrorLog
+            sb.AppendLine(entry)
         Next
         Return sb.ToString
     End Function
@@ -318,16 +314,16 @@ Partial Public Class Ws14C
     End Function
     Public Function GetRiskLevel() As Integer
 
-        Dim Qnt As Double = EvaluateFoulingDegree()
+        Dim foulingDegree As Double = EvaluateFoulingDegree()
 
         ' Exactly 0.8, 0.5 or 0.3 falls to the next class, and 0.3 or less returns 4.
-        If Qnt > 0.8 Then
+        If foulingDegree > 0.8 Then
             Return 1
 
-        ElseIf Qnt > 0.5 Then
+        ElseIf foulingDegree > 0.5 Then
             Return 2
 
-        ElseIf Qnt > 0.3 Then
+        ElseIf foulingDegree > 0.3 Then
             Return 3
 
         End If
@@ -335,15 +331,15 @@ Partial Public Class Ws14C
         Return 4
 
     End Function
-    Public Sub SetHeatTransferArea(ByVal flowRate As Double)
+    Public Sub SetHeatTransferArea(ByVal area As Double)
 
         ' HeatTransferArea keeps its old value on rejection, and FoulingResistancePerArea divides by HeatTransferArea.
-        If flowRate <= 0 Then
-            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Flowrate cannot be equal to or less than zero
+        If area <= 0 Then
+            RecordError(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Area cannot be equal to or less than zero
             Return
         End If
 
-        HeatTransferArea = flowRate
+        HeatTransferArea = area
         RecalculateHeatTransfer()
         EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, "ñ"c, 72481254), HeatTransferArea, DateTime.Now))
 
