@@ -21,10 +21,10 @@ Partial Public Class Ws14C
     End Function
     Public Function CalculateShellPressureLoss() As Double
 
-        Dim factor = ColdMassFlow / (ColdDensity * (Exchanger.ShellDiameter ^ 2 - Exchanger.TubeCount * Exchanger.TubeDiameter ^ 2) * Pi / 4)
+        Dim velocity = ColdMassFlow / (ColdDensity * (Exchanger.ShellDiameter ^ 2 - Exchanger.TubeCount * Exchanger.TubeDiameter ^ 2) * Pi / 4)
 
 
-        Return CalculatePressureLoss(ColdMassFlow, ColdDensity, factor, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
+        Return CalculatePressureLoss(ColdMassFlow, ColdDensity, velocity, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
     End Function
     Public Sub SetOverallCoefficient(value As Double)
 
@@ -139,13 +139,13 @@ Partial Public Class Ws14C
     End Function
     Public Function CheckOperatingLimits() As Boolean
 
-        Dim reactivityOk = Exchanger.Efficiency >= b
+        Dim efficiencyOk = Exchanger.Efficiency >= b
         ' Strict comparison, so FoulingResistance equal to FoulingResistanceLimit fails this check while EvaluateStatus does not flag it.
-        Dim radiationOk = FoulingResistance < FoulingResistanceLimit
-        Dim stressOk As Boolean = Exchanger.HotPressureLoss < 100000 AndAlso Exchanger.ColdPressureLoss < 100000
+        Dim foulingOk = FoulingResistance < FoulingResistanceLimit
+        Dim pressureLossOk As Boolean = Exchanger.HotPressureLoss < 100000 AndAlso Exchanger.ColdPressureLoss < 100000
 
 
-        If reactivityOk AndAlso radiationOk AndAlso stressOk Then
+        If efficiencyOk AndAlso foulingOk AndAlso pressureLossOk Then
             LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951570, 4)
 
 
