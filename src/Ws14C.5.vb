@@ -16,7 +16,7 @@ Partial Public Class Ws14C
         Dim baseline As Double() = Enumerable.Repeat(FoulingResistance, length).ToArray()
         Dim target As Double() = Enumerable.Repeat(Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss, length).ToArray()
 
-        Dim metric As New m4S1H(Of Double(), Double(), Double)(
+        Dim metric As New Func(Of Double(), Double(), Double)(
             Function(values, references)
                 Dim total As Double = 0
                 ' Root-mean-square gap: observed {1, 3} against {2, 2} gives sqrt((1 + 1) / 2) =
@@ -199,7 +199,7 @@ Partial Public Class Ws14C
     Public Sub ApplyOperatingMode()
         Dim mode As String = OperatingMode
         Select Case mode
-            Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(x8C2W(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
+            Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Func(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
                 SetMassFlows(Exchanger.HotMassFlow * 1.1, ColdMassFlow * 1.1)
                 RecordEfficiencyAndFouling()
                 RecordCleaning()

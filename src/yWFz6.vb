@@ -110,6 +110,4 @@ Public Class t5J8Bw
     End Property
 End Class
 
-Public Delegate Function m4S1H(Of T1, T2, TResult)(first As T1, second As T2) As TResult
-
 Public Delegate Function x8C2W(Of T, TResult)(item As T) As TResult
