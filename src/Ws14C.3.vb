@@ -6,33 +6,33 @@ Partial Public Class Ws14C
 
         Dim builder As New Text.StringBuilder
         builder.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(s9Z5X.Yq5x9.i9ECz), 1, Nothing, 1371687674))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.c7XRb4), 1, Nothing, 1371687553), Exchanger.IsSwitchedOff))
-        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), LastMessage))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), Exchanger.Efficiency))
-        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672220, Nothing, 7), FoulingResistance))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.c7XRb4), 1, Nothing, 1371687553), exchanger.IsSwitchedOff))
+        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), lastMessage))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), exchanger.Efficiency))
+        builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672220, Nothing, 7), foulingResistance))
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(7, ChrW(&H15), 72481233), GetRiskLevel()))
-        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), Exchanger.PredictedLimitDate))
+        builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(13, 4, 440080420), exchanger.PredictedLimitDate))
         Return builder.ToString
     End Function
     Public Function CalculateHotPressureLoss() As Double
 
 
-        Return CalculatePressureLoss(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
+        Return CalculatePressureLoss(exchanger.HotMassFlow, hotDensity, exchanger.HotVelocity, exchanger.TubeLength, exchanger.TubeDiameter, exchanger.HotViscosity)
     End Function
     Public Function CalculateShellPressureLoss() As Double
 
-        Dim velocity = ColdMassFlow / (ColdDensity * (Exchanger.ShellDiameter ^ 2 - Exchanger.TubeCount * Exchanger.TubeDiameter ^ 2) * Pi / 4)
+        Dim velocity = coldMassFlow / (coldDensity * (exchanger.ShellDiameter ^ 2 - exchanger.TubeCount * exchanger.TubeDiameter ^ 2) * Pi / 4)
 
 
-        Return CalculatePressureLoss(ColdMassFlow, ColdDensity, velocity, Exchanger.ShellDiameter, ShellHydraulicDiameter, ColdViscosity)
+        Return CalculatePressureLoss(coldMassFlow, coldDensity, velocity, exchanger.ShellDiameter, shellHydraulicDiameter, coldViscosity)
     End Function
     Public Sub SetOverallCoefficient(value As Double)
 
         If value <= 0 Then
             RecordError(c5N3Fd.t9P6My.Gx29Rn(1716672202, Nothing, 8))
         Else
-            Exchanger.OverallCoefficient = value
-            EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), Exchanger.OverallCoefficient, DateTime.Now))
+            exchanger.OverallCoefficient = value
+            eventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440081592), exchanger.OverallCoefficient, DateTime.Now))
         End If
     End Sub
     Public Function MeanEfficiencyChange() As Double
@@ -40,53 +40,53 @@ Partial Public Class Ws14C
 
         ' With fewer than two samples there is no difference to average, so the trend is reported
         ' as zero.
-        If EfficiencyHistory.Count < 2 Then Return 0.0
+        If efficiencyHistory.Count < 2 Then Return 0.0
 
         Dim differences = New List(Of Double)()
         ' The average of consecutive differences equals (last - first) / (count - 1). For samples
         ' 1, 3, 6 the differences are 2 and 3, giving 2.5.
-        For index As Integer = 1 To EfficiencyHistory.Count - 1
-            differences.Add(EfficiencyHistory(index) - EfficiencyHistory(index - 1))
+        For index As Integer = 1 To efficiencyHistory.Count - 1
+            differences.Add(efficiencyHistory(index) - efficiencyHistory(index - 1))
         Next
         Return differences.Average()
     End Function
     Public Sub CheckFoulingRate()
 
-        Dim ratio = FoulingResistance / OperatingHours
+        Dim ratio = foulingResistance / operatingHours
 
         Dim aboveLimit As Boolean = ratio > 0.00000022831050228310502
         If aboveLimit Then
-            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(21, 4, 440081536)
+            lastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(21, 4, 440081536)
 
         Else
-            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "="c, 72481339)
+            lastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "="c, 72481339)
         End If
 
 
-        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "%"c, 72481303), DateTime.Now))
+        eventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "%"c, 72481303), DateTime.Now))
     End Sub
     Public Function k3Q1Zx() As Double
 
         ' The log count stops counting once it reaches 50 entries. From then on the log term adds
         ' nothing, and with an empty log it adds the full 20 points.
-        Dim logFactor = Math.Min(1.0, ErrorLog.Count / 50.0)
-        Dim stability = Exchanger.Efficiency / Exchanger.DesignEfficiency ' Factor de estabilidad
-        Dim radiation = 1 - FoulingResistance / FoulingResistanceLimit ' Factor de radiación
+        Dim logFactor = Math.Min(1.0, errorLog.Count / 50.0)
+        Dim stability = exchanger.Efficiency / exchanger.DesignEfficiency ' Factor de estabilidad
+        Dim radiation = 1 - foulingResistance / FoulingResistanceLimit ' Factor de radiación
         ' The weights 0.5, 0.3 and 0.2 sum to 1. Factors of 1, 1 and an empty log therefore give
         ' exactly 100.
         Return (stability * 0.5 + radiation * 0.3 + (1 - logFactor) * 0.2) * 100.0
     End Function
     Public Sub SetFoulingResistance(value As Double)
 
-        ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves FoulingResistance unchanged and skips
+        ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves foulingResistance unchanged and skips
         ' UpdateOverallCoefficient.
         If value < 0 Or value > FoulingResistanceLimit Then
             RecordError(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(27, 4, 440082279))
         Else
-            FoulingResistance = value
+            foulingResistance = value
             UpdateOverallCoefficient()
 
-            EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951340, 5), FoulingResistance, DateTime.Now))
+            eventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951340, 5), foulingResistance, DateTime.Now))
         End If
     End Sub
     Public Function Ai13Wb() As Integer
@@ -100,22 +100,22 @@ Partial Public Class Ws14C
     Public Sub RestoreCleanState()
 
 
-        ' Efficiency and FoulingResistance are set before UpdateOverallCoefficient runs, so it works with the restored values.
-        Exchanger.Efficiency = Exchanger.DesignEfficiency
-        FoulingResistance = 0.0001
+        ' Efficiency and foulingResistance are set before UpdateOverallCoefficient runs, so it works with the restored values.
+        exchanger.Efficiency = exchanger.DesignEfficiency
+        foulingResistance = 0.0001
         UpdateOverallCoefficient()
 
-        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951376, 0), DateTime.Now))
-        LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(3L, 658951408, 3)
+        eventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658951376, 0), DateTime.Now))
+        lastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(3L, 658951408, 3)
 
 
     End Sub
     Public Function b0Y5Rz() As Double
 
-        Dim stability = Exchanger.Efficiency / Exchanger.DesignEfficiency ' Factor de estabilidad
-        Dim radiation = 1 - FoulingResistance / FoulingResistanceLimit ' Factor de radiación
-        ' The stress factor reaches 0 when Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss totals 100000 and goes negative above that.
-        Dim stress = 1 - (Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss) / 100000.0 ' Factor de estrés
+        Dim stability = exchanger.Efficiency / exchanger.DesignEfficiency ' Factor de estabilidad
+        Dim radiation = 1 - foulingResistance / FoulingResistanceLimit ' Factor de radiación
+        ' The stress factor reaches 0 when exchanger.HotPressureLoss + exchanger.ColdPressureLoss totals 100000 and goes negative above that.
+        Dim stress = 1 - (exchanger.HotPressureLoss + exchanger.ColdPressureLoss) / 100000.0 ' Factor de estrés
 
         Return (stability * 0.5 + radiation * 0.3 + stress * 0.2) * 100.0 ' Porcentaje
     End Function
@@ -125,28 +125,28 @@ Partial Public Class Ws14C
         builder.AppendLine(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2L, 658951497, 4))
 
 
-        For index As Integer = 0 To EfficiencyHistory.Count - 1
-            builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672333, Nothing, 2), index + 1, EfficiencyHistory(index)))
+        For index As Integer = 0 To efficiencyHistory.Count - 1
+            builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672333, Nothing, 2), index + 1, efficiencyHistory(index)))
         Next
 
         Return builder.ToString
     End Function
     Public Function t7BTf0() As Double
 
-        Dim nominal = Exchanger.Duty * OperatingHours * 0.0001
-        Dim decay = z4DQt3() * (OperatingHours / (24 * 365))
+        Dim nominal = exchanger.Duty * operatingHours * 0.0001
+        Dim decay = z4DQt3() * (operatingHours / (24 * 365))
         Return nominal + decay
     End Function
     Public Function CheckOperatingLimits() As Boolean
 
-        Dim efficiencyOk = Exchanger.Efficiency >= b
-        ' Strict comparison, so FoulingResistance equal to FoulingResistanceLimit fails this check while EvaluateStatus does not flag it.
-        Dim foulingOk = FoulingResistance < FoulingResistanceLimit
-        Dim pressureLossOk As Boolean = Exchanger.HotPressureLoss < 100000 AndAlso Exchanger.ColdPressureLoss < 100000
+        Dim efficiencyOk = exchanger.Efficiency >= b
+        ' Strict comparison, so foulingResistance equal to FoulingResistanceLimit fails this check while EvaluateStatus does not flag it.
+        Dim foulingOk = foulingResistance < FoulingResistanceLimit
+        Dim pressureLossOk As Boolean = exchanger.HotPressureLoss < 100000 AndAlso exchanger.ColdPressureLoss < 100000
 
 
         If efficiencyOk AndAlso foulingOk AndAlso pressureLossOk Then
-            LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951570, 4)
+            lastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658951570, 4)
 
 
             Return True
@@ -158,52 +158,52 @@ Partial Public Class Ws14C
     End Function
     Public Function CoefficientRatioToClean() As Double
 
-        Dim radiative = 1 / Exchanger.HotFilmCoefficient
-        Dim convective = 1 / Exchanger.ColdFilmCoefficient
+        Dim radiative = 1 / exchanger.HotFilmCoefficient
+        Dim convective = 1 / exchanger.ColdFilmCoefficient
         ' Combines both terms as HotFilmCoefficient*ColdFilmCoefficient/(HotFilmCoefficient+ColdFilmCoefficient). For 2 and 2 the result is 1.
         Dim combined = 1 / (radiative + convective)
-        Return Exchanger.OverallCoefficient / combined
+        Return exchanger.OverallCoefficient / combined
     End Function
     Public Sub LogEvent(message As String)
 
-        EventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670981, Nothing, 1), DateTime.Now, message))
+        eventLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670981, Nothing, 1), DateTime.Now, message))
 
 
         ' Mantener el log manejable
-        If EventLog.Count > 100 Then
-            EventLog.RemoveAt(0)
+        If eventLog.Count > 100 Then
+            eventLog.RemoveAt(0)
         End If
     End Sub
     Public Function MeanCentralEfficiencyChange() As Double
 
         ' Central differences need a sample on each side, so at least three samples are required.
-        If EfficiencyHistory.Count < 3 Then Return 0.0
+        If efficiencyHistory.Count < 3 Then Return 0.0
 
         Dim total = 0.0
         ' For samples 1, 2, 4, 7 the terms are (4-1)/2 = 1.5 and (7-2)/2 = 2.5, so the result is 4
         ' / 2 = 2.
-        For index As Integer = 2 To EfficiencyHistory.Count - 1
-            total += (EfficiencyHistory(index) - EfficiencyHistory(index - 2)) / 2.0
+        For index As Integer = 2 To efficiencyHistory.Count - 1
+            total += (efficiencyHistory(index) - efficiencyHistory(index - 2)) / 2.0
         Next
-        Return total / (EfficiencyHistory.Count - 2)
+        Return total / (efficiencyHistory.Count - 2)
     End Function
 
     Public Sub ScaleUpExchanger()
 
-        ' ShellHydraulicDiameter and Exchanger.TubeDiameter are read only after TryRaiseCoefficientAndArea returns.
+        ' shellHydraulicDiameter and exchanger.TubeDiameter are read only after TryRaiseCoefficientAndArea returns.
         TryRaiseCoefficientAndArea()
-        SetShellHydraulicDiameter(ShellHydraulicDiameter * 1.05)
-        SetTubeGeometry(Exchanger.TubeCount, Exchanger.TubeDiameter * 1.02, Exchanger.TubeLength)
-        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082419), DateTime.Now))
-        LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(24, 6, 440082357)
+        SetShellHydraulicDiameter(shellHydraulicDiameter * 1.05)
+        SetTubeGeometry(exchanger.TubeCount, exchanger.TubeDiameter * 1.02, exchanger.TubeLength)
+        eventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082419), DateTime.Now))
+        lastMessage = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(24, 6, 440082357)
     End Sub
     Public Function CoefficientLossPercent() As Double
 
-        Dim radiative = 1 / Exchanger.HotFilmCoefficient
-        Dim convective = 1 / Exchanger.ColdFilmCoefficient
+        Dim radiative = 1 / exchanger.HotFilmCoefficient
+        Dim convective = 1 / exchanger.ColdFilmCoefficient
         Dim combined = 1 / (radiative + convective)
         ' With combined = 1 and OverallCoefficient = 0.8 this returns 20.
-        Return (combined - Exchanger.OverallCoefficient) / combined * 100.0
+        Return (combined - exchanger.OverallCoefficient) / combined * 100.0
     End Function
     Public Function BuildFullReport() As String
 
@@ -225,67 +225,67 @@ Partial Public Class Ws14C
     Public Function o2NPc3() As Double
 
         ' 40 + 30 + 0.3 * 100 gives a maximum of 100 when every part is ideal.
-        Dim reactivityPart = Exchanger.Efficiency / Exchanger.DesignEfficiency * 40
-        Dim radiationPart = (1 - FoulingResistance / FoulingResistanceLimit) * 30 ' Contribución de la radiación
+        Dim reactivityPart = exchanger.Efficiency / exchanger.DesignEfficiency * 40
+        Dim radiationPart = (1 - foulingResistance / FoulingResistanceLimit) * 30 ' Contribución de la radiación
         Dim stabilityPart = k3Q1Zx() * 0.3 ' Contribución de la estabilidad
         Return reactivityPart + radiationPart + stabilityPart
     End Function
     Public Sub ResetAll()
 
 
-        FoulingResistance = 0.0001
-        Exchanger.Efficiency = Exchanger.DesignEfficiency
-        OperatingHours = 0.0
-        ErrorLog.Clear()
+        foulingResistance = 0.0001
+        exchanger.Efficiency = exchanger.DesignEfficiency
+        operatingHours = 0.0
+        errorLog.Clear()
         ' All three logs are cleared before the reset entry is added, so that entry is not wiped.
-        EventLog.Clear()
-        EfficiencyHistory.Clear()
+        eventLog.Clear()
+        efficiencyHistory.Clear()
 
         SeedEfficiencyHistory()
 
-        LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658951618, 1)
+        lastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658951618, 1)
 
-        EventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Pp1y6(Of ,)), 0, Nothing, 1371687154), DateTime.Now))
+        eventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Pp1y6(Of ,)), 0, Nothing, 1371687154), DateTime.Now))
     End Sub
     Public Function EfficiencyChangePercent() As Double
 
         ' With no samples, the baseline is DesignEfficiency. For DesignEfficiency = 1 and Efficiency = 0.9 this gives -10.
-        Dim previous = If(EfficiencyHistory.Count > 0, EfficiencyHistory.Last(), Exchanger.DesignEfficiency)
-        Dim current = Exchanger.Efficiency
-        Return (current - previous) / Exchanger.DesignEfficiency * 100.0
+        Dim previous = If(efficiencyHistory.Count > 0, efficiencyHistory.Last(), exchanger.DesignEfficiency)
+        Dim current = exchanger.Efficiency
+        Return (current - previous) / exchanger.DesignEfficiency * 100.0
     End Function
     Public Sub EvaluateStatus()
 
         ' The checks run in order and the first failing one sets the state and returns.
-        If Not Exchanger.IsSwitchedOff Then
+        If Not exchanger.IsSwitchedOff Then
 
-            LastMessage = c5N3Fd.t9P6My.Gx29Rn(1716671727, Nothing, 0)
-
-            Exit Sub
-
-        End If
-        If Exchanger.Efficiency < b Then
-
-            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Ò"c, 72479783)
+            lastMessage = c5N3Fd.t9P6My.Gx29Rn(1716671727, Nothing, 0)
 
             Exit Sub
 
         End If
-        If FoulingResistance > FoulingResistanceLimit Then
+        If exchanger.Efficiency < b Then
 
-            LastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951932, 7)
+            lastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Ò"c, 72479783)
+
+            Exit Sub
+
+        End If
+        If foulingResistance > FoulingResistanceLimit Then
+
+            lastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0L, 658951932, 7)
 
             Exit Sub
 
         End If
 
 
-        LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "³"c, 72481831)
+        lastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "³"c, 72481831)
     End Sub
     Public Function Wi30Xd() As Double
 
         Dim count = 0.0
-        For Each entry In EventLog
+        For Each entry In eventLog
             If entry.Contains(c5N3Fd.t9P6My.Gx29Rn(1716671775, Nothing, 1)) Or
                 entry.Contains(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, ChrW(&H9C), 72479804)) Then
                 count += 1.0
@@ -297,7 +297,7 @@ Partial Public Class Ws14C
 
         ' Verificación de balance de energía térmica
         Dim produced = CalculateDuty()
-        Dim expected = Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor
+        Dim expected = exchanger.OverallCoefficient * heatTransferArea * exchanger.LogMeanTemperatureDifference * exchanger.CorrectionFactor
         ' The deviation is relative to the expected value. Produced 105 against expected 100 gives
         ' exactly 0.05, which still counts as balanced.
         Dim deviation = Math.Abs(produced - expected) / expected
@@ -314,28 +314,28 @@ Partial Public Class Ws14C
     Public Function Rd2i0H() As Double
 
         ' The reference is 110% of DesignEfficiency, so Efficiency equal to DesignEfficiency gives about 90.9.
-        Dim limit = Exchanger.DesignEfficiency * 1.1
-        Return Exchanger.Efficiency / limit * 100.0
+        Dim limit = exchanger.DesignEfficiency * 1.1
+        Return exchanger.Efficiency / limit * 100.0
     End Function
     Public Sub LogError(message As String)
 
-        ErrorLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670976, Nothing, 4), DateTime.Now, message))
+        errorLog.Add(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716670976, Nothing, 4), DateTime.Now, message))
 
         ' Mantener el log manejable
-        If ErrorLog.Count > 100 Then
-            ErrorLog.RemoveAt(0)
+        If errorLog.Count > 100 Then
+            errorLog.RemoveAt(0)
         End If
     End Sub
     Public Function Xg56Ee() As Double
 
 
-        Return OperatingHours - Wi30Xd()
+        Return operatingHours - Wi30Xd()
     End Function
     Public Sub UpdatePrognosis()
 
 
-        Exchanger.PredictedLimitDate = PredictLimitDate()
-        EventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), Exchanger.PredictedLimitDate))
+        exchanger.PredictedLimitDate = PredictLimitDate()
+        eventLog.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 1, 440082102), exchanger.PredictedLimitDate))
 
 
     End Sub

@@ -29,7 +29,7 @@ Partial Public Class Ws14C
 
         ' DateTime.Now is local time and is formatted with the current culture, so the same moment
         ' can produce different log text on different machines.
-        EventLog.Add($"System initialized: {DateTime.Now}")
+        eventLog.Add($"System initialized: {DateTime.Now}")
 
     End Sub
 
@@ -56,7 +56,7 @@ Partial Public Class Ws14C
         UpdateEfficiencyTrend()
         UpdateTemperatureProfile()
 
-        EventLog.Add($"Model loaded: {DateTime.Now}")
+        eventLog.Add($"Model loaded: {DateTime.Now}")
 
     End Sub
 
@@ -77,7 +77,7 @@ Partial Public Class Ws14C
         UpdatePrognosis()
         UpdateEfficiencyTrend()
 
-        EventLog.Add($"Model initialized: {DateTime.Now}")
+        eventLog.Add($"Model initialized: {DateTime.Now}")
 
     End Sub
 
@@ -106,7 +106,7 @@ Partial Public Class Ws14C
         ' entry below.
         InitializeModel()
 
-        EventLog.Add($"Detection baseline initialized: {DateTime.Now}")
+        eventLog.Add($"Detection baseline initialized: {DateTime.Now}")
 
     End Sub
 
@@ -127,7 +127,7 @@ Partial Public Class Ws14C
         LogCleaningAge()
         UpdateTemperatureProfile()
 
-        EventLog.Add($"Chronology analysis initialized: {DateTime.Now}")
+        eventLog.Add($"Chronology analysis initialized: {DateTime.Now}")
 
     End Sub
 
@@ -155,7 +155,7 @@ Partial Public Class Ws14C
         UpdateEfficiencyTrend()
         UpdateTemperatureProfile()
 
-        EventLog.Add($"Trend analysis initialized: {DateTime.Now}")
+        eventLog.Add($"Trend analysis initialized: {DateTime.Now}")
 
     End Sub
 
@@ -182,7 +182,7 @@ Partial Public Class Ws14C
         SetUpAssessment()
         InitializeModel()
 
-        EventLog.Add($"Anomaly detection initialized: {DateTime.Now}")
+        eventLog.Add($"Anomaly detection initialized: {DateTime.Now}")
 
     End Sub
 
@@ -204,7 +204,7 @@ Partial Public Class Ws14C
         LogEfficiencyBaseline()
         InitializeModel()
 
-        EventLog.Add($"Outlier detection initialized: {DateTime.Now}")
+        eventLog.Add($"Outlier detection initialized: {DateTime.Now}")
 
     End Sub
 
@@ -223,7 +223,7 @@ Partial Public Class Ws14C
         CheckFoulingRate()
         LogEfficiencyBaseline()
 
-        EventLog.Add($"Temporal analysis configured: {DateTime.Now}")
+        eventLog.Add($"Temporal analysis configured: {DateTime.Now}")
 
     End Sub
 
@@ -250,7 +250,7 @@ Partial Public Class Ws14C
         UpdateTemperatureProfile()
         EstablishBaseline()
 
-        EventLog.Add($"Query processing initialized: {DateTime.Now}")
+        eventLog.Add($"Query processing initialized: {DateTime.Now}")
 
     End Sub
 
@@ -278,7 +278,7 @@ Partial Public Class Ws14C
         SetUpAssessment()
         InitializeQueryProcessing()
 
-        EventLog.Add($"Query handling initialized: {DateTime.Now}")
+        eventLog.Add($"Query handling initialized: {DateTime.Now}")
 
     End Sub
 
@@ -304,7 +304,7 @@ Partial Public Class Ws14C
         UpdateEfficiencyTrend()
         InitializeOutlierDetection()
 
-        EventLog.Add($"Model pipeline initialized: {DateTime.Now}")
+        eventLog.Add($"Model pipeline initialized: {DateTime.Now}")
 
     End Sub
 
@@ -330,24 +330,24 @@ Partial Public Class Ws14C
         InitializeChronology()
         InitializeTrendAnalysis()
 
-        EventLog.Add($"Chronology and trend analysis initialized: {DateTime.Now}")
+        eventLog.Add($"Chronology and trend analysis initialized: {DateTime.Now}")
 
     End Sub
 
     'Report time stamp and data source: the current time and the efficiency readings held
     Private Function ReportTimeAndSource() As String
-        Return $"{DateTime.Now} ({EfficiencyHistory.Count} efficiency readings)"
+        Return $"{DateTime.Now} ({efficiencyHistory.Count} efficiency readings)"
     End Function
 
     'Status: cleaning required when the fouling evaluation (EvaluateFouling) exceeds the limit, plus the last message
     Private Function StatusText() As String
         Dim state As String = If(EvaluateFouling(), "Cleaning required", "In operation")
-        Return $"{state} ({LastMessage})"
+        Return $"{state} ({lastMessage})"
     End Function
 
     'Monitoring status: readings held and days left until the efficiency limit (PredictLimitDate)
     Private Function MonitoringStatusText() As String
-        Return $"{EfficiencyHistory.Count} readings, efficiency limit in {(PredictLimitDate() - DateTime.Now).TotalDays:F0} days"
+        Return $"{efficiencyHistory.Count} readings, efficiency limit in {(PredictLimitDate() - DateTime.Now).TotalDays:F0} days"
     End Function
 
     'Trend: mean efficiency change per reading (MeanEfficiencyChange) and its direction
@@ -363,10 +363,10 @@ Partial Public Class Ws14C
         UpdatePressureLosses()
     End Sub
 
-    'Evaluates fouling against its limit FoulingResistanceLimit (EvaluateFouling reads the resistance the measured duty shows) and logs FoulingResistance
+    'Evaluates fouling against its limit FoulingResistanceLimit (EvaluateFouling reads the resistance the measured duty shows) and logs foulingResistance
     Private Sub LogFoulingEvaluation()
         Dim exceeded As Boolean = EvaluateFouling()
-        EventLog.Add($"Fouling resistance: {FoulingResistance} (limit {FoulingResistanceLimit}, exceeded: {exceeded})")
+        eventLog.Add($"Fouling resistance: {foulingResistance} (limit {FoulingResistanceLimit}, exceeded: {exceeded})")
     End Sub
 
     'Quality rating in percent: 100 less the deviation from design efficiency (EfficiencyDeviationPercent)
@@ -374,47 +374,47 @@ Partial Public Class Ws14C
         Return 100 - EfficiencyDeviationPercent()
     End Function
 
-    'Records the current efficiency (CalculateEfficiency adds it to EfficiencyHistory)
+    'Records the current efficiency (CalculateEfficiency adds it to efficiencyHistory)
     Private Sub RecordEfficiency()
-        EventLog.Add($"Efficiency recorded: {CalculateEfficiency()} (design {Exchanger.DesignEfficiency})")
+        eventLog.Add($"Efficiency recorded: {CalculateEfficiency()} (design {exchanger.DesignEfficiency})")
     End Sub
 
-    'Updates the efficiency trend (FitEfficiencyTrend stores the slope in Exchanger.EfficiencyTrendSlope)
+    'Updates the efficiency trend (FitEfficiencyTrend stores the slope in exchanger.EfficiencyTrendSlope)
     Private Sub UpdateEfficiencyTrend()
-        EventLog.Add($"Efficiency trend: {FitEfficiencyTrend()} per reading")
+        eventLog.Add($"Efficiency trend: {FitEfficiencyTrend()} per reading")
     End Sub
 
     'Rebuilds the temperature profile of both sides (BuildTemperatureProfile)
     Private Sub UpdateTemperatureProfile()
         BuildTemperatureProfile()
-        EventLog.Add($"Temperature profile updated: {Exchanger.TemperatureProfile.Count} points")
+        eventLog.Add($"Temperature profile updated: {exchanger.TemperatureProfile.Count} points")
     End Sub
 
-    'Recalculates the overall heat transfer coefficient from FoulingResistance and compares it with the clean state
+    'Recalculates the overall heat transfer coefficient from foulingResistance and compares it with the clean state
     Private Sub LogOverallCoefficient()
         UpdateOverallCoefficient()
-        EventLog.Add($"Heat transfer coefficient: {Exchanger.OverallCoefficient} W/m2K, {CoefficientRatioToClean()} of clean")
+        eventLog.Add($"Heat transfer coefficient: {exchanger.OverallCoefficient} W/m2K, {CoefficientRatioToClean()} of clean")
     End Sub
 
     'Last score: the newest efficiency reading, or the current efficiency when there is none
     Private Function LastEfficiencyReading() As Double
-        Return If(EfficiencyHistory.Count > 0, EfficiencyHistory.Last(), Exchanger.Efficiency)
+        Return If(efficiencyHistory.Count > 0, efficiencyHistory.Last(), exchanger.Efficiency)
     End Function
 
     'Seeds an empty history with the current efficiency and logs the baseline
     Private Sub LogEfficiencyBaseline()
-        If EfficiencyHistory.Count = 0 Then EfficiencyHistory.Add(Exchanger.Efficiency)
-        EventLog.Add($"Efficiency baseline: {EfficiencyHistory.Average()} from {EfficiencyHistory.Count} readings")
+        If efficiencyHistory.Count = 0 Then efficiencyHistory.Add(exchanger.Efficiency)
+        eventLog.Add($"Efficiency baseline: {efficiencyHistory.Average()} from {efficiencyHistory.Count} readings")
     End Sub
 
     'Checks the energy balance for a bias (CheckEnergyBalance logs a deviation above 5%)
     Private Sub LogEnergyBalance()
-        EventLog.Add($"Energy balance within 5%: {CheckEnergyBalance()}")
+        eventLog.Add($"Energy balance within 5%: {CheckEnergyBalance()}")
     End Sub
 
-    'Logs the days since the last cleaning (Exchanger.LastCleaning) and the OperatingHours
+    'Logs the days since the last cleaning (exchanger.LastCleaning) and the operatingHours
     Private Sub LogCleaningAge()
-        EventLog.Add($"Days since cleaning: {(DateTime.Now - Exchanger.LastCleaning).TotalDays:F1}, operating hours: {OperatingHours}")
+        eventLog.Add($"Days since cleaning: {(DateTime.Now - exchanger.LastCleaning).TotalDays:F1}, operating hours: {operatingHours}")
     End Sub
 
 End Class

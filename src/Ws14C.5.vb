@@ -5,16 +5,16 @@ Partial Public Class Ws14C
 
     Public Function RootMeanSquareDeviations() As Dictionary(Of String, Double)
         Dim result As New Dictionary(Of String, Double)
-        Dim length As Integer = EfficiencyHistory.Count
+        Dim length As Integer = efficiencyHistory.Count
         ' Fewer than 5 readings return an empty dictionary, so callers must not assume the keys
         ' exist.
         If length < 5 Then
             Return result
         End If
 
-        Dim observed As Double() = EfficiencyHistory.ToArray()
-        Dim baseline As Double() = Enumerable.Repeat(FoulingResistance, length).ToArray()
-        Dim target As Double() = Enumerable.Repeat(Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss, length).ToArray()
+        Dim observed As Double() = efficiencyHistory.ToArray()
+        Dim baseline As Double() = Enumerable.Repeat(foulingResistance, length).ToArray()
+        Dim target As Double() = Enumerable.Repeat(exchanger.HotPressureLoss + exchanger.ColdPressureLoss, length).ToArray()
 
         Dim metric As New Func(Of Double(), Double(), Double)(
             Function(values, references)
@@ -39,12 +39,12 @@ Partial Public Class Ws14C
             New Action(AddressOf LogFoulingEvaluation),
             New Action(AddressOf UpdatePrognosis)
             }
-        ' Steps run in order, with a one-second block after each. The first step that leaves Exchanger.Efficiency
+        ' Steps run in order, with a one-second block after each. The first step that leaves exchanger.Efficiency
         ' below 0.48 ends the run, so StopFlows is never reached.
         For Each stepAction In steps
             stepAction.Invoke()
             System.Threading.Thread.Sleep(1000)
-            If Exchanger.Efficiency < 0.48 Then
+            If exchanger.Efficiency < 0.48 Then
                 LogError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "V"c, 72478833))
                 Return
             End If
@@ -56,8 +56,8 @@ Partial Public Class Ws14C
     Public Sub OptimizeOverallCoefficient()
         Dim temperature As Double = 1000
         Dim coolingRate As Double = 0.95
-        Dim current As Double = Exchanger.OverallCoefficient
-        Dim currentScore As Double = Exchanger.Efficiency
+        Dim current As Double = exchanger.OverallCoefficient
+        Dim currentScore As Double = exchanger.Efficiency
         Dim rng As New Random()
         ' Cooling from 1000 by 0.95 per pass gives about 135 passes, and each pass applies and
         ' scores one candidate.
@@ -87,28 +87,28 @@ Partial Public Class Ws14C
     End Sub
 
     Public Function q2E7Qw() As Double
-        Dim distanceScore As Double = Max(Exchanger.HotInlet, Exchanger.ColdOutlet) / InletTemperatureLimit
-        Dim spreadScore As Double = Max(Exchanger.HotVelocity, Exchanger.ColdVelocity) / 5
-        Dim ratioScore As Double = FoulingResistance / FoulingResistanceLimit
-        ' The weights sum to 1, but the parts are not clamped. Distance 250, spread 2.5 and FoulingResistance
+        Dim distanceScore As Double = Max(exchanger.HotInlet, exchanger.ColdOutlet) / InletTemperatureLimit
+        Dim spreadScore As Double = Max(exchanger.HotVelocity, exchanger.ColdVelocity) / 5
+        Dim ratioScore As Double = foulingResistance / FoulingResistanceLimit
+        ' The weights sum to 1, but the parts are not clamped. Distance 250, spread 2.5 and foulingResistance
         ' 0.001 each give 0.5, for a score of 0.5.
         Dim score As Double = 0.4 * distanceScore + 0.3 * spreadScore + 0.3 * ratioScore
         If score > 0.7 Then
-            LastMessage = c5N3Fd.t9P6My.Gx29Rn(1716672995, Nothing, 0)
+            lastMessage = c5N3Fd.t9P6My.Gx29Rn(1716672995, Nothing, 0)
             LogError(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, ChrW(29), 72478887), score))
         End If
         Return score
     End Function
 
     Public Sub CheckEfficiencyLowerBound()
-        Dim mean As Double = EfficiencyHistory.Average()
+        Dim mean As Double = efficiencyHistory.Average()
         ' This is the population standard deviation (divides by Count). An empty list makes
         ' Average throw.
-        Dim stdDev As Double = Sqrt(EfficiencyHistory.Sum(Function(value) (value - mean) ^ 2) / EfficiencyHistory.Count)
+        Dim stdDev As Double = Sqrt(efficiencyHistory.Sum(Function(value) (value - mean) ^ 2) / efficiencyHistory.Count)
         ' The floor is b. For mean 1.0 and deviation 0.3, mean - 2σ is 0.4, so the bound becomes
         ' 0.6.
         Dim lowerBound As Double = Max(b, mean - 2 * stdDev)
-        If lowerBound > Exchanger.DesignEfficiency * 0.95 Then
+        If lowerBound > exchanger.DesignEfficiency * 0.95 Then
             LogError(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 4, Nothing, 1371685466), lowerBound))
         Else
             LogEvent(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t8DZs6), 4, Nothing, 1371685490), lowerBound))
@@ -116,13 +116,13 @@ Partial Public Class Ws14C
     End Sub
 
     Public Function CalculateFatigueUsage() As Double
-        Dim sizeFactor As Double = OperatingHours / 24
+        Dim sizeFactor As Double = operatingHours / 24
         Dim halfValue As Double = CalculateThermalStressRange() / 2
         ' With halfValue 4e8 the scale is 1e6; doubling halfValue divides it by 8.
         Dim scale As Double = 1000000 * Pow(halfValue / 400000000.0, -3)
         Dim ratio As Double = sizeFactor / scale
         If ratio > 0.8 Then
-            LastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, ";"c, 72478848)
+            lastMessage = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(6, ";"c, 72478848)
             LogError(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(6, 0, 440079620), ratio))
         End If
         Return ratio
@@ -131,16 +131,16 @@ Partial Public Class Ws14C
     Public Function SegmentEfficiencyReadings() As List(Of Double())
         Dim segments As New List(Of Double())
         ' Fewer than 3 readings return one segment holding all of them, which may be empty.
-        If EfficiencyHistory.Count < 3 Then
-            segments.Add(EfficiencyHistory.ToArray())
+        If efficiencyHistory.Count < 3 Then
+            segments.Add(efficiencyHistory.ToArray())
             Return segments
         End If
 
         ' Segments group readings by value rank, not by arrival order.
-        Dim sorted As Double() = EfficiencyHistory.OrderBy(Function(value) value).ToArray()
+        Dim sorted As Double() = efficiencyHistory.OrderBy(Function(value) value).ToArray()
         ' Segment size is max(3, n \ 3), so 10 readings split as 3, 3, 3, 1 and the last segment
         ' can be shorter.
-        Dim size As Integer = Max(3, EfficiencyHistory.Count \ 3)
+        Dim size As Integer = Max(3, efficiencyHistory.Count \ 3)
         For start As Integer = 0 To sorted.Length - 1 Step size
             Dim segment As Double() = sorted.Skip(start).Take(size).ToArray()
             segments.Add(segment)
@@ -168,12 +168,12 @@ Partial Public Class Ws14C
     End Sub
 
     Public Function Zz31Tq() As Double
-        Dim spreadScore As Double = Max(Exchanger.HotVelocity, Exchanger.ColdVelocity) / 5
+        Dim spreadScore As Double = Max(exchanger.HotVelocity, exchanger.ColdVelocity) / 5
         Dim fixedScore As Double = 0.1
         ' The fixed part adds 0.03, so exceeding b needs max(HotVelocity, ColdVelocity) above about 4.07.
         Dim score As Double = 0.7 * spreadScore + 0.3 * fixedScore
         If score > b Then
-            LastMessage = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Xk07Wa), 3, Nothing, 1371685581)
+            lastMessage = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Xk07Wa), 3, Nothing, 1371685581)
             LogError(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716674106, Nothing, 8), score))
         End If
         Return score
@@ -197,14 +197,14 @@ Partial Public Class Ws14C
     End Function
 
     Public Sub ApplyOperatingMode()
-        Dim mode As String = OperatingMode
+        Dim mode As String = operatingMode
         Select Case mode
             Case c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Func(Of ,)), 7, Nothing, 1371685597), c5N3Fd.t9P6My.Gx29Rn(1716672337, Nothing, 3)
-                SetMassFlows(Exchanger.HotMassFlow * 1.1, ColdMassFlow * 1.1)
+                SetMassFlows(exchanger.HotMassFlow * 1.1, coldMassFlow * 1.1)
                 RecordEfficiencyAndFouling()
                 RecordCleaning()
             Case c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "5"c, 72478878)
-                SetMassFlows(Exchanger.HotMassFlow * 1.05, ColdMassFlow * 1.05)
+                SetMassFlows(exchanger.HotMassFlow * 1.05, coldMassFlow * 1.05)
             Case Else
                 RecalculateAll()
         End Select
@@ -213,8 +213,8 @@ Partial Public Class Ws14C
 
     Public Function f7HNp5() As Double
         Dim factors As New Dictionary(Of String, Double) From {
-            {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(12, 2, 440079725), Exchanger.Efficiency / Exchanger.DesignEfficiency},
-            {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10L, 658948840, 1), 1 - FoulingResistance / FoulingResistanceLimit},
+            {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(12, 2, 440079725), exchanger.Efficiency / exchanger.DesignEfficiency},
+            {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10L, 658948840, 1), 1 - foulingResistance / FoulingResistanceLimit},
             {c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658949002, 6), k3Q1Zx() / 100},
             {c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(23, 6, 440079849), PrognosisHorizonPercent() / 100}
             }
@@ -233,10 +233,10 @@ Partial Public Class Ws14C
     Public Function Forecast(periods As Integer) As Dictionary(Of String, Double)
         Dim projection As New Dictionary(Of String, Double)
         Dim rate As Double = MeanEfficiencyChange()
-        projection.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(2, 6, 440079721), Exchanger.Efficiency + rate * periods)
+        projection.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(2, 6, 440079721), exchanger.Efficiency + rate * periods)
         ' Growth is MinimumFlow per period, so 10 periods scale the value by 1.10.
         projection.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658948841, 0), TotalPressureLoss() * (1 + periods * MinimumFlow))
-        projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), Exchanger.Duty * (1 + rate * periods * 0.05))
+        projection.Add(c5N3Fd.t9P6My.Gx29Rn(1716674264, Nothing, 4), exchanger.Duty * (1 + rate * periods * 0.05))
         LogEvent(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.k9J0Yr), 3, Nothing, 1371685584), periods))
         Return projection
     End Function
@@ -244,7 +244,7 @@ Partial Public Class Ws14C
     'Start-up step 2: recalculates and logs duty and pressure losses
     Private Sub LogDutyAndPressureLosses()
         RecalculateState()
-        EventLog.Add($"Start-up: duty {Exchanger.Duty} W, pressure losses {Exchanger.HotPressureLoss} / {Exchanger.ColdPressureLoss} Pa")
+        eventLog.Add($"Start-up: duty {exchanger.Duty} W, pressure losses {exchanger.HotPressureLoss} / {exchanger.ColdPressureLoss} Pa")
     End Sub
 
     'Start-up step 3: records the efficiency and evaluates fouling
@@ -263,23 +263,23 @@ Partial Public Class Ws14C
     Private Function CalculateThermalStressRange() As Double
         Dim elasticModulus As Double = 200000000000.0 '[Pa]
         Dim expansion As Double = 0.000012 '[1/K]
-        Return elasticModulus * expansion * (Exchanger.HotInlet - ColdInlet)
+        Return elasticModulus * expansion * (exchanger.HotInlet - coldInlet)
     End Function
 
-    'Sensitivity adjuster: scales the heat transfer area (HeatTransferArea)
+    'Sensitivity adjuster: scales the heat transfer area (heatTransferArea)
     Private Sub ScaleHeatTransferArea(ByVal factor As Double)
-        HeatTransferArea *= factor
+        heatTransferArea *= factor
     End Sub
 
     'Sensitivity adjuster: scales the hot-side mass flow and recalculates
     Private Sub ScaleHotMassFlow(ByVal factor As Double)
-        Exchanger.HotMassFlow *= factor
+        exchanger.HotMassFlow *= factor
         RecalculateHeatTransfer()
     End Sub
 
-    'Sensitivity adjuster: scales the fouling resistance (FoulingResistance) and recalculates the coefficient
+    'Sensitivity adjuster: scales the fouling resistance (foulingResistance) and recalculates the coefficient
     Private Sub ScaleFoulingResistance(ByVal factor As Double)
-        FoulingResistance *= factor
+        foulingResistance *= factor
         UpdateOverallCoefficient()
     End Sub
 
@@ -290,7 +290,7 @@ Partial Public Class Ws14C
 
     'Total pressure loss of both sides [Pa]
     Private Function TotalPressureLoss() As Double
-        Return Exchanger.HotPressureLoss + Exchanger.ColdPressureLoss
+        Return exchanger.HotPressureLoss + exchanger.ColdPressureLoss
     End Function
 
 End Class

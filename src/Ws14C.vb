@@ -13,33 +13,33 @@ Partial Public Class Ws14C
     Private Const Pi As Double = 3.14159265358979
 
     'konfigurace systému
-    Private HotOutlet As Double 'teplota teplé strany na výstupu
-    Private ColdInlet As Double 'teplota studené strany na vstupu
-    Private ColdMassFlow As Double 'hmotnostní průtok studené strany
-    Private HeatTransferArea As Double 'teplosměnná plocha [m2]
-    Private FoulingResistance As Double 'tepelný odpor zanesení [m2.K/W]
-    Private OperatingMode As String 'stav systému
+    Private hotOutlet As Double 'teplota teplé strany na výstupu
+    Private coldInlet As Double 'teplota studené strany na vstupu
+    Private coldMassFlow As Double 'hmotnostní průtok studené strany
+    Private heatTransferArea As Double 'teplosměnná plocha [m2]
+    Private foulingResistance As Double 'tepelný odpor zanesení [m2.K/W]
+    Private operatingMode As String 'stav systému
 
-    Private ShellHydraulicDiameter As Double
-    Private EfficiencyHistory As List(Of Double) 'historie účinnosti
-    Private EventLog As List(Of String) 'záznam událostí
+    Private shellHydraulicDiameter As Double
+    Private efficiencyHistory As List(Of Double) 'historie účinnosti
+    Private eventLog As List(Of String) 'záznam událostí
 
     'vlastnosti kapalin a průběžně kalkulované hodnoty
-    Private HotHeatCapacity As Double 'měrná tepelná kapacita teplé strany
-    Private HotDensity As Double 'hustota teplé strany
-    Private ColdDensity As Double 'hustota studené strany
-    Private ColdViscosity As Double 'viskozita studené strany
-    Private HotConductivity As Double 'tepelná vodivost teplé strany
-    Private ColdConductivity As Double 'tepelná vodivost studené strany
-    Private HotReynolds As Double 'Reynoldsovo číslo teplé strany
-    Private ColdReynolds As Double 'Reynoldsovo číslo studené strany
-    Private HotNusselt As Double 'Nusseltovo číslo teplé strany
-    Private ColdNusselt As Double 'Nusseltovo číslo studené strany
+    Private hotHeatCapacity As Double 'měrná tepelná kapacita teplé strany
+    Private hotDensity As Double 'hustota teplé strany
+    Private coldDensity As Double 'hustota studené strany
+    Private coldViscosity As Double 'viskozita studené strany
+    Private hotConductivity As Double 'tepelná vodivost teplé strany
+    Private coldConductivity As Double 'tepelná vodivost studené strany
+    Private hotReynolds As Double 'Reynoldsovo číslo teplé strany
+    Private coldReynolds As Double 'Reynoldsovo číslo studené strany
+    Private hotNusselt As Double 'Nusseltovo číslo teplé strany
+    Private coldNusselt As Double 'Nusseltovo číslo studené strany
     Private Ik As Double
-    Private OperatingHours As Double
-    Private LastMessage As String 'poslední hlášení
-    Private ErrorLog As List(Of String) 'záznam chyb
-    Private Exchanger As New c5N3Fd.g9ZWr3.w8XEi6.ExchangerState()
+    Private operatingHours As Double
+    Private lastMessage As String 'poslední hlášení
+    Private errorLog As List(Of String) 'záznam chyb
+    Private exchanger As New c5N3Fd.g9ZWr3.w8XEi6.ExchangerState()
 
     '//////////////////////////////////////////////////////////////////////////////////////////
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -49,11 +49,11 @@ Partial Public Class Ws14C
     ''' inicializace
     ''' </summary>
     Public Sub New()
-        EfficiencyHistory = New List(Of Double)
-        ' Exchanger.TemperatureProfile must exist before BuildTemperatureProfile clears and fills it.
-        Exchanger.TemperatureProfile = New Dictionary(Of Integer, Double)
-        EventLog = New List(Of String)
-        ErrorLog = New List(Of String)
+        efficiencyHistory = New List(Of Double)
+        ' exchanger.TemperatureProfile must exist before BuildTemperatureProfile clears and fills it.
+        exchanger.TemperatureProfile = New Dictionary(Of Integer, Double)
+        eventLog = New List(Of String)
+        errorLog = New List(Of String)
     End Sub
 
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -67,12 +67,12 @@ Partial Public Class Ws14C
 
         Dim stepIndex As Integer = 0
         Do While stepIndex <= 9
-            ' Seeds ten values Exchanger.DesignEfficiency, Exchanger.DesignEfficiency−0.01 … Exchanger.DesignEfficiency−0.09, reusing MinimumFlow as the step, so Exchanger.Efficiency ends at
-            ' Exchanger.DesignEfficiency−0.09.
-            EfficiencyHistory.Add(Exchanger.DesignEfficiency - stepIndex * MinimumFlow)
+            ' Seeds ten values exchanger.DesignEfficiency, exchanger.DesignEfficiency−0.01 … exchanger.DesignEfficiency−0.09, reusing MinimumFlow as the step, so exchanger.Efficiency ends at
+            ' exchanger.DesignEfficiency−0.09.
+            efficiencyHistory.Add(exchanger.DesignEfficiency - stepIndex * MinimumFlow)
             stepIndex = stepIndex + 1
         Loop
-        Exchanger.Efficiency = EfficiencyHistory.Last
+        exchanger.Efficiency = efficiencyHistory.Last
 
     End Sub
 
@@ -81,26 +81,26 @@ Partial Public Class Ws14C
     ''' </summary>
     Private Sub RecalculateHeatTransfer()
         'Prandtlova čísla
-        Exchanger.HotPrandtl = CalculatePrandtl(HotHeatCapacity, Exchanger.HotViscosity, HotConductivity)
-        ' Cold Prandtl uses Exchanger.ColdHeatCapacity, which SetFluidProperties stores as the cold heat capacity.
-        Exchanger.ColdPrandtl = CalculatePrandtl(Exchanger.ColdHeatCapacity, ColdViscosity, ColdConductivity)
+        exchanger.HotPrandtl = CalculatePrandtl(hotHeatCapacity, exchanger.HotViscosity, hotConductivity)
+        ' Cold Prandtl uses exchanger.ColdHeatCapacity, which SetFluidProperties stores as the cold heat capacity.
+        exchanger.ColdPrandtl = CalculatePrandtl(exchanger.ColdHeatCapacity, coldViscosity, coldConductivity)
         'rychlosti proudění
-        Exchanger.HotVelocity = CalculateTubeVelocity(Exchanger.HotMassFlow, HotDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
-        Exchanger.ColdVelocity = CalculateTubeVelocity(ColdMassFlow, ColdDensity, Exchanger.TubeCount, Exchanger.TubeDiameter)
+        exchanger.HotVelocity = CalculateTubeVelocity(exchanger.HotMassFlow, hotDensity, exchanger.TubeCount, exchanger.TubeDiameter)
+        exchanger.ColdVelocity = CalculateTubeVelocity(coldMassFlow, coldDensity, exchanger.TubeCount, exchanger.TubeDiameter)
         'Reynoldsova čísla
-        HotReynolds = CalculateReynolds(HotDensity, Exchanger.HotVelocity, Exchanger.TubeDiameter, Exchanger.HotViscosity)
-        ColdReynolds = CalculateReynolds(ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeDiameter, ColdViscosity)
+        hotReynolds = CalculateReynolds(hotDensity, exchanger.HotVelocity, exchanger.TubeDiameter, exchanger.HotViscosity)
+        coldReynolds = CalculateReynolds(coldDensity, exchanger.ColdVelocity, exchanger.TubeDiameter, coldViscosity)
         'Nusseltova čísla
-        HotNusselt = CalculateNusselt(HotReynolds, Exchanger.HotPrandtl)
-        ColdNusselt = CalculateNusselt(ColdReynolds, Exchanger.ColdPrandtl)
+        hotNusselt = CalculateNusselt(hotReynolds, exchanger.HotPrandtl)
+        coldNusselt = CalculateNusselt(coldReynolds, exchanger.ColdPrandtl)
         'součinitele přestupu tepla
-        Exchanger.HotFilmCoefficient = CalculateFilmCoefficient(HotNusselt, HotConductivity, Exchanger.TubeDiameter)
-        Exchanger.ColdFilmCoefficient = CalculateFilmCoefficient(ColdNusselt, ColdConductivity, Exchanger.TubeDiameter)
+        exchanger.HotFilmCoefficient = CalculateFilmCoefficient(hotNusselt, hotConductivity, exchanger.TubeDiameter)
+        exchanger.ColdFilmCoefficient = CalculateFilmCoefficient(coldNusselt, coldConductivity, exchanger.TubeDiameter)
         'střední logaritmický teplotní rozdíl a opravný faktor
-        Exchanger.LogMeanTemperatureDifference = CalculateLogMeanTemperatureDifference()
-        Exchanger.CorrectionFactor = CalculateCorrectionFactor()
+        exchanger.LogMeanTemperatureDifference = CalculateLogMeanTemperatureDifference()
+        exchanger.CorrectionFactor = CalculateCorrectionFactor()
         'tepelný výkon
-        Exchanger.Duty = CalculateDuty()
+        exchanger.Duty = CalculateDuty()
         UpdateOverallCoefficient() 'součinitel prostupu tepla [W/m2.K]
     End Sub
 
@@ -153,8 +153,8 @@ Partial Public Class Ws14C
     'střední logaritmický teplotní rozdíl
     Private Function CalculateLogMeanTemperatureDifference() As Double
         Dim result As Double
-        Dim firstDifference As Double = Exchanger.HotInlet - Exchanger.ColdOutlet
-        Dim secondDifference As Double = HotOutlet - ColdInlet
+        Dim firstDifference As Double = exchanger.HotInlet - exchanger.ColdOutlet
+        Dim secondDifference As Double = hotOutlet - coldInlet
         ' When the two end differences agree within 0.0001 the log-mean formula becomes 0/0, so
         ' the first difference is used as is.
         If Math.Abs(firstDifference - secondDifference) < 0.0001 Then
@@ -171,10 +171,10 @@ Partial Public Class Ws14C
     'opravný faktor teplotního rozdílu
     Private Function CalculateCorrectionFactor() As Double
         Dim result As Double
-        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need Exchanger.HotInlet,
-        ' HotOutlet, ColdInlet and Exchanger.ColdOutlet set beforehand.
-        Dim ratio As Double = (Exchanger.HotInlet - HotOutlet) / (Exchanger.ColdOutlet - ColdInlet)
-        Dim effectiveness As Double = (Exchanger.ColdOutlet - ColdInlet) / (Exchanger.HotInlet - ColdInlet)
+        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need exchanger.HotInlet,
+        ' hotOutlet, coldInlet and exchanger.ColdOutlet set beforehand.
+        Dim ratio As Double = (exchanger.HotInlet - hotOutlet) / (exchanger.ColdOutlet - coldInlet)
+        Dim effectiveness As Double = (exchanger.ColdOutlet - coldInlet) / (exchanger.HotInlet - coldInlet)
         Dim isUnitRatio As Boolean = Math.Abs(ratio - 1) < 0.0001
         If isUnitRatio Then
             ' At ratio 1 the form below is 0/0; its limit puts effectiveness/(1 − effectiveness) in
@@ -192,17 +192,17 @@ Partial Public Class Ws14C
 
     'průměrný tepelný výkon obou stran
     Private Function CalculateDuty() As Double
-        Dim hotSide As Double = Exchanger.HotMassFlow * HotHeatCapacity * (Exchanger.HotInlet - HotOutlet)
-        Dim coldSide As Double = ColdMassFlow * Exchanger.ColdHeatCapacity * (Exchanger.ColdOutlet - ColdInlet)
+        Dim hotSide As Double = exchanger.HotMassFlow * hotHeatCapacity * (exchanger.HotInlet - hotOutlet)
+        Dim coldSide As Double = coldMassFlow * exchanger.ColdHeatCapacity * (exchanger.ColdOutlet - coldInlet)
         ' Duty is the mean of the hot and cold heat balances, so a mismatch between them is split
         ' evenly.
         Return (hotSide + coldSide) / 2
     End Function
 
     Private Sub UpdateOverallCoefficient()
-        ' The film resistances and FoulingResistance are summed in series, so raising FoulingResistance always lowers Exchanger.OverallCoefficient.
-        Dim totalResistance As Double = 1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient + FoulingResistance
-        Exchanger.OverallCoefficient = 1 / totalResistance
+        ' The film resistances and foulingResistance are summed in series, so raising foulingResistance always lowers exchanger.OverallCoefficient.
+        Dim totalResistance As Double = 1 / exchanger.HotFilmCoefficient + 1 / exchanger.ColdFilmCoefficient + foulingResistance
+        exchanger.OverallCoefficient = 1 / totalResistance
     End Sub
 
     ''' <summary>
@@ -231,8 +231,8 @@ Partial Public Class Ws14C
     End Function
 
     Private Sub UpdatePressureLosses()
-        Exchanger.HotPressureLoss = CalculatePressureLoss(Exchanger.HotMassFlow, HotDensity, Exchanger.HotVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, Exchanger.HotViscosity)
-        Exchanger.ColdPressureLoss = CalculatePressureLoss(ColdMassFlow, ColdDensity, Exchanger.ColdVelocity, Exchanger.TubeLength, Exchanger.TubeDiameter, ColdViscosity)
+        exchanger.HotPressureLoss = CalculatePressureLoss(exchanger.HotMassFlow, hotDensity, exchanger.HotVelocity, exchanger.TubeLength, exchanger.TubeDiameter, exchanger.HotViscosity)
+        exchanger.ColdPressureLoss = CalculatePressureLoss(coldMassFlow, coldDensity, exchanger.ColdVelocity, exchanger.TubeLength, exchanger.TubeDiameter, coldViscosity)
     End Sub
 
     ''' <summary>
@@ -240,45 +240,45 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Function CalculateEfficiency() As Double
         ' Efficiency is the measured duty over the duty U·A·LMTD·F would predict.
-        Exchanger.Efficiency = Exchanger.Duty / (Exchanger.OverallCoefficient * HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor)
-        EfficiencyHistory.Add(Exchanger.Efficiency)
+        exchanger.Efficiency = exchanger.Duty / (exchanger.OverallCoefficient * heatTransferArea * exchanger.LogMeanTemperatureDifference * exchanger.CorrectionFactor)
+        efficiencyHistory.Add(exchanger.Efficiency)
 
         ' History keeps at most the newest 100 values, dropping the oldest.
-        If EfficiencyHistory.Count > 100 Then
-            EfficiencyHistory.RemoveAt(0)
+        If efficiencyHistory.Count > 100 Then
+            efficiencyHistory.RemoveAt(0)
         End If
 
-        Return Exchanger.Efficiency
+        Return exchanger.Efficiency
     End Function
 
     ''' <summary>
     ''' vyhodnoť tepelný odpor zanesení a porovnej jej s mezní hodnotou
     ''' </summary>
     Public Function EvaluateFouling() As Boolean
-        Dim cleanCoefficient As Double = 1 / (1 / Exchanger.HotFilmCoefficient + 1 / Exchanger.ColdFilmCoefficient)
+        Dim cleanCoefficient As Double = 1 / (1 / exchanger.HotFilmCoefficient + 1 / exchanger.ColdFilmCoefficient)
 
-        ' 1/Exchanger.OverallCoefficient already holds the FoulingResistance used in the last UpdateOverallCoefficient call, so this result tracks the FoulingResistance in
+        ' 1/exchanger.OverallCoefficient already holds the foulingResistance used in the last UpdateOverallCoefficient call, so this result tracks the foulingResistance in
         ' force at that recalculation.
-        FoulingResistance = 1 / Exchanger.OverallCoefficient - 1 / cleanCoefficient
+        foulingResistance = 1 / exchanger.OverallCoefficient - 1 / cleanCoefficient
 
-        ' The limit is checked against the resistance the measured duty shows: Exchanger.Duty over
-        ' HeatTransferArea·LMTD·F is the coefficient met, less the clean films' resistance.
-        Return HeatTransferArea * Exchanger.LogMeanTemperatureDifference * Exchanger.CorrectionFactor / Exchanger.Duty - 1 / cleanCoefficient > FoulingResistanceLimit
+        ' The limit is checked against the resistance the measured duty shows: exchanger.Duty over
+        ' heatTransferArea·LMTD·F is the coefficient met, less the clean films' resistance.
+        Return heatTransferArea * exchanger.LogMeanTemperatureDifference * exchanger.CorrectionFactor / exchanger.Duty - 1 / cleanCoefficient > FoulingResistanceLimit
     End Function
 
     ''' <summary>
     ''' Předpověď extrému.
     ''' </summary>
     Public Function PredictLimitDate() As DateTime
-        Dim decline As Double = Exchanger.DesignEfficiency - Exchanger.Efficiency
-        ' Days until efficiency reaches EfficiencyLimit (0.75) at the rate implied by decline spread over OperatingHours
+        Dim decline As Double = exchanger.DesignEfficiency - exchanger.Efficiency
+        ' Days until efficiency reaches EfficiencyLimit (0.75) at the rate implied by decline spread over operatingHours
         ' days; the date is always 7 to 90 days ahead. A rise counts as no decline.
-        Dim days As Double = (Exchanger.Efficiency - EfficiencyLimit) / (Math.Max(0, decline) / OperatingHours)
+        Dim days As Double = (exchanger.Efficiency - EfficiencyLimit) / (Math.Max(0, decline) / operatingHours)
         ' No decline over no hours (0/0) gives no rate, so the full 90 days apply.
         If Double.IsNaN(days) Then days = 90
-        Exchanger.PredictedLimitDate = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
+        exchanger.PredictedLimitDate = DateTime.Now.AddDays(Math.Max(7, Math.Min(90, days)))
 
-        Return Exchanger.PredictedLimitDate
+        Return exchanger.PredictedLimitDate
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////////////
@@ -302,16 +302,16 @@ Partial Public Class Ws14C
 
         Else
 
-            Exchanger.HotInlet = hotInlet
-            Me.HotOutlet = hotOutlet
-            Me.ColdInlet = coldInlet
-            Exchanger.ColdOutlet = coldOutlet
+            exchanger.HotInlet = hotInlet
+            Me.hotOutlet = hotOutlet
+            Me.coldInlet = coldInlet
+            exchanger.ColdOutlet = coldOutlet
 
-            ' Must run before UpdatePressureLosses, which reads the velocities Exchanger.HotVelocity and Exchanger.ColdVelocity set here.
+            ' Must run before UpdatePressureLosses, which reads the velocities exchanger.HotVelocity and exchanger.ColdVelocity set here.
             RecalculateHeatTransfer() 'kalkulace výstupu.
             UpdatePressureLosses() 'tlakové ztráty.
 
-            LastMessage = "Ok"
+            lastMessage = "Ok"
 
         End If
 
@@ -322,27 +322,27 @@ Partial Public Class Ws14C
     ''' </summary>
     ''' <param name="od"></param>
     Private Sub RecordError(ByVal od As String)
-        ErrorLog.Add(String.Format("[{0}] od: {1}", DateTime.Now, od))
+        errorLog.Add(String.Format("[{0}] od: {1}", DateTime.Now, od))
         ' Error log keeps the newest 50 entries.
-        If ErrorLog.Count > 50 Then ErrorLog.RemoveAt(0)
+        If errorLog.Count > 50 Then errorLog.RemoveAt(0)
 
-        LastMessage = String.Format("[Error] od: {0}", od)
+        lastMessage = String.Format("[Error] od: {0}", od)
     End Sub
 
     ''' <summary>
     ''' vypni systém
     ''' </summary>
     Public Sub SwitchOff()
-        ' Shutdown is refused unless IsReady holds; the error is logged and Exchanger.IsSwitchedOff stays unchanged.
+        ' Shutdown is refused unless IsReady holds; the error is logged and exchanger.IsSwitchedOff stays unchanged.
         If Not IsReady() Then
             RecordError("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
             Exit Sub
         End If
 
-        Exchanger.IsSwitchedOff = True
-        OperatingHours = 0
+        exchanger.IsSwitchedOff = True
+        operatingHours = 0
 
-        LastMessage = "Systém Vypnut."
+        lastMessage = "Systém Vypnut."
 
     End Sub
 
@@ -350,9 +350,9 @@ Partial Public Class Ws14C
     ''' zapni systém
     ''' </summary>
     Public Sub SwitchOn()
-        Exchanger.IsSwitchedOff = False
-        LastMessage = "Systém Zapnut."
-        EventLog.Add(String.Format("[Exception] Systém Zapnut: {0}", DateTime.Now))
+        exchanger.IsSwitchedOff = False
+        lastMessage = "Systém Zapnut."
+        eventLog.Add(String.Format("[Exception] Systém Zapnut: {0}", DateTime.Now))
     End Sub
 
     ''' <summary>
@@ -360,8 +360,8 @@ Partial Public Class Ws14C
     ''' </summary>
     Private Function IsReady() As Boolean
         ' Both flows must be at least MinimumFlow, the hot side must cool, the cold side must warm, and area
-        ' and Exchanger.OverallCoefficient must be positive.
-        Return Exchanger.HotMassFlow >= MinimumFlow AndAlso ColdMassFlow >= MinimumFlow AndAlso Exchanger.HotInlet > HotOutlet AndAlso Exchanger.ColdOutlet > ColdInlet AndAlso HeatTransferArea > 0 AndAlso Exchanger.OverallCoefficient > 0
+        ' and exchanger.OverallCoefficient must be positive.
+        Return exchanger.HotMassFlow >= MinimumFlow AndAlso coldMassFlow >= MinimumFlow AndAlso exchanger.HotInlet > hotOutlet AndAlso exchanger.ColdOutlet > coldInlet AndAlso heatTransferArea > 0 AndAlso exchanger.OverallCoefficient > 0
 
     End Function
 
@@ -382,15 +382,15 @@ Partial Public Class Ws14C
     ''' <param name="hotConductivity">tepelná vodivost teplé strany</param>
     ''' <param name="coldConductivity">tepelná vodivost studené strany</param>
     Public Sub SetFluidProperties(ByVal hotHeatCapacity As Double, ByVal coldHeatCapacity As Double, ByVal hotDensity As Double, ByVal coldDensity As Double, ByVal hotViscosity As Double, ByVal coldViscosity As Double, ByVal hotConductivity As Double, ByVal coldConductivity As Double)
-        Me.HotHeatCapacity = hotHeatCapacity
-        Exchanger.ColdHeatCapacity = coldHeatCapacity
+        Me.hotHeatCapacity = hotHeatCapacity
+        exchanger.ColdHeatCapacity = coldHeatCapacity
 
-        Me.HotDensity = hotDensity
-        Me.ColdDensity = coldDensity
-        Exchanger.HotViscosity = hotViscosity
-        Me.ColdViscosity = coldViscosity
-        Me.HotConductivity = hotConductivity
-        Me.ColdConductivity = coldConductivity
+        Me.hotDensity = hotDensity
+        Me.coldDensity = coldDensity
+        exchanger.HotViscosity = hotViscosity
+        Me.coldViscosity = coldViscosity
+        Me.hotConductivity = hotConductivity
+        Me.coldConductivity = coldConductivity
         RecalculateHeatTransfer() 'kalkulace výstupu.
     End Sub
 
@@ -398,25 +398,25 @@ Partial Public Class Ws14C
     ''' Vyhodnoť trend účinnosti lineární regresí
     ''' </summary>
     Public Function FitEfficiencyTrend() As Double
-        If EfficiencyHistory.Count < 2 Then Return 0
+        If efficiencyHistory.Count < 2 Then Return 0
         Dim sumX As Double = 0
         Dim sumY As Double = 0
         Dim sumXY As Double = 0
         Dim sumXX As Double = 0
 
-        Dim count As Integer = EfficiencyHistory.Count
+        Dim count As Integer = efficiencyHistory.Count
         For index As Integer = 0 To count - 1
             sumX += index
-            sumY += EfficiencyHistory(index)
-            sumXY += index * EfficiencyHistory(index)
+            sumY += efficiencyHistory(index)
+            sumXY += index * efficiencyHistory(index)
             sumXX += index * index
         Next
 
         ' Least-squares slope per history entry; e.g. 0.90, 0.88, 0.86 gives −0.02. Fewer than two
         ' entries return 0 before this division.
-        Exchanger.EfficiencyTrendSlope = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
+        exchanger.EfficiencyTrendSlope = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
 
-        Return Exchanger.EfficiencyTrendSlope
+        Return exchanger.EfficiencyTrendSlope
 
     End Function
 
@@ -428,18 +428,18 @@ Partial Public Class Ws14C
 
         report.AppendLine("_")
         report.AppendLine(String.Format("Interval:| {0} |", DateTime.Now))
-        report.AppendLine(String.Format("Stav Systému:| {0} |", OperatingMode))
+        report.AppendLine(String.Format("Stav Systému:| {0} |", operatingMode))
 
-        report.AppendLine(String.Format("q1: {0}", Exchanger.Efficiency))
-        report.AppendLine(String.Format("q1 Diff: {0}", FoulingResistance))
+        report.AppendLine(String.Format("q1: {0}", exchanger.Efficiency))
+        report.AppendLine(String.Format("q1 Diff: {0}", foulingResistance))
 
-        report.AppendLine(String.Format("Účinnost (n):| {0} | Stupňů", Exchanger.Duty))
-        report.AppendLine(String.Format("Zamáštění (pt3): {0}", Exchanger.LogMeanTemperatureDifference))
+        report.AppendLine(String.Format("Účinnost (n):| {0} | Stupňů", exchanger.Duty))
+        report.AppendLine(String.Format("Zamáštění (pt3): {0}", exchanger.LogMeanTemperatureDifference))
 
-        report.AppendLine(String.Format("Poslední Diagnóza:| {0} |", Exchanger.PredictedLimitDate))
+        report.AppendLine(String.Format("Poslední Diagnóza:| {0} |", exchanger.PredictedLimitDate))
 
-        report.AppendLine(String.Format("Prognóza Extrému:| {0} | Dní", OperatingHours))
-        report.AppendLine(String.Format("exception:| {0} |", LastMessage))
+        report.AppendLine(String.Format("Prognóza Extrému:| {0} | Dní", operatingHours))
+        report.AppendLine(String.Format("exception:| {0} |", lastMessage))
 
         Return report.ToString()
     End Function
@@ -449,16 +449,16 @@ Partial Public Class Ws14C
     ''' </summary>
     Public Sub BuildTemperatureProfile()
         ' Dictionary.Add throws on an existing key, so the profile must be cleared first.
-        Exchanger.TemperatureProfile.Clear()
+        exchanger.TemperatureProfile.Clear()
         Dim steps As Integer = 10 'počet kalkulací
         ' Ten steps give 11 points per side: keys 0–10 run hot inlet to outlet, keys 11–21 run
         ' cold inlet to outlet.
-        Dim hotStep As Double = (Exchanger.HotInlet - HotOutlet) / steps
-        Dim coldStep As Double = (Exchanger.ColdOutlet - ColdInlet) / steps
+        Dim hotStep As Double = (exchanger.HotInlet - hotOutlet) / steps
+        Dim coldStep As Double = (exchanger.ColdOutlet - coldInlet) / steps
 
         For index As Integer = 0 To steps
-            Exchanger.TemperatureProfile.Add(index, Exchanger.HotInlet - index * hotStep)
-            Exchanger.TemperatureProfile.Add(index + steps + 1, ColdInlet + index * coldStep)
+            exchanger.TemperatureProfile.Add(index, exchanger.HotInlet - index * hotStep)
+            exchanger.TemperatureProfile.Add(index + steps + 1, coldInlet + index * coldStep)
         Next
 
 
@@ -468,9 +468,9 @@ Partial Public Class Ws14C
     ''' vyhodnoť stupeň zanešení
     ''' </summary>
     Public Function EvaluateFoulingDegree() As Double
-        Dim efficiencyLoss As Double = (Exchanger.DesignEfficiency - Exchanger.Efficiency) / Exchanger.DesignEfficiency
-        Dim resistanceRatio As Double = FoulingResistance / FoulingResistanceLimit
-        Dim elapsed As TimeSpan = DateTime.Now - Exchanger.LastCleaning
+        Dim efficiencyLoss As Double = (exchanger.DesignEfficiency - exchanger.Efficiency) / exchanger.DesignEfficiency
+        Dim resistanceRatio As Double = foulingResistance / FoulingResistanceLimit
+        Dim elapsed As TimeSpan = DateTime.Now - exchanger.LastCleaning
         Dim ageRatio As Double = elapsed.TotalDays / 90
         ' Weights 0.4/0.4/0.2 with age scaled to 90 days; loss 0.1, ratio 0.5 and 45 days give
         ' 0.34. The score has no upper cap.
@@ -481,9 +481,9 @@ Partial Public Class Ws14C
     ''' Nová násada
     ''' </summary>
     Public Sub RestartEfficiencyHistory()
-        EfficiencyHistory.Clear()
+        efficiencyHistory.Clear()
         SeedEfficiencyHistory()
-        EventLog.Add(String.Format("[Pauza] Mod: Praskméno (Nt4): {0}", DateTime.Now))
+        eventLog.Add(String.Format("[Pauza] Mod: Praskméno (Nt4): {0}", DateTime.Now))
     End Sub
 
     ''' <summary>
@@ -491,13 +491,13 @@ Partial Public Class Ws14C
     ''' </summary>
     ''' <param name="value">nová hodnota</param>
     Public Sub SetShellHydraulicDiameter(ByVal value As Double)
-        ' Value must lie in (0, Exchanger.ShellDiameter]; otherwise ShellHydraulicDiameter is left unchanged.
-        If value <= 0 Or value > Exchanger.ShellDiameter Then RecordError(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
+        ' Value must lie in (0, exchanger.ShellDiameter]; otherwise shellHydraulicDiameter is left unchanged.
+        If value <= 0 Or value > exchanger.ShellDiameter Then RecordError(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
-        ShellHydraulicDiameter = value
+        shellHydraulicDiameter = value
         RecalculateHeatTransfer() 'kalkulace výstupu.
 
-        EventLog.Add(String.Format("[End] Kontrola: {0}, Interval: {1}", ShellHydraulicDiameter, DateTime.Now))
+        eventLog.Add(String.Format("[End] Kontrola: {0}, Interval: {1}", shellHydraulicDiameter, DateTime.Now))
 
     End Sub
 
@@ -505,12 +505,12 @@ Partial Public Class Ws14C
     '//////////////////////////////////////////////////////////////////////////
 
     Private Function CalculateShellFilmCoefficient() As Double
-        ' Flow area is π/4 times (Exchanger.ShellDiameter² − Exchanger.TubeCount·Exchanger.TubeDiameter²), and ShellHydraulicDiameter is used as the diameter for Reynolds and
+        ' Flow area is π/4 times (exchanger.ShellDiameter² − exchanger.TubeCount·exchanger.TubeDiameter²), and shellHydraulicDiameter is used as the diameter for Reynolds and
         ' Nusselt.
-        Dim velocity As Double = ColdMassFlow / (ColdDensity * (Math.Pow(Exchanger.ShellDiameter, 2) - Exchanger.TubeCount * Math.Pow(Exchanger.TubeDiameter, 2)) * Pi / 4)
-        Dim reynolds As Double = CalculateReynolds(ColdDensity, velocity, ShellHydraulicDiameter, ColdViscosity)
-        Dim nusselt As Double = CalculateNusselt(reynolds, Exchanger.ColdPrandtl)
-        Return nusselt * ColdConductivity / ShellHydraulicDiameter
+        Dim velocity As Double = coldMassFlow / (coldDensity * (Math.Pow(exchanger.ShellDiameter, 2) - exchanger.TubeCount * Math.Pow(exchanger.TubeDiameter, 2)) * Pi / 4)
+        Dim reynolds As Double = CalculateReynolds(coldDensity, velocity, shellHydraulicDiameter, coldViscosity)
+        Dim nusselt As Double = CalculateNusselt(reynolds, exchanger.ColdPrandtl)
+        Return nusselt * coldConductivity / shellHydraulicDiameter
     End Function
 
     ''' <summary>
@@ -524,14 +524,14 @@ Partial Public Class Ws14C
         If tubeCount <= 0 Or diameter <= 0 Or length <= 0 Then
             RecordError("")
         Else
-            Exchanger.TubeCount = tubeCount
-            Exchanger.TubeDiameter = diameter
-            Exchanger.TubeLength = length
+            exchanger.TubeCount = tubeCount
+            exchanger.TubeDiameter = diameter
+            exchanger.TubeLength = length
             ' Area is n·π·d·l; 10 tubes of 0.02 m by 2 m give about 1.257 m2.
-            HeatTransferArea = Exchanger.TubeCount * Pi * Exchanger.TubeDiameter * Exchanger.TubeLength
+            heatTransferArea = exchanger.TubeCount * Pi * exchanger.TubeDiameter * exchanger.TubeLength
 
             RecalculateHeatTransfer() 'kalkulace výstupu.
-            EventLog.Add(String.Format("", DateTime.Now))
+            eventLog.Add(String.Format("", DateTime.Now))
         End If
     End Sub
 
