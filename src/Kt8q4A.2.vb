@@ -3,7 +3,7 @@ Partial Public Class Kt8q4A
     Sub i9R5Ta(ByVal entry As Ji0j4S)
         ' Validity is checked before any counter changes, so an invalid entry throws and leaves r
         ' untouched.
-        If Not Ys60Hx(entry) Then Throw New InvalidOperationException("Can't revert invalid command!")
+        If Not IsWithinLimits(entry) Then Throw New InvalidOperationException("Can't revert invalid command!")
 
         For Each pair In entry.h
             ' Keys are matched case-insensitively, but r is indexed by the key as written, so r
@@ -102,21 +102,21 @@ Partial Public Class Kt8q4A
                 first += 10.0 * generator.NextDouble()
             End If
 
-            Me.Yf0s2F(moment, first)
+            Me.AddRateReading(moment, first)
 
             Dim second As Double = 50.0 + generator.NextDouble() * 30.0
             If generator.NextDouble() < spikeChance Then
                 second += 20.0 * generator.NextDouble()
             End If
 
-            Me.Yd7b0C(moment, second)
+            Me.AddMineReading(moment, second)
 
             Dim third As Double = 700.0 + generator.NextDouble() * 200.0
             If generator.NextDouble() < spikeChance Then
                 third += 100.0 * generator.NextDouble()
             End If
 
-            Me.Zz34Dk(moment, third)
+            Me.AddCarsReading(moment, third)
 
             index += 1
         End While
@@ -148,7 +148,7 @@ Partial Public Class Kt8q4A
             .h = 500 + generator.Next(1000)
             }
 
-            Me.k5SKf8(item)
+            Me.AddAlert(item)
             index += 1
         End While
     End Sub

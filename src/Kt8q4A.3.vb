@@ -149,7 +149,7 @@ Partial Public Class Kt8q4A
             gaps.Add((ordered(index) - ordered(index - 1)).TotalHours)
         Next
         Dim mean As Double, deviation As Double
-        Call r2JTw8(gaps, mean, deviation)
+        Call MeanAndDeviation(gaps, mean, deviation)
         Return Tuple.Create(mean, deviation)
     End Function
 End Class

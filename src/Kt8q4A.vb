@@ -52,7 +52,7 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' Adds a rates reading. Zero or less is rejected.
     ''' </summary>
-    Public Sub Yf0s2F(ByVal time As DateTime, ByVal value As Double)
+    Public Sub AddRateReading(ByVal time As DateTime, ByVal value As Double)
         If value <= 0 Then
             Throw New ArgumentException("Rate must be above zero")
         End If
@@ -62,7 +62,7 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' Adds a mine reading, which must lie between -50 and 150 inclusive.
     ''' </summary>
-    Public Sub Yd7b0C(ByVal time As DateTime, ByVal value As Double)
+    Public Sub AddMineReading(ByVal time As DateTime, ByVal value As Double)
         If value < -50 OrElse value > 150 Then
             Throw New ArgumentException("Mine value out of range")
         End If
@@ -72,7 +72,7 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' Adds a cars reading. Negative values are rejected.
     ''' </summary>
-    Public Sub Zz34Dk(ByVal time As DateTime, ByVal value As Double)
+    Public Sub AddCarsReading(ByVal time As DateTime, ByVal value As Double)
         If value < 0 Then
             Throw New ArgumentException("Cars must not be negative")
         End If
@@ -93,7 +93,7 @@ Partial Public Class Kt8q4A
     ''' hour. Values are measured from the first sample's value, so a steady series sums to exactly
     ''' 0 and has no slope. Fewer than two samples give no trend.
     ''' </summary>
-    Private Function Cm02Da(ByVal samples As List(Of Qa70Pj)) As f4THg3
+    Private Function FitTrend(ByVal samples As List(Of Qa70Pj)) As f4THg3
         If samples.Count < 2 Then
             Return Nothing
         End If
@@ -110,10 +110,11 @@ Partial Public Class Kt8q4A
         Return New f4THg3() With {.r = slope, .I = first + (sumY - slope * sumX) / count}
     End Function
 
-    Private Function c2YQf6(ByVal e As String) As DateTime?
+    Private Function EstimateThresholdTime(ByVal name As String) As DateTime?
 
-        ' Only rates are estimated here; mine and cars have b0S4Le and n0WLx8.
-        If e.ToLower() <> "rates" OrElse Not Me.a.Count >= Me.c Then
+        ' Only rates are estimated here; mine and cars have EstimateMineThresholdTime and
+        ' EstimateCarsThresholdTime.
+        If name.ToLower() <> "rates" OrElse Not Me.a.Count >= Me.c Then
 
             Return Nothing
 
@@ -123,7 +124,7 @@ Partial Public Class Kt8q4A
                       Order By sample.r
                       Select sample
 
-        Dim trend As f4THg3 = Cm02Da(ordered.ToList())
+        Dim trend As f4THg3 = FitTrend(ordered.ToList())
 
         If trend Is Nothing OrElse trend.r <= 0 Then
 
@@ -138,28 +139,28 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' A series is configured to be reported once it holds readings.
     ''' </summary>
-    Private Function t6H2Gf() As Boolean
+    Private Function HasRateReadings() As Boolean
         Return Me.a.Count > 0
     End Function
 
-    Private Function e2W4An() As Boolean
+    Private Function HasMineReadings() As Boolean
         Return Me.I.Count > 0
     End Function
 
-    Private Function By61Mj() As Boolean
+    Private Function HasCarsReadings() As Boolean
         Return Me.b.Count > 0
     End Function
 
     ''' <summary>
     ''' Mean and population standard deviation of the values.
     ''' </summary>
-    Private Sub r2JTw8(ByVal values As List(Of Double), ByRef mean As Double, ByRef deviation As Double)
+    Private Sub MeanAndDeviation(ByVal values As List(Of Double), ByRef mean As Double, ByRef deviation As Double)
         Dim average As Double = values.Average()
         mean = average
         deviation = Math.Sqrt(values.Sum(Function(value) (value - average) * (value - average)) / values.Count)
     End Sub
 
-    Public Function Mb50We() As Ji0j4S
+    Public Function ScheduleAlert() As Ji0j4S
         Dim alert As Ji0j4S = New Ji0j4S() With {
             .r = DateTime.Now.AddDays(7),
             .G = 1,
@@ -168,9 +169,9 @@ Partial Public Class Kt8q4A
             .Tags = New List(Of String)
         }
 
-        Dim ratesEstimate? As DateTime = Me.c2YQf6("rates")
-        Dim mineEstimate? As DateTime = Me.b0S4Le()
-        Dim carsEstimate? As DateTime = Me.n0WLx8()
+        Dim ratesEstimate? As DateTime = Me.EstimateThresholdTime("rates")
+        Dim mineEstimate? As DateTime = Me.EstimateMineThresholdTime()
+        Dim carsEstimate? As DateTime = Me.EstimateCarsThresholdTime()
 
         ' Categories without an estimate are dropped. If none remain, the default alert (level 1,
         ' one week from now) is returned unchanged.
@@ -237,7 +238,7 @@ Partial Public Class Kt8q4A
 
     End Function
 
-    Private Function b0S4Le() As DateTime?
+    Private Function EstimateMineThresholdTime() As DateTime?
 
         ' Fewer than c samples give no estimate.
         If Not Me.I.Count >= Me.c Then
@@ -250,7 +251,7 @@ Partial Public Class Kt8q4A
                       Order By sample.r
                       Select sample
 
-        Dim trend As f4THg3 = Cm02Da(ordered.ToList())
+        Dim trend As f4THg3 = FitTrend(ordered.ToList())
 
         ' A missing, flat or falling trend never reaches the threshold, so there is no estimate
         ' and no division by zero.
@@ -269,7 +270,7 @@ Partial Public Class Kt8q4A
 
     End Function
 
-    Private Function n0WLx8() As DateTime?
+    Private Function EstimateCarsThresholdTime() As DateTime?
 
         If Not Me.b.Count >= Me.c Then
 
@@ -281,7 +282,7 @@ Partial Public Class Kt8q4A
                       Order By sample.r
                       Select sample
 
-        Dim trend As f4THg3 = Cm02Da(ordered.ToList())
+        Dim trend As f4THg3 = FitTrend(ordered.ToList())
 
         If trend Is Nothing OrElse trend.r <= 0 Then
 
@@ -296,30 +297,30 @@ Partial Public Class Kt8q4A
 
     End Function
 
-    Public Function Rx4o8Y(
-        ByVal e As String
+    Public Function IsQueryDue(
+        ByVal name As String
     ) As Boolean
 
         Dim lastQuery As DateTime? = Nothing
         Dim configured As Boolean = False
-        Dim key As String = e.ToLower()
+        Dim key As String = name.ToLower()
 
         Select Case key
 
             Case "rates"
 
                 lastQuery = Me.P.f
-                configured = Me.t6H2Gf()
+                configured = Me.HasRateReadings()
 
             Case "mine"
 
                 lastQuery = Me.P.M
-                configured = Me.e2W4An()
+                configured = Me.HasMineReadings()
 
             Case "cars"
 
                 lastQuery = Me.cq
-                configured = Me.By61Mj()
+                configured = Me.HasCarsReadings()
 
             Case Else
                 ' Unknown names are never due.
@@ -350,11 +351,11 @@ Partial Public Class Kt8q4A
 
     End Function
 
-    Public Function m1F8Qb(
-        ByVal e As String
+    Public Function GetDueReport(
+        ByVal name As String
     ) As String
 
-        If Not Me.Rx4o8Y(e) Then
+        If Not Me.IsQueryDue(name) Then
 
             Return String.Empty
 
@@ -363,14 +364,14 @@ Partial Public Class Kt8q4A
         Dim lastValue As Double = 0.0
         Dim threshold As Double = 0.0
         Dim label As String = String.Empty
-        Dim key As String = e.ToLower()
+        Dim key As String = name.ToLower()
 
         If key = "rates" Then
 
             lastValue = Me.a.Last().G
             threshold = Me.P.h
             label = "Rate"
-            ' Stamping the query time restarts the P.G-hour wait in Rx4o8Y, so each category is
+            ' Stamping the query time restarts the P.G-hour wait in IsQueryDue, so each category is
             ' reported at most once per interval.
             Me.P.f = New DateTime?(DateTime.Now)
 
@@ -395,7 +396,7 @@ Partial Public Class Kt8q4A
 
         Return String.Format(
             "{0}:{1}:{2}:{3}:{4}",
-            e,
+            name,
             lastValue,
             threshold,
             label,
@@ -404,14 +405,14 @@ Partial Public Class Kt8q4A
 
     End Function
 
-    Public Function k7Z0Ls() As List(Of String)
+    Public Function GetDueReports() As List(Of String)
 
         Dim lines As New List(Of String)
 
         ' Lines follow the order rates, mine, cars, and categories that are not due are skipped.
         For Each category In New String() {"rates", "mine", "cars"}
 
-            Dim line As String = Me.m1F8Qb(CStr(category))
+            Dim line As String = Me.GetDueReport(CStr(category))
 
             If Not String.IsNullOrEmpty(line) Then
 
@@ -425,30 +426,30 @@ Partial Public Class Kt8q4A
 
     End Function
 
-    Public Sub k5SKf8(
-        ByVal e As f5TNo2
+    Public Sub AddAlert(
+        ByVal alert As f5TNo2
     )
 
-        If e Is Nothing Then
+        If alert Is Nothing Then
             Throw New ArgumentNullException("alert")
-        ElseIf e.r > DateTime.Now Then
+        ElseIf alert.r > DateTime.Now Then
             Throw New ArgumentException("Scheduled Time Must not be a Future Date")
         End If
 
-        Me.L.Add(e)
+        Me.L.Add(alert)
 
     End Sub
 
-    Public Function Ys60Hx(
-        ByVal e As Ji0j4S
+    Public Function IsWithinLimits(
+        ByVal command As Ji0j4S
     ) As Boolean
 
         ' An alert with no limits passes.
-        If e.h Is Nothing OrElse Not e.h.Any() Then
+        If command.h Is Nothing OrElse Not command.h.Any() Then
             Return True
         End If
 
-        For Each entry In e.h
+        For Each entry In command.h
 
             Dim entryKey As String = entry.Key.ToLower()
 

@@ -6,7 +6,7 @@ Public Class Kt8q4ATests
     Private Shared Function WithRisingRates(count As Integer, start As Double, stepSize As Double) As Kt8q4A
         Dim alerts As New Kt8q4A()
         For index As Integer = 0 To count - 1
-            alerts.Yf0s2F(Date.Now.AddHours(index - count + 1), start + stepSize * index)
+            alerts.AddRateReading(Date.Now.AddHours(index - count + 1), start + stepSize * index)
         Next
         Return alerts
     End Function
@@ -14,7 +14,7 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Schedule_is_urgent_when_rates_trend_crosses_threshold_soon()
         ' 30 readings rising from 5 by 0.05 an hour reach 7.5 within days: level 3 in 12 hours.
-        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).Mb50We()
+        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).ScheduleAlert()
         Assert.Equal(3, alert.G)
         Assert.InRange(alert.r, Date.Now.AddHours(11.9), Date.Now.AddHours(12.1))
         Assert.Equal(vbLf & "Rates", Assert.Single(alert.L))
@@ -22,12 +22,12 @@ Public Class Kt8q4ATests
         Assert.Equal(3, alert.h(vbTab & vbCr))
 
         ' A slow rise is weeks away: level 1, three days before the estimate, and not listed.
-        Dim slow As Ji0j4S = WithRisingRates(30, 5, 0.002).Mb50We()
+        Dim slow As Ji0j4S = WithRisingRates(30, 5, 0.002).ScheduleAlert()
         Assert.Equal(1, slow.G)
         Assert.Empty(slow.L)
 
         ' Fewer readings than a trend needs keep the default: level 1 in a week.
-        Dim none As Ji0j4S = WithRisingRates(10, 5, 0.05).Mb50We()
+        Dim none As Ji0j4S = WithRisingRates(10, 5, 0.05).ScheduleAlert()
         Assert.Equal(1, none.G)
         Assert.InRange(none.r, Date.Now.AddDays(6.9), Date.Now.AddDays(7))
     End Sub
@@ -42,13 +42,13 @@ Public Class Kt8q4ATests
             Dim all As New Kt8q4A()
             For index As Integer = 0 To 29
                 Dim time As Date = ending.AddHours(index - 29).AddTicks(index * ticks * 37)
-                rates.Yf0s2F(time, 5 + 0.002 * index)
-                all.Yf0s2F(time, 5 + 0.002 * index)
-                all.Yd7b0C(time, 60)
-                all.Zz34Dk(time, 800)
+                rates.AddRateReading(time, 5 + 0.002 * index)
+                all.AddRateReading(time, 5 + 0.002 * index)
+                all.AddMineReading(time, 60)
+                all.AddCarsReading(time, 800)
             Next
-            Dim expected As Ji0j4S = rates.Mb50We()
-            Dim actual As Ji0j4S = all.Mb50We()
+            Dim expected As Ji0j4S = rates.ScheduleAlert()
+            Dim actual As Ji0j4S = all.ScheduleAlert()
             Assert.Equal(expected.G, actual.G)
             Assert.Equal(expected.r, actual.r, TimeSpan.FromMinutes(1))
         Next
@@ -58,30 +58,30 @@ Public Class Kt8q4ATests
     Public Sub Due_checks_report_each_series_once_per_interval()
         Dim alerts As New Kt8q4A()
         alerts.Bc29Qk(30, 0)
-        Dim lines As List(Of String) = alerts.k7Z0Ls()
+        Dim lines As List(Of String) = alerts.GetDueReports()
         Assert.Equal(3, lines.Count)
         Assert.StartsWith("rates:", lines(0))
         Assert.Contains(":7.5:Rate:", lines(0))
         Assert.Contains(":85:Mine:", lines(1))
         Assert.Contains(":900:Cars:", lines(2))
         ' Each was just queried, so none is due again within 24 hours.
-        Assert.Empty(alerts.k7Z0Ls())
-        Assert.False(alerts.Rx4o8Y("trucks"))
+        Assert.Empty(alerts.GetDueReports())
+        Assert.False(alerts.IsQueryDue("trucks"))
 
         ' A series without readings is not reported.
         Dim mineOnly As New Kt8q4A()
-        mineOnly.Yd7b0C(Date.Now, 60)
-        Assert.StartsWith("mine:60:85:Mine:", Assert.Single(mineOnly.k7Z0Ls()))
+        mineOnly.AddMineReading(Date.Now, 60)
+        Assert.StartsWith("mine:60:85:Mine:", Assert.Single(mineOnly.GetDueReports()))
     End Sub
 
     <Fact>
     Public Sub Readings_outside_their_range_are_rejected_and_old_ones_dropped()
         Dim alerts As New Kt8q4A()
-        Assert.Throws(Of ArgumentException)(Sub() alerts.Yf0s2F(Date.Now, 0))
-        Assert.Throws(Of ArgumentException)(Sub() alerts.Yd7b0C(Date.Now, 151))
-        Assert.Throws(Of ArgumentException)(Sub() alerts.Zz34Dk(Date.Now, -1))
-        alerts.Yd7b0C(Date.Now.AddHours(-73), 60)
-        alerts.Yd7b0C(Date.Now, -50)
+        Assert.Throws(Of ArgumentException)(Sub() alerts.AddRateReading(Date.Now, 0))
+        Assert.Throws(Of ArgumentException)(Sub() alerts.AddMineReading(Date.Now, 151))
+        Assert.Throws(Of ArgumentException)(Sub() alerts.AddCarsReading(Date.Now, -1))
+        alerts.AddMineReading(Date.Now.AddHours(-73), 60)
+        alerts.AddMineReading(Date.Now, -50)
         Dim report As String = alerts.Gm17Pp()
         Assert.Single(report.Split({"bought"}, StringSplitOptions.None).Skip(1))
         Assert.Contains("bought -50 x Mine", report)
@@ -94,10 +94,10 @@ Public Class Kt8q4ATests
         Dim overLimit As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"mine", 26}}}
         Dim unknownName As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"Cars", 1}}}
         Dim overLevel As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"minalrt", 4}}}
-        Assert.True(alerts.Ys60Hx(withinLimit))
-        Assert.False(alerts.Ys60Hx(overLimit))
-        Assert.False(alerts.Ys60Hx(unknownName))
-        Assert.False(alerts.Ys60Hx(overLevel))
+        Assert.True(alerts.IsWithinLimits(withinLimit))
+        Assert.False(alerts.IsWithinLimits(overLimit))
+        Assert.False(alerts.IsWithinLimits(unknownName))
+        Assert.False(alerts.IsWithinLimits(overLevel))
         Assert.Throws(Of InvalidOperationException)(Sub() alerts.i9R5Ta(overLimit))
         alerts.i9R5Ta(withinLimit)
         Assert.Throws(Of KeyNotFoundException)(Sub() alerts.t0WSg8(New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"sold", 1}}}))
@@ -105,7 +105,7 @@ Public Class Kt8q4ATests
 
     <Fact>
     Public Sub Reports_show_cover_chapters_and_events()
-        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).Mb50We()
+        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).ScheduleAlert()
         Dim plain As String = New Kt8q4A().a5ELj0(alert)
         Dim framed As String = New Kt8q4A().m0XJz2(alert)
         Assert.Contains("Cover: 3", plain)
@@ -119,7 +119,7 @@ Public Class Kt8q4ATests
     Public Sub Generated_items_must_lie_in_the_past()
         Dim alerts As New Kt8q4A()
         alerts.d6D4Mk(5)
-        Assert.Throws(Of ArgumentException)(Sub() alerts.k5SKf8(New f5TNo2 With {.r = Date.Now.AddDays(1)}))
+        Assert.Throws(Of ArgumentException)(Sub() alerts.AddAlert(New f5TNo2 With {.r = Date.Now.AddDays(1)}))
         Assert.True(alerts.Qe89Ey(Date.Now.AddYears(-5).AddMinutes(1)))
         Assert.False(alerts.Qe89Ey(Date.Now.AddYears(-5).AddMinutes(-1)))
     End Sub
@@ -177,15 +177,15 @@ Public Class Kt8q4ATests
         ' 30 hourly readings, added newest first, each 1.2% of the way to the threshold above the
         ' one before: the latest is 55 hours short of it (level 3), the oldest 83 hours (level 2).
         Dim adders As New List(Of Action(Of Kt8q4A, Date, Double)) From {
-            Sub(alerts, time, part) alerts.Yf0s2F(time, 5 + 2.5 * part),
-            Sub(alerts, time, part) alerts.Yd7b0C(time, 60 + 25 * part),
-            Sub(alerts, time, part) alerts.Zz34Dk(time, 800 + 100 * part)}
+            Sub(alerts, time, part) alerts.AddRateReading(time, 5 + 2.5 * part),
+            Sub(alerts, time, part) alerts.AddMineReading(time, 60 + 25 * part),
+            Sub(alerts, time, part) alerts.AddCarsReading(time, 800 + 100 * part)}
         For Each add In adders
             Dim alerts As New Kt8q4A()
             For index As Integer = 0 To 29
                 add(alerts, Date.Now.AddHours(-index), 0.012 * (29 - index))
             Next
-            Assert.Equal(3, alerts.Mb50We().G)
+            Assert.Equal(3, alerts.ScheduleAlert().G)
         Next
     End Sub
 
