@@ -1,16 +1,16 @@
 Partial Public Class Kt8q4A
 
     Sub i9R5Ta(ByVal entry As Ji0j4S)
-        ' Validity is checked before any counter changes, so an invalid entry throws and leaves r
-        ' untouched.
+        ' Validity is checked before any counter changes, so an invalid entry throws and leaves
+        ' limitsByName untouched.
         If Not IsWithinLimits(entry) Then Throw New InvalidOperationException("Can't revert invalid command!")
 
         For Each pair In entry.h
-            ' Keys are matched case-insensitively, but r is indexed by the key as written, so r
-            ' must already hold that exact key. Other event keys are ignored.
+            ' Keys are matched case-insensitively, but limitsByName is indexed by the key as
+            ' written, so limitsByName must already hold that exact key. Other event keys are ignored.
             Select Case pair.Key.ToLower
                 Case "purchase", "sold", "returned"
-                    r(pair.Key) -= pair.Value
+                    limitsByName(pair.Key) -= pair.Value
             End Select
         Next pair
     End Sub
@@ -22,27 +22,28 @@ Partial Public Class Kt8q4A
         For Each pair In entry.h
             Select Case pair.Key.ToLower
                 Case "purchase", "sold", "returned"
-                    r(pair.Key) += pair.Value
+                    limitsByName(pair.Key) += pair.Value
             End Select
         Next pair
     End Sub
 
     ''' <summary>
-    ''' Lists a, then I, then b. Only the sales section has a header. Each line ends with vbLf plus
-    ''' a line break, which leaves a blank line between entries.
+    ''' Lists rateReadings, then mineReadings, then carsReadings. Only the sales section has a
+    ''' header. Each line ends with vbLf plus a line break, which leaves a blank line between
+    ''' entries.
     ''' </summary>
     Function Gm17Pp() As String
         Dim builder As New Text.StringBuilder
         builder.AppendLine("-- SALES --")
-        For Each item In a
+        For Each item In rateReadings
             CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, item.L)
             builder.AppendLine()
         Next item
-        For Each item In I
+        For Each item In mineReadings
             CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
             builder.AppendLine()
         Next item
-        For Each item In b
+        For Each item In carsReadings
             CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
             builder.AppendLine()
         Next item

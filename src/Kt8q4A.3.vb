@@ -16,7 +16,7 @@ Partial Public Class Kt8q4A
         Dim samples(1023) As Double
         ' Entries are taken newest first by r. The list must hold at least 1024 entries or
         ' Array.Copy throws.
-        Array.Copy(a.OrderByDescending(Function(entry) entry.r).Select(Function(entry) entry.G).ToArray(), samples, 1024)
+        Array.Copy(rateReadings.OrderByDescending(Function(entry) entry.r).Select(Function(entry) entry.G).ToArray(), samples, 1024)
         Call w6XGy5(samples)
         Dim spectrum As Double() = Xa1r3A(samples)
         Return New Object
@@ -107,13 +107,13 @@ Partial Public Class Kt8q4A
     End Function
     Public Function x6S5Co(ByVal count As Integer) As Dictionary(Of String, List(Of Double))
         Dim result As New Dictionary(Of String, List(Of Double))()
-        Dim hasPrimary As Boolean = a.Count >= 5
+        Dim hasPrimary As Boolean = rateReadings.Count >= 5
         If hasPrimary Then
-            Dim primary = a.OrderByDescending(Function(entry) entry.r)
+            Dim primary = rateReadings.OrderByDescending(Function(entry) entry.r)
         End If
-        Dim hasSecondary As Boolean = I.Count >= 5
+        Dim hasSecondary As Boolean = mineReadings.Count >= 5
         If hasSecondary Then
-            Dim secondary = I.OrderByDescending(Function(entry) entry.r)
+            Dim secondary = mineReadings.OrderByDescending(Function(entry) entry.r)
         End If
         Return result
     End Function

@@ -4,45 +4,45 @@ Partial Public Class Kt8q4A
 
 #Region "\ Fields /"
 
-    Private I As List(Of Qa70Pj)
-    Private a As List(Of Qa70Pj)
-    Private b As List(Of Qa70Pj)
-    Private L As List(Of f5TNo2)
+    Private mineReadings As List(Of Qa70Pj)
+    Private rateReadings As List(Of Qa70Pj)
+    Private carsReadings As List(Of Qa70Pj)
+    Private alerts As List(Of f5TNo2)
 
-    Private d As Double
-    Private x As Double
-    Private cp As Integer
-    Private c As Integer
-    Private r As Dictionary(Of String, Integer)
+    Private mineThreshold As Double
+    Private carsThreshold As Double
+    Private listingDays As Integer
+    Private minTrendSamples As Integer
+    Private limitsByName As Dictionary(Of String, Integer)
 
-    Private cq? As DateTime
+    Private carsLastQuery? As DateTime
 
-    Private P As c5N3Fd.g9ZWr3.Kn0i3C.Ex30Ln
+    Private settings As c5N3Fd.g9ZWr3.Kn0i3C.AlertSettings
 
 #End Region
 
 #Region "\ Methods /"
 
     Public Sub New()
-        Me.I = New List(Of Qa70Pj)()
-        Me.a = New List(Of Qa70Pj)()
-        Me.b = New List(Of Qa70Pj)()
-        Me.L = New List(Of f5TNo2)()
-        Me.P = New c5N3Fd.g9ZWr3.Kn0i3C.Ex30Ln()
-        Me.P.h = 7.5
+        Me.mineReadings = New List(Of Qa70Pj)()
+        Me.rateReadings = New List(Of Qa70Pj)()
+        Me.carsReadings = New List(Of Qa70Pj)()
+        Me.alerts = New List(Of f5TNo2)()
+        Me.settings = New c5N3Fd.g9ZWr3.Kn0i3C.AlertSettings()
+        Me.settings.RateThreshold = 7.5
         ' Thresholds of mine and cars
-        Me.d = 85
-        Me.x = 900
+        Me.mineThreshold = 85
+        Me.carsThreshold = 900
         ' Hours between queries
-        Me.P.G = 24
+        Me.settings.QueryIntervalHours = 24
         ' Days within which an estimate is listed
-        Me.cp = 7
+        Me.listingDays = 7
         ' Highest alert level
-        Me.P.n = 3
+        Me.settings.MaxAlertLevel = 3
         ' Samples needed for a trend
-        Me.c = 24
+        Me.minTrendSamples = 24
         ' Limits by name
-        Me.r = New Dictionary(Of String, Integer)() From {
+        Me.limitsByName = New Dictionary(Of String, Integer)() From {
             {"rates", 15},
             {"mine", 25},
             {"cars", 20}
@@ -56,7 +56,7 @@ Partial Public Class Kt8q4A
         If value <= 0 Then
             Throw New ArgumentException("Rate must be above zero")
         End If
-        Me.AddReading(Me.a, time, value, "Rate")
+        Me.AddReading(Me.rateReadings, time, value, "Rate")
     End Sub
 
     ''' <summary>
@@ -66,7 +66,7 @@ Partial Public Class Kt8q4A
         If value < -50 OrElse value > 150 Then
             Throw New ArgumentException("Mine value out of range")
         End If
-        Me.AddReading(Me.I, time, value, "Mine")
+        Me.AddReading(Me.mineReadings, time, value, "Mine")
     End Sub
 
     ''' <summary>
@@ -76,7 +76,7 @@ Partial Public Class Kt8q4A
         If value < 0 Then
             Throw New ArgumentException("Cars must not be negative")
         End If
-        Me.AddReading(Me.b, time, value, "Cars")
+        Me.AddReading(Me.carsReadings, time, value, "Cars")
     End Sub
 
     ''' <summary>
@@ -114,13 +114,13 @@ Partial Public Class Kt8q4A
 
         ' Only rates are estimated here; mine and cars have EstimateMineThresholdTime and
         ' EstimateCarsThresholdTime.
-        If name.ToLower() <> "rates" OrElse Not Me.a.Count >= Me.c Then
+        If name.ToLower() <> "rates" OrElse Not Me.rateReadings.Count >= Me.minTrendSamples Then
 
             Return Nothing
 
         End If
 
-        Dim ordered = From sample In Me.a
+        Dim ordered = From sample In Me.rateReadings
                       Order By sample.r
                       Select sample
 
@@ -132,7 +132,7 @@ Partial Public Class Kt8q4A
 
         End If
 
-        Return DateTime.Now.AddHours((Me.P.h - ordered.Last().G) / trend.r)
+        Return DateTime.Now.AddHours((Me.settings.RateThreshold - ordered.Last().G) / trend.r)
 
     End Function
 
@@ -140,15 +140,15 @@ Partial Public Class Kt8q4A
     ''' A series is configured to be reported once it holds readings.
     ''' </summary>
     Private Function HasRateReadings() As Boolean
-        Return Me.a.Count > 0
+        Return Me.rateReadings.Count > 0
     End Function
 
     Private Function HasMineReadings() As Boolean
-        Return Me.I.Count > 0
+        Return Me.mineReadings.Count > 0
     End Function
 
     Private Function HasCarsReadings() As Boolean
-        Return Me.b.Count > 0
+        Return Me.carsReadings.Count > 0
     End Function
 
     ''' <summary>
@@ -209,30 +209,31 @@ Partial Public Class Kt8q4A
 
         End If
 
-        ' Only categories expected within cp days are listed, each with its matching command.
-        If ratesEstimate.HasValue AndAlso (ratesEstimate.Value - DateTime.Now).TotalDays < Me.cp Then
+        ' Only categories expected within listingDays days are listed, each with its matching command.
+        If ratesEstimate.HasValue AndAlso (ratesEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
             alert.L.Add(CStr(vbLf) & "Rates")
             alert.Tags.Add(String.Concat("/lr", CStr(vbLf)))
 
         End If
 
-        If mineEstimate.HasValue AndAlso (mineEstimate.Value - DateTime.Now).TotalDays < Me.cp Then
+        If mineEstimate.HasValue AndAlso (mineEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
             alert.L.Add(CStr(vbTab) & "Mine")
             alert.Tags.Add(String.Concat("/lm", CStr(vbTab)))
 
         End If
 
-        If carsEstimate.HasValue AndAlso (carsEstimate.Value - DateTime.Now).TotalDays < Me.cp Then
+        If carsEstimate.HasValue AndAlso (carsEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
             alert.L.Add(CStr(vbFormFeed) + "Cars")
             alert.Tags.Add(String.Concat("/lp", CStr(vbFormFeed)))
 
         End If
 
-        ' The level is held between 1 and P.n. For example, level 3 with P.n = 2 stores 2.
-        alert.h(CStr(vbTab) & CStr(vbCr)) = Math.Min(Math.Max(alert.G, 1), Me.P.n)
+        ' The level is held between 1 and settings.MaxAlertLevel. For example, level 3 with a
+        ' MaxAlertLevel of 2 stores 2.
+        alert.h(CStr(vbTab) & CStr(vbCr)) = Math.Min(Math.Max(alert.G, 1), Me.settings.MaxAlertLevel)
 
         Return alert
 
@@ -240,14 +241,14 @@ Partial Public Class Kt8q4A
 
     Private Function EstimateMineThresholdTime() As DateTime?
 
-        ' Fewer than c samples give no estimate.
-        If Not Me.I.Count >= Me.c Then
+        ' Fewer than minTrendSamples samples give no estimate.
+        If Not Me.mineReadings.Count >= Me.minTrendSamples Then
 
             Return Nothing
 
         End If
 
-        Dim ordered = From sample In Me.I
+        Dim ordered = From sample In Me.mineReadings
                       Order By sample.r
                       Select sample
 
@@ -264,7 +265,7 @@ Partial Public Class Kt8q4A
         Dim lastValue As Double = ordered.Last().G
         ' Hours until the threshold at the trend's rate. For example, threshold 100, last value 80
         ' and rate 4 give 5 hours.
-        Dim hoursLeft As Double = (Me.d - lastValue) / trend.r
+        Dim hoursLeft As Double = (Me.mineThreshold - lastValue) / trend.r
 
         Return DateTime.Now.AddHours(hoursLeft)
 
@@ -272,13 +273,13 @@ Partial Public Class Kt8q4A
 
     Private Function EstimateCarsThresholdTime() As DateTime?
 
-        If Not Me.b.Count >= Me.c Then
+        If Not Me.carsReadings.Count >= Me.minTrendSamples Then
 
             Return Nothing
 
         End If
 
-        Dim ordered = From sample In Me.b
+        Dim ordered = From sample In Me.carsReadings
                       Order By sample.r
                       Select sample
 
@@ -291,7 +292,7 @@ Partial Public Class Kt8q4A
         End If
 
         Dim lastValue As Double = ordered.Last().G
-        Dim hoursLeft As Double = (Me.x - lastValue) / trend.r
+        Dim hoursLeft As Double = (Me.carsThreshold - lastValue) / trend.r
 
         Return DateTime.Now.AddHours(hoursLeft)
 
@@ -309,17 +310,17 @@ Partial Public Class Kt8q4A
 
             Case "rates"
 
-                lastQuery = Me.P.f
+                lastQuery = Me.settings.RateLastQuery
                 configured = Me.HasRateReadings()
 
             Case "mine"
 
-                lastQuery = Me.P.M
+                lastQuery = Me.settings.MineLastQuery
                 configured = Me.HasMineReadings()
 
             Case "cars"
 
-                lastQuery = Me.cq
+                lastQuery = Me.carsLastQuery
                 configured = Me.HasCarsReadings()
 
             Case Else
@@ -347,7 +348,7 @@ Partial Public Class Kt8q4A
         Dim elapsed As TimeSpan = DateTime.Now - lastQuery.Value
 
         ' Time Elapsed
-        Return elapsed.TotalHours >= Me.P.G
+        Return elapsed.TotalHours >= Me.settings.QueryIntervalHours
 
     End Function
 
@@ -368,26 +369,26 @@ Partial Public Class Kt8q4A
 
         If key = "rates" Then
 
-            lastValue = Me.a.Last().G
-            threshold = Me.P.h
+            lastValue = Me.rateReadings.Last().G
+            threshold = Me.settings.RateThreshold
             label = "Rate"
-            ' Stamping the query time restarts the P.G-hour wait in IsQueryDue, so each category is
-            ' reported at most once per interval.
-            Me.P.f = New DateTime?(DateTime.Now)
+            ' Stamping the query time restarts the QueryIntervalHours wait in IsQueryDue, so each
+            ' category is reported at most once per interval.
+            Me.settings.RateLastQuery = New DateTime?(DateTime.Now)
 
         ElseIf key = "mine" Then
 
-            lastValue = Me.I.Last().G
-            threshold = Me.d
+            lastValue = Me.mineReadings.Last().G
+            threshold = Me.mineThreshold
             label = "Mine"
-            Me.P.M = New DateTime?(DateTime.Now)
+            Me.settings.MineLastQuery = New DateTime?(DateTime.Now)
 
         ElseIf key = "cars" Then
 
-            lastValue = Me.b.Last().G
-            threshold = Me.x
+            lastValue = Me.carsReadings.Last().G
+            threshold = Me.carsThreshold
             label = "Cars"
-            Me.cq = New DateTime?(DateTime.Now)
+            Me.carsLastQuery = New DateTime?(DateTime.Now)
 
         Else
             Return String.Empty
@@ -436,7 +437,7 @@ Partial Public Class Kt8q4A
             Throw New ArgumentException("Scheduled Time Must not be a Future Date")
         End If
 
-        Me.L.Add(alert)
+        Me.alerts.Add(alert)
 
     End Sub
 
@@ -453,11 +454,11 @@ Partial Public Class Kt8q4A
 
             Dim entryKey As String = entry.Key.ToLower()
 
-            ' minalrt must not exceed P.n. Category entries need a recorded limit in r at least as
-            ' large as the requested value.
+            ' minalrt must not exceed settings.MaxAlertLevel. Category entries need a recorded
+            ' limit in limitsByName at least as large as the requested value.
             If entryKey = "minalrt" Then
 
-                If Not entry.Value <= Me.P.n Then
+                If Not entry.Value <= Me.settings.MaxAlertLevel Then
 
                     Return False
 
@@ -466,7 +467,7 @@ Partial Public Class Kt8q4A
             ElseIf entryKey = "rates" OrElse entryKey = "mine" OrElse
                 entryKey = "cars" Then
 
-                If Not Me.r.ContainsKey(entry.Key) OrElse Me.r(entry.Key) < entry.Value Then
+                If Not Me.limitsByName.ContainsKey(entry.Key) OrElse Me.limitsByName(entry.Key) < entry.Value Then
 
                     Return False
 

@@ -104,10 +104,10 @@ Namespace Global.c5N3Fd
                 Public Timer As System.Windows.Forms.Timer
             End Class
 
-            Public Class Ex30Ln
-                Public n As Integer
-                Public f, M As Date?
-                Public G, h As Double
+            Public Class AlertSettings
+                Public MaxAlertLevel As Integer
+                Public RateLastQuery, MineLastQuery As Date?
+                Public QueryIntervalHours, RateThreshold As Double
             End Class
 
             Public Class SensorState
