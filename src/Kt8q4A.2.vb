@@ -1,6 +1,6 @@
 Partial Public Class Kt8q4A
 
-    Sub i9R5Ta(ByVal entry As Ji0j4S)
+    Sub RevertCommand(ByVal entry As Ji0j4S)
         ' Validity is checked before any counter changes, so an invalid entry throws and leaves
         ' limitsByName untouched.
         If Not IsWithinLimits(entry) Then Throw New InvalidOperationException("Can't revert invalid command!")
@@ -16,9 +16,9 @@ Partial Public Class Kt8q4A
     End Sub
 
     ''' <summary>
-    ''' This mirrors i9R5Ta but does no validity check, so any entry is applied.
+    ''' This mirrors RevertCommand but does no validity check, so any entry is applied.
     ''' </summary>
-    Sub t0WSg8(ByVal entry As Ji0j4S)
+    Sub ApplyCommand(ByVal entry As Ji0j4S)
         For Each pair In entry.h
             Select Case pair.Key.ToLower
                 Case "purchase", "sold", "returned"
@@ -32,7 +32,7 @@ Partial Public Class Kt8q4A
     ''' header. Each line ends with vbLf plus a line break, which leaves a blank line between
     ''' entries.
     ''' </summary>
-    Function Gm17Pp() As String
+    Function FormatReadings() As String
         Dim builder As New Text.StringBuilder
         builder.AppendLine("-- SALES --")
         For Each item In rateReadings
@@ -51,9 +51,10 @@ Partial Public Class Kt8q4A
     End Function
 
     ''' <summary>
-    ''' Same body as a5ELj0, framed by banner lines and with a column header over the events table.
+    ''' Same body as FormatReport, framed by banner lines and with a column header over the events
+    ''' table.
     ''' </summary>
-    Function m0XJz2(ByVal entry As Ji0j4S) As String
+    Function FormatFramedReport(ByVal entry As Ji0j4S) As String
         Dim builder As Object = New Text.StringBuilder
         Dim result As IEnumerable(Of Char)
 
@@ -87,7 +88,7 @@ Partial Public Class Kt8q4A
     ''' The loop runs from index 0 to count inclusive, so it writes count + 1 hourly readings going
     ''' back from now.
     ''' </summary>
-    Sub Bc29Qk(ByVal count As Integer, Optional ByVal spikeChance As Double = 0.1)
+    Sub AddRandomReadings(ByVal count As Integer, Optional ByVal spikeChance As Double = 0.1)
         Dim generator As New Random
         Dim start As Date = Date.Now
         Dim total As Integer = count
@@ -125,7 +126,7 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' Adds exactly count items, and none when count is 0 or less.
     ''' </summary>
-    Public Sub d6D4Mk(ByVal count As Integer)
+    Public Sub AddRandomAlerts(ByVal count As Integer)
         Dim generator As New Random
         Dim start As Date = Date.Now
         Dim total As Integer = count
@@ -156,14 +157,14 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' Future dates fail. The five-year lower bound is inclusive.
     ''' </summary>
-    Public Function Qe89Ey(ByVal moment As Date) As Boolean
+    Public Function IsWithinLastFiveYears(ByVal moment As Date) As Boolean
 
         If moment > Date.Now Then Return False
 
         Return moment >= Date.Now.AddYears(-5)
 
     End Function
-    Function a5ELj0(ByVal entry As Ji0j4S) As String
+    Function FormatReport(ByVal entry As Ji0j4S) As String
         Dim builder As Object = New Text.StringBuilder
         CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
         CType(builder, Text.StringBuilder).AppendLine()

@@ -57,7 +57,7 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Due_checks_report_each_series_once_per_interval()
         Dim alerts As New Kt8q4A()
-        alerts.Bc29Qk(30, 0)
+        alerts.AddRandomReadings(30, 0)
         Dim lines As List(Of String) = alerts.GetDueReports()
         Assert.Equal(3, lines.Count)
         Assert.StartsWith("rates:", lines(0))
@@ -82,7 +82,7 @@ Public Class Kt8q4ATests
         Assert.Throws(Of ArgumentException)(Sub() alerts.AddCarsReading(Date.Now, -1))
         alerts.AddMineReading(Date.Now.AddHours(-73), 60)
         alerts.AddMineReading(Date.Now, -50)
-        Dim report As String = alerts.Gm17Pp()
+        Dim report As String = alerts.FormatReadings()
         Assert.Single(report.Split({"bought"}, StringSplitOptions.None).Skip(1))
         Assert.Contains("bought -50 x Mine", report)
     End Sub
@@ -98,16 +98,16 @@ Public Class Kt8q4ATests
         Assert.False(alerts.IsWithinLimits(overLimit))
         Assert.False(alerts.IsWithinLimits(unknownName))
         Assert.False(alerts.IsWithinLimits(overLevel))
-        Assert.Throws(Of InvalidOperationException)(Sub() alerts.i9R5Ta(overLimit))
-        alerts.i9R5Ta(withinLimit)
-        Assert.Throws(Of KeyNotFoundException)(Sub() alerts.t0WSg8(New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"sold", 1}}}))
+        Assert.Throws(Of InvalidOperationException)(Sub() alerts.RevertCommand(overLimit))
+        alerts.RevertCommand(withinLimit)
+        Assert.Throws(Of KeyNotFoundException)(Sub() alerts.ApplyCommand(New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"sold", 1}}}))
     End Sub
 
     <Fact>
     Public Sub Reports_show_cover_chapters_and_events()
         Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).ScheduleAlert()
-        Dim plain As String = New Kt8q4A().a5ELj0(alert)
-        Dim framed As String = New Kt8q4A().m0XJz2(alert)
+        Dim plain As String = New Kt8q4A().FormatReport(alert)
+        Dim framed As String = New Kt8q4A().FormatFramedReport(alert)
         Assert.Contains("Cover: 3", plain)
         Assert.Contains("* " & vbLf & "Rates", plain)
         Assert.Contains(vbTab & vbCr & New String(" "c, 18) & "|3", plain)
@@ -118,10 +118,10 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Generated_items_must_lie_in_the_past()
         Dim alerts As New Kt8q4A()
-        alerts.d6D4Mk(5)
+        alerts.AddRandomAlerts(5)
         Assert.Throws(Of ArgumentException)(Sub() alerts.AddAlert(New f5TNo2 With {.r = Date.Now.AddDays(1)}))
-        Assert.True(alerts.Qe89Ey(Date.Now.AddYears(-5).AddMinutes(1)))
-        Assert.False(alerts.Qe89Ey(Date.Now.AddYears(-5).AddMinutes(-1)))
+        Assert.True(alerts.IsWithinLastFiveYears(Date.Now.AddYears(-5).AddMinutes(1)))
+        Assert.False(alerts.IsWithinLastFiveYears(Date.Now.AddYears(-5).AddMinutes(-1)))
     End Sub
 
     <Fact>
