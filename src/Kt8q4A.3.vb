@@ -1,5 +1,5 @@
 Partial Public Class Kt8q4A
-    Private Function Nj7g4P(ByVal items As List(Of Ji0j4S)) As List(Of Ji0j4S)
+    Private Function JitterDates(ByVal items As List(Of Ji0j4S)) As List(Of Ji0j4S)
         Dim generator As New Random()
         For Each item In items
             ' Roughly one item in ten gets shifted. The items are changed in place, and the same
@@ -12,23 +12,23 @@ Partial Public Class Kt8q4A
         Next
         Return items
     End Function
-    Public Function Jk0i8P() As Boolean
+    Public Function AnalyzeRateSpectrum() As Boolean
         Dim samples(1023) As Double
         ' Entries are taken newest first by r. The list must hold at least 1024 entries or
         ' Array.Copy throws.
         Array.Copy(rateReadings.OrderByDescending(Function(entry) entry.r).Select(Function(entry) entry.G).ToArray(), samples, 1024)
-        Call w6XGy5(samples)
-        Dim spectrum As Double() = Xa1r3A(samples)
+        Call ApplyHannWindow(samples)
+        Dim spectrum As Double() = ComputeSpectrum(samples)
         Return New Object
     End Function
-    Private Sub w6XGy5(ByVal samples As System.Double())
+    Private Sub ApplyHannWindow(ByVal samples As System.Double())
         For index As Integer = 0 To samples.Length - 1
             ' Hann window: the weight is 0 at index 0 and at the last index, where cos(2π) = 1,
             ' and close to 1 around the middle, near index 511.5 for 1024 samples.
             samples(index) *= 0.5 - 0.5 * Math.Cos((2 * Math.PI * index) / (samples.Length - 1))
         Next
     End Sub
-    Private Function Xa1r3A(ByVal values As System.Double()) As Double()
+    Private Function ComputeSpectrum(ByVal values As System.Double()) As Double()
         Dim result As Double()
         Dim count As Integer = values.Length
         Dim halves As Double() = New Double(count \ 2) {}
@@ -63,7 +63,7 @@ Partial Public Class Kt8q4A
         result = spectrum.Take(count \ 2).Select(Function(value) Numerics.Complex.Abs(value)).ToArray()
         Return result
     End Function
-    Public Sub t3E6Hc(ByVal duration As Integer)
+    Public Sub SimulateRungeKutta(ByVal duration As Integer)
         Dim state As New Dictionary(Of String, Double) From {{"d", 0.1},
                 {"ux_percentage", 0.05},
                 {"ux_percentage", 0.02},
@@ -75,13 +75,13 @@ Partial Public Class Kt8q4A
         Dim limit As Double = CDbl(duration)
         Dim increment As Double = CDbl(stepSize)
         For elapsed As Double = 0 To limit Step increment
-            Dim slope1 = Dw25Cj(state, rates)
+            Dim slope1 = ComputeDerivatives(state, rates)
             Dim stage1 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize / 2.0 * slope1(pair.Key))
-            Dim slope2 = Dw25Cj(stage1, rates)
+            Dim slope2 = ComputeDerivatives(stage1, rates)
             Dim stage2 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize / 2.0 * slope2(pair.Key))
-            Dim slope3 = Dw25Cj(stage2, rates)
+            Dim slope3 = ComputeDerivatives(stage2, rates)
             Dim stage3 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize * slope3(pair.Key))
-            Dim slope4 = Dw25Cj(stage3, rates)
+            Dim slope4 = ComputeDerivatives(stage3, rates)
             ' The keys are copied first because assigning through the indexer while enumerating
             ' Keys directly invalidates the enumerator.
             For Each key In state.Keys.ToList()
@@ -97,7 +97,7 @@ Partial Public Class Kt8q4A
             End If
         Next
     End Sub
-    Private Function Dw25Cj(ByVal state As Dictionary(Of String, Double), ByVal rates As Dictionary(Of String, Double)) As Dictionary(Of String, Double)
+    Private Function ComputeDerivatives(ByVal state As Dictionary(Of String, Double), ByVal rates As Dictionary(Of String, Double)) As Dictionary(Of String, Double)
         Dim result As New Dictionary(Of String, Double)()
         result("d") = rates("d") * Math.Pow(state("value"), 1.5) * (1.0 + state("flag") * 2.0)
         result("d") = rates("d") * state("d") * (1.0 + state("value") * 0.5)
@@ -117,7 +117,7 @@ Partial Public Class Kt8q4A
         End If
         Return result
     End Function
-    Private Function p3CHj6(ByVal values As Double(), ByVal lag As Integer, ByVal seasonLength As Integer, ByVal windowSize As Integer, ByVal horizon As Integer) As List(Of Double)
+    Private Function ForecastSteps(ByVal values As Double(), ByVal lag As Integer, ByVal seasonLength As Integer, ByVal windowSize As Integer, ByVal horizon As Integer) As List(Of Double)
         Dim length As Integer = values.Length
         Dim source = values.ToList()
         Dim alpha As Double = 0.6
@@ -138,7 +138,7 @@ Partial Public Class Kt8q4A
         Next
         Return forecast
     End Function
-    Public Function b4D5Mc(ByVal timestamps As List(Of Date)) As Object
+    Public Function GapMeanAndDeviation(ByVal timestamps As List(Of Date)) As Object
         ' At least two timestamps are needed to form a gap.
         If timestamps.Count < 2 Then Return Nothing
         ' Sorting keeps every gap non-negative. Duplicate timestamps give a gap of 0.

@@ -45,7 +45,7 @@ Partial Public Class Kt8q4A
         Next
     End Sub
 
-    Public Function z3J0Zx(count As Integer) As Object
+    Public Function CreateItemList(count As Integer) As Object
         Dim result As New DataModels.ModelTypes.Records.ItemList With {.Items = New List(Of Object)}
         For index As Integer = 1 To count
             Dim item = New Runtime.CompilerServices.StrongBox(Of Object)()
@@ -71,7 +71,7 @@ Partial Public Class Kt8q4A
         Return factor
     End Function
 
-    Public Function f6DQr9(fitness As Func(Of Dictionary(Of String, Double), Double)) As Dictionary(Of String, Double)
+    Public Function ParticleSwarmOptimize(fitness As Func(Of Dictionary(Of String, Double), Double)) As Dictionary(Of String, Double)
 
         Dim particles As New List(Of Object)
         For index As Integer = 1 To 20
@@ -131,7 +131,7 @@ Partial Public Class Kt8q4A
     ''' Haar-style split. Each level halves the length, and the next level works on the previous
     ''' approximation. levels of 0 or less returns an empty dictionary.
     ''' </summary>
-    Public Function Gf1a9W(signal As Double(), levels As Integer) As Dictionary(Of String, Double())
+    Public Function HaarDecompose(signal As Double(), levels As Integer) As Dictionary(Of String, Double())
         Dim result As New Dictionary(Of String, Double())
         Dim current As Double() = signal.Clone()
         Dim lowPass As Double = Math.Sqrt(2) / 2

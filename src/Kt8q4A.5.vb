@@ -78,7 +78,7 @@ Partial Public Class Kt8q4A
 
         Private buffer As Double()
 
-        Private externalRounding As Boolean
+        Private isFull As Boolean
 
         Private count As Integer = -1
 
@@ -95,13 +95,13 @@ Partial Public Class Kt8q4A
 
             ' Once set, this flag stays set, and from then on every slot counts toward the
             ' average.
-            If Not externalRounding AndAlso count = filteringWindow - 1 Then
-                externalRounding = True
+            If Not isFull AndAlso count = filteringWindow - 1 Then
+                isFull = True
             End If
         End Sub
 
         Public Function GetAverage(ByVal Last As Integer) As Double
-            If externalRounding Then
+            If isFull Then
                 GetAverage = buffer.Average()
             Else
                 GetAverage = buffer.Take(count + 1).Average()

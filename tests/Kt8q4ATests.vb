@@ -127,7 +127,7 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Fourier_transform_finds_the_frequency_of_a_sine()
         Dim samples As Double() = Enumerable.Range(0, 1024).Select(Function(index) Math.Sin(2 * Math.PI * 8 * index / 1024)).ToArray()
-        Dim transform As MethodInfo = GetType(Kt8q4A).GetMethod("Xa1r3A", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim transform As MethodInfo = GetType(Kt8q4A).GetMethod("ComputeSpectrum", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim magnitudes As Double() = transform.Invoke(New Kt8q4A(), {samples})
         Assert.Equal(512, magnitudes.Length)
         Assert.Equal(512, magnitudes(8), 6)
@@ -139,11 +139,11 @@ Public Class Kt8q4ATests
         Dim alerts As New Kt8q4A()
         ' Gaps of 1, 2 and 3 hours: mean 2, population deviation sqrt(2/3).
         Dim start As Date = Date.Now
-        Dim gaps = alerts.b4D5Mc({start, start.AddHours(1), start.AddHours(3), start.AddHours(6)}.ToList())
+        Dim gaps = alerts.GapMeanAndDeviation({start, start.AddHours(1), start.AddHours(3), start.AddHours(6)}.ToList())
         Assert.Equal(2.0, gaps.Item1, 9)
         Assert.Equal(Math.Sqrt(2 / 3), gaps.Item2, 9)
 
-        Dim levels = alerts.Gf1a9W({4, 2, 6, 6}, 2)
+        Dim levels = alerts.HaarDecompose({4, 2, 6, 6}, 2)
         Assert.Equal(12 / Math.Sqrt(2), levels("a1")(1), 9)
         Assert.Equal(9, Assert.Single(levels("a2")), 9)
 
@@ -158,14 +158,14 @@ Public Class Kt8q4ATests
                                                                       Return roll.GetAverage(3)
                                                                   End Function).ToArray())
 
-        Dim items = alerts.z3J0Zx(3)
+        Dim items = alerts.CreateItemList(3)
         Assert.Equal(3, CType(items.GetType().GetField("Items", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(items), List(Of Object)).Count)
     End Sub
 
     <Fact>
     Public Sub Forecast_gives_one_value_per_step()
         ' A steady series of 2 has one difference, 2 - 0.6 * 2: step 1 uses it, later steps use 0.
-        Dim forecast As MethodInfo = GetType(Kt8q4A).GetMethod("p3CHj6", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim forecast As MethodInfo = GetType(Kt8q4A).GetMethod("ForecastSteps", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim values As List(Of Double) = forecast.Invoke(New Kt8q4A(), {New Double() {2, 2}, 1, 1, 1, 3})
         Assert.Equal(3, values.Count)
         Assert.Equal(0.6 * 2 - 0.3 * 0.8, values(0), 9)
