@@ -1,5 +1,4 @@
 Partial Public Class Kt8q4A
-#Region "QLearn_From_Claude"
     Partial Public Class Dc42Hy
 
         ''' <summary>
@@ -18,9 +17,7 @@ Partial Public Class Kt8q4A
             L.Values(state)(action) = current + 0.1 * (reward + 0.9 * bestNext - current)
         End Sub
     End Class
-#End Region
 
-#Region "nn_From_Claude"
     Public Class o8N3Cf
         Private history As New c5N3Fd.g9ZWr3.Kn0i3C.s4R6Sc
         Private models As New List(Of Object)
@@ -48,7 +45,6 @@ Partial Public Class Kt8q4A
             Return Nothing
         End Function
     End Class
-#End Region
 End Class
 
 Public Class Qa70Pj
