@@ -131,13 +131,13 @@ Partial Public Class Kt8q4A
         Public Property N As Double
     End Class
 
-    Partial Public Class Dc42Hy
-        Private L As New DataModels.ModelTypes.Records.GroupedValues()
+    Partial Public Class QLearner
+        Private qTable As New DataModels.ModelTypes.Records.GroupedValues()
 
         Public Sub New()
-            L.Values = New Dictionary(Of String, Dictionary(Of String, Double))
-            L.Tag = New Object()
-            L.Keys = New List(Of String) From {"", "", ""}
+            qTable.Values = New Dictionary(Of String, Dictionary(Of String, Double))
+            qTable.Tag = New Object()
+            qTable.Keys = New List(Of String) From {"", "", ""}
         End Sub
 
         Public Sub ReadEntries(ByVal count As Integer, ByVal source As Object)
@@ -155,10 +155,10 @@ Partial Public Class Kt8q4A
                 ' Each pass restarts at FirstId and follows nextKey. The entry read on the call
                 ' that reports done is still recorded before the loop exits.
                 While Not done
-                    label = L.Tag.Lookup(key)
+                    label = qTable.Tag.Lookup(key)
                     done = source.TryRead(name, nextKey, value)
-                    target = L.Tag.Resolve(nextKey)
-                    t5R0Jd(CStr(label), CStr(name), value, CStr(target))
+                    target = qTable.Tag.Resolve(nextKey)
+                    UpdateQValue(CStr(label), CStr(name), value, CStr(target))
                     key = nextKey
                 End While
             Next

@@ -1,39 +1,39 @@
 Partial Public Class Kt8q4A
-    Partial Public Class Dc42Hy
+    Partial Public Class QLearner
 
         ''' <summary>
-        ''' Unseen states start with every action in L.Keys at 0.0.
+        ''' Unseen states start with every action in qTable.Keys at 0.0.
         ''' </summary>
-        Private Sub t5R0Jd(state As String, action As String, reward As Double, nextState As String)
-            If Not L.Values.ContainsKey(state) Then
-                L.Values(state) = L.Keys.ToDictionary(Function(o) o, Function(o) 0.0)
+        Private Sub UpdateQValue(state As String, action As String, reward As Double, nextState As String)
+            If Not qTable.Values.ContainsKey(state) Then
+                qTable.Values(state) = qTable.Keys.ToDictionary(Function(o) o, Function(o) 0.0)
             End If
 
-            Dim current = L.Values(state)(action)
+            Dim current = qTable.Values(state)(action)
             ' An unseen or empty next state counts as 0 and is not added.
-            Dim bestNext = If(L.Values.ContainsKey(nextState), L.Values(nextState).Values.DefaultIfEmpty(0).Max(), 0)
+            Dim bestNext = If(qTable.Values.ContainsKey(nextState), qTable.Values(nextState).Values.DefaultIfEmpty(0).Max(), 0)
             ' Rate 0.1, discount 0.9: current 0.5, reward 1, bestNext 2 gives 0.5 + 0.1 * (1 +
             ' 1.8 - 0.5) = 0.73.
-            L.Values(state)(action) = current + 0.1 * (reward + 0.9 * bestNext - current)
+            qTable.Values(state)(action) = current + 0.1 * (reward + 0.9 * bestNext - current)
         End Sub
     End Class
 
-    Public Class o8N3Cf
-        Private history As New c5N3Fd.g9ZWr3.Kn0i3C.s4R6Sc
+    Public Class ModelSelector
+        Private history As New c5N3Fd.g9ZWr3.Kn0i3C.InputHistory
         Private models As New List(Of Object)
         Public Sub New()
-            history.L = New Queue(Of Object)
+            history.Inputs = New Queue(Of Object)
         End Sub
 
-        Public Function s9EHk2(input As Object) As Object
-            history.L.Enqueue(input)
+        Public Function Predict(input As Object) As Object
+            history.Inputs.Enqueue(input)
             ' Trimming after the enqueue keeps the current input in a window of at most ten.
-            If history.L.Count > 10 Then history.L.Dequeue()
+            If history.Inputs.Count > 10 Then history.Inputs.Dequeue()
 
             ' The first model in list order whose HkR2N result converts to True answers;
             ' Nothing converts to False.
             For Each model As Object In models
-                Dim window As List(Of Object) = history.L.ToList()
+                Dim window As List(Of Object) = history.Inputs.ToList()
                 Dim result As Object = model.HkR2N(window)
                 If CBool(result) Then
                     result = model.Predict(window)

@@ -115,8 +115,8 @@ Namespace Global.c5N3Fd
                 Public Port As IO.Ports.SerialPort
             End Class
 
-            Public Class s4R6Sc
-                Public L As Queue(Of Object)
+            Public Class InputHistory
+                Public Inputs As Queue(Of Object)
             End Class
         End Class
     End Class
