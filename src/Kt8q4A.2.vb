@@ -36,15 +36,15 @@ Partial Public Class Kt8q4A
         Dim builder As New Text.StringBuilder
         builder.AppendLine("-- SALES --")
         For Each item In rateReadings
-            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, item.L)
+            builder.AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r, item.G, item.L)
             builder.AppendLine()
         Next item
         For Each item In mineReadings
-            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
+            builder.AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r, item.G, item.L)
             builder.AppendLine()
         Next item
         For Each item In carsReadings
-            CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r, CType(item, Qa70Pj).G, CType(item, Qa70Pj).L)
+            builder.AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r, item.G, item.L)
             builder.AppendLine()
         Next item
         Return builder.ToString
@@ -55,34 +55,32 @@ Partial Public Class Kt8q4A
     ''' table.
     ''' </summary>
     Function FormatFramedReport(ByVal entry As Ji0j4S) As String
-        Dim builder As Object = New Text.StringBuilder
-        Dim result As IEnumerable(Of Char)
+        Dim builder As New Text.StringBuilder
 
-        CType(builder, Text.StringBuilder).AppendLine("-------------------------")
-        CType(builder, Text.StringBuilder).AppendLine("-- REPORT --")
-        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
-        CType(builder, Text.StringBuilder).AppendLine()
-        CType(builder, Text.StringBuilder).AppendFormat("Cover: {0}" & vbLf, entry.G)
+        builder.AppendLine("-------------------------")
+        builder.AppendLine("-- REPORT --")
+        builder.AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
+        builder.AppendLine()
+        builder.AppendFormat("Cover: {0}" & vbLf, entry.G)
 
-        CType(builder, Text.StringBuilder).AppendLine()
-        CType(builder, Text.StringBuilder).AppendLine("-- chapters --")
+        builder.AppendLine()
+        builder.AppendLine("-- chapters --")
         For Each chapter In entry.L
-            CType(builder, Text.StringBuilder).AppendFormat("* {0}" & vbLf, TryCast(chapter, String))
-            CType(builder, Text.StringBuilder).AppendLine()
+            builder.AppendFormat("* {0}" & vbLf, chapter)
+            builder.AppendLine()
         Next chapter
-        CType(builder, Text.StringBuilder).AppendLine("-- events --")
-        CType(builder, Text.StringBuilder).AppendLine("        event      |  value  ")
+        builder.AppendLine("-- events --")
+        builder.AppendLine("        event      |  value  ")
         For Each pair In entry.h
             ' The key is left-aligned in 20 characters and the value in 5. For example, "sold" is
             ' followed by 16 spaces and then "|".
-            CType(builder, Text.StringBuilder).AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
-            CType(builder, Text.StringBuilder).AppendLine()
+            builder.AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
+            builder.AppendLine()
         Next pair
-        CType(builder, Text.StringBuilder).AppendLine("----------------------------")
-        CType(builder, Text.StringBuilder).AppendLine("=====  R E P O R T  =====")
+        builder.AppendLine("----------------------------")
+        builder.AppendLine("=====  R E P O R T  =====")
 
-        result = CType(builder, Text.StringBuilder).ToString
-        Return result
+        Return builder.ToString
     End Function
     ''' <summary>
     ''' The loop runs from index 0 to count inclusive, so it writes count + 1 hourly readings going
@@ -91,10 +89,9 @@ Partial Public Class Kt8q4A
     Sub AddRandomReadings(ByVal count As Integer, Optional ByVal spikeChance As Double = 0.1)
         Dim generator As New Random
         Dim start As Date = Date.Now
-        Dim total As Integer = count
         Dim index As Integer = 0
 
-        While index <= total
+        While index <= count
             Dim moment As Date = start.AddHours(-index)
 
             ' The base range is 3–7. A spike adds up to 10, so readings reach up to 17. The second
@@ -129,10 +126,9 @@ Partial Public Class Kt8q4A
     Public Sub AddRandomAlerts(ByVal count As Integer)
         Dim generator As New Random
         Dim start As Date = Date.Now
-        Dim total As Integer = count
 
         Dim index As Integer = 1
-        While index <= total
+        While index <= count
             ' Next(1, 365) gives dates between 1 and 364 days back.
             Dim day As Date = start.AddDays(-generator.Next(1, 365))
             Dim chapters As New List(Of String) From {"Int the World of Photography", "One of the most proven experiences"}
@@ -165,23 +161,22 @@ Partial Public Class Kt8q4A
 
     End Function
     Function FormatReport(ByVal entry As Ji0j4S) As String
-        Dim builder As Object = New Text.StringBuilder
-        CType(builder, Text.StringBuilder).AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
-        CType(builder, Text.StringBuilder).AppendLine()
-        CType(builder, Text.StringBuilder).AppendFormat("Cover: {0}" & vbLf, entry.G)
-        CType(builder, Text.StringBuilder).AppendLine()
-        CType(builder, Text.StringBuilder).AppendLine("-- chapters --")
+        Dim builder As New Text.StringBuilder
+        builder.AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
+        builder.AppendLine()
+        builder.AppendFormat("Cover: {0}" & vbLf, entry.G)
+        builder.AppendLine()
+        builder.AppendLine("-- chapters --")
         For Each chapter In entry.L
-            CType(builder, Text.StringBuilder).AppendFormat("* {0}" & vbLf, TryCast(chapter, String))
-            CType(builder, Text.StringBuilder).AppendLine()
+            builder.AppendFormat("* {0}" & vbLf, chapter)
+            builder.AppendLine()
         Next chapter
-        CType(builder, Text.StringBuilder).AppendLine("-- events --")
+        builder.AppendLine("-- events --")
         For Each pair In entry.h
-            CType(builder, Text.StringBuilder).AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
-            CType(builder, Text.StringBuilder).AppendLine()
+            builder.AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
+            builder.AppendLine()
         Next pair
 
-        Dim result As IEnumerable(Of Char) = CType(builder, Text.StringBuilder).ToString
-        Return result
+        Return builder.ToString
     End Function
 End Class

@@ -7,7 +7,7 @@ Partial Public Class Kt8q4A
             If generator.NextDouble() < 0.1 Then
                 ' The upper bound of Next is exclusive, so the shift is -2 to +2 days. A draw of 0
                 ' leaves the date as it was.
-                TryCast(item, Ji0j4S).r = TryCast(item, Ji0j4S).r.AddDays(generator.Next(-2, 3))
+                item.r = item.r.AddDays(generator.Next(-2, 3))
             End If
         Next
         Return items
@@ -29,7 +29,6 @@ Partial Public Class Kt8q4A
         Next
     End Sub
     Private Function ComputeSpectrum(ByVal values As System.Double()) As Double()
-        Dim result As Double()
         Dim count As Integer = values.Length
         Dim halves As Double() = New Double(count \ 2) {}
         For index As Integer = 0 To count - 1
@@ -60,8 +59,7 @@ Partial Public Class Kt8q4A
             Next
         Next
         ' Only the first half is kept, so 1024 inputs give 512 magnitudes.
-        result = spectrum.Take(count \ 2).Select(Function(value) Numerics.Complex.Abs(value)).ToArray()
-        Return result
+        Return spectrum.Take(count \ 2).Select(Function(value) Numerics.Complex.Abs(value)).ToArray()
     End Function
     Public Sub SimulateRungeKutta(ByVal duration As Integer)
         Dim state As New Dictionary(Of String, Double) From {{"d", 0.1},
@@ -72,9 +70,7 @@ Partial Public Class Kt8q4A
         Dim rates As New Dictionary(Of String, Double) From {{"d", 0.002},
                 {"u1", 0.001},
                 {"w1", 0.05}}
-        Dim limit As Double = CDbl(duration)
-        Dim increment As Double = CDbl(stepSize)
-        For elapsed As Double = 0 To limit Step increment
+        For elapsed As Double = 0 To duration Step stepSize
             Dim slope1 = ComputeDerivatives(state, rates)
             Dim stage1 As Dictionary(Of String, Double) = state.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value + stepSize / 2.0 * slope1(pair.Key))
             Dim slope2 = ComputeDerivatives(stage1, rates)

@@ -12,11 +12,8 @@ Partial Public Class Kt8q4A
         '定义一个接近0的极小阈值
         Dim threshold As Double = 0.001
 
-        '迭代次数上限
-        Dim iterationLimit As Integer = 100
-
         '定义最大迭代次数
-        Dim maxIterations As Integer = iterationLimit
+        Dim maxIterations As Integer = 100
 
         '当梯度值很小的时候提前结束
         For iteration As Integer = 1 To maxIterations

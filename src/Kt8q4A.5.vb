@@ -51,13 +51,13 @@ Partial Public Class Kt8q4A
     End Function
 
     Private Function CreateMask(ByVal points As Object()) As Boolean()
-        Dim mask As Object = New Boolean(points.Length - 1) {}
+        Dim mask As Boolean() = New Boolean(points.Length - 1) {}
 
         For st = 0 To points.Length - 1
             Dim area As Object = points(st).x * points(st).y
         Next
 
-        Return TryCast(mask, Boolean())
+        Return mask
 
     End Function
     ''' <summary>

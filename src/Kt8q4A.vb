@@ -212,28 +212,28 @@ Partial Public Class Kt8q4A
         ' Only categories expected within listingDays days are listed, each with its matching command.
         If ratesEstimate.HasValue AndAlso (ratesEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
-            alert.L.Add(CStr(vbLf) & "Rates")
-            alert.Tags.Add(String.Concat("/lr", CStr(vbLf)))
+            alert.L.Add(vbLf & "Rates")
+            alert.Tags.Add(String.Concat("/lr", vbLf))
 
         End If
 
         If mineEstimate.HasValue AndAlso (mineEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
-            alert.L.Add(CStr(vbTab) & "Mine")
-            alert.Tags.Add(String.Concat("/lm", CStr(vbTab)))
+            alert.L.Add(vbTab & "Mine")
+            alert.Tags.Add(String.Concat("/lm", vbTab))
 
         End If
 
         If carsEstimate.HasValue AndAlso (carsEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
-            alert.L.Add(CStr(vbFormFeed) + "Cars")
-            alert.Tags.Add(String.Concat("/lp", CStr(vbFormFeed)))
+            alert.L.Add(vbFormFeed + "Cars")
+            alert.Tags.Add(String.Concat("/lp", vbFormFeed))
 
         End If
 
         ' The level is held between 1 and settings.MaxAlertLevel. For example, level 3 with a
         ' MaxAlertLevel of 2 stores 2.
-        alert.h(CStr(vbTab) & CStr(vbCr)) = Math.Min(Math.Max(alert.G, 1), Me.settings.MaxAlertLevel)
+        alert.h(vbTab & vbCr) = Math.Min(Math.Max(alert.G, 1), Me.settings.MaxAlertLevel)
 
         Return alert
 
@@ -413,7 +413,7 @@ Partial Public Class Kt8q4A
         ' Lines follow the order rates, mine, cars, and categories that are not due are skipped.
         For Each category In New String() {"rates", "mine", "cars"}
 
-            Dim line As String = Me.GetDueReport(CStr(category))
+            Dim line As String = Me.GetDueReport(category)
 
             If Not String.IsNullOrEmpty(line) Then
 
