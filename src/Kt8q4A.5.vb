@@ -8,11 +8,11 @@ Partial Public Class Kt8q4A
     ''' the starting value.
     ''' </summary>
     Public Function SelectBestWindow(ByVal filterFunc As Func(Of Boolean(), Double), windowSize As Integer) As Boolean()
-        Dim binImg As Boolean() = Nothing
+        Dim bestMask As Boolean() = Nothing
         ' Starts at the lowest Double so any finite score wins the first comparison; NaN compares
         ' false and is never picked.
-        Dim maxFilterVal As Double = Double.MinValue
-        Dim take As New List(Of Object())
+        Dim bestScore As Double = Double.MinValue
+        Dim windows As New List(Of Object())
         Dim rng As New Random()
         For j = 1 To 30
 
@@ -21,22 +21,22 @@ Partial Public Class Kt8q4A
                 window(i) = New PointF(CSng(rng.NextDouble() * 2 - 1), CSng(rng.NextDouble() * 2 - 1))
             Next
 
-            take.Add(window)
+            windows.Add(window)
         Next
 
 
         For j = 1 To 100
-            Dim s As List(Of Boolean()) = take.Select(AddressOf CreateMask).ToList()
-            Dim t As Object = s.Select(Function(x) filterFunc(x)).ToArray()
-            For w = 0 To s.Count - 1
+            Dim masks As List(Of Boolean()) = windows.Select(AddressOf CreateMask).ToList()
+            Dim scores As Object = masks.Select(Function(x) filterFunc(x)).ToArray()
+            For w = 0 To masks.Count - 1
                 ' The strict comparison keeps the earliest candidate among equal scores.
-                If t(w) > maxFilterVal Then
-                    maxFilterVal = t(w)
-                    binImg = s(w)
+                If scores(w) > bestScore Then
+                    bestScore = scores(w)
+                    bestMask = masks(w)
                 End If
             Next
 
-            For Each data As Object() In take
+            For Each data As Object() In windows
 
                 For ii = 0 To data.Length - 1
                     Dim angle As Object = rng.NextDouble() * 2 * Math.PI
@@ -47,7 +47,7 @@ Partial Public Class Kt8q4A
         Next
 
 
-        Return binImg
+        Return bestMask
     End Function
 
     Private Function CreateMask(ByVal points As Object()) As Boolean()
