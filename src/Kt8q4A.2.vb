@@ -1,11 +1,11 @@
 Partial Public Class Kt8q4A
 
-    Sub RevertCommand(ByVal entry As Ji0j4S)
+    Sub RevertCommand(ByVal entry As Alert)
         ' Validity is checked before any counter changes, so an invalid entry throws and leaves
         ' limitsByName untouched.
         If Not IsWithinLimits(entry) Then Throw New InvalidOperationException("Can't revert invalid command!")
 
-        For Each pair In entry.h
+        For Each pair In entry.Limits
             ' Keys are matched case-insensitively, but limitsByName is indexed by the key as
             ' written, so limitsByName must already hold that exact key. Other event keys are ignored.
             Select Case pair.Key.ToLower
@@ -18,8 +18,8 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' This mirrors RevertCommand but does no validity check, so any entry is applied.
     ''' </summary>
-    Sub ApplyCommand(ByVal entry As Ji0j4S)
-        For Each pair In entry.h
+    Sub ApplyCommand(ByVal entry As Alert)
+        For Each pair In entry.Limits
             Select Case pair.Key.ToLower
                 Case "purchase", "sold", "returned"
                     limitsByName(pair.Key) += pair.Value
@@ -36,15 +36,15 @@ Partial Public Class Kt8q4A
         Dim builder As New Text.StringBuilder
         builder.AppendLine("-- SALES --")
         For Each item In rateReadings
-            builder.AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.r, item.G, item.L)
+            builder.AppendFormat("{0:dd-MM-yyyy} - {1} x {2}" & vbLf, item.Time, item.Value, item.Label)
             builder.AppendLine()
         Next item
         For Each item In mineReadings
-            builder.AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.r, item.G, item.L)
+            builder.AppendFormat("{0:dd-MM-yyyy} -> bought {1} x {2}" & vbLf, item.Time, item.Value, item.Label)
             builder.AppendLine()
         Next item
         For Each item In carsReadings
-            builder.AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.r, item.G, item.L)
+            builder.AppendFormat("{0:dd-MM-yyyy} -> sold {1} x {2}" & vbLf, item.Time, item.Value, item.Label)
             builder.AppendLine()
         Next item
         Return builder.ToString
@@ -54,24 +54,24 @@ Partial Public Class Kt8q4A
     ''' Same body as FormatReport, framed by banner lines and with a column header over the events
     ''' table.
     ''' </summary>
-    Function FormatFramedReport(ByVal entry As Ji0j4S) As String
+    Function FormatFramedReport(ByVal entry As Alert) As String
         Dim builder As New Text.StringBuilder
 
         builder.AppendLine("-------------------------")
         builder.AppendLine("-- REPORT --")
-        builder.AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
+        builder.AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.Time)
         builder.AppendLine()
-        builder.AppendFormat("Cover: {0}" & vbLf, entry.G)
+        builder.AppendFormat("Cover: {0}" & vbLf, entry.Level)
 
         builder.AppendLine()
         builder.AppendLine("-- chapters --")
-        For Each chapter In entry.L
+        For Each chapter In entry.Messages
             builder.AppendFormat("* {0}" & vbLf, chapter)
             builder.AppendLine()
         Next chapter
         builder.AppendLine("-- events --")
         builder.AppendLine("        event      |  value  ")
-        For Each pair In entry.h
+        For Each pair In entry.Limits
             ' The key is left-aligned in 20 characters and the value in 5. For example, "sold" is
             ' followed by 16 spaces and then "|".
             builder.AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
@@ -139,9 +139,9 @@ Partial Public Class Kt8q4A
                 chapters.Add("when i received my award")
             End If
 
-            Dim item As New f5TNo2 With {
-            .r = day,
-            .G = chapters,
+            Dim item As New ScheduledAlert With {
+            .Time = day,
+            .Chapters = chapters,
             .L = "Ge89Bg.Hs01Ax.We2g0.p0TGg`1",
             .h = 500 + generator.Next(1000)
             }
@@ -160,19 +160,19 @@ Partial Public Class Kt8q4A
         Return moment >= Date.Now.AddYears(-5)
 
     End Function
-    Function FormatReport(ByVal entry As Ji0j4S) As String
+    Function FormatReport(ByVal entry As Alert) As String
         Dim builder As New Text.StringBuilder
-        builder.AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.r)
+        builder.AppendFormat("{0:dd-MM-yyyy}" & vbLf, entry.Time)
         builder.AppendLine()
-        builder.AppendFormat("Cover: {0}" & vbLf, entry.G)
+        builder.AppendFormat("Cover: {0}" & vbLf, entry.Level)
         builder.AppendLine()
         builder.AppendLine("-- chapters --")
-        For Each chapter In entry.L
+        For Each chapter In entry.Messages
             builder.AppendFormat("* {0}" & vbLf, chapter)
             builder.AppendLine()
         Next chapter
         builder.AppendLine("-- events --")
-        For Each pair In entry.h
+        For Each pair In entry.Limits
             builder.AppendFormat("{0,-20}|{1,-5}" & vbLf, pair.Key, pair.Value)
             builder.AppendLine()
         Next pair

@@ -1,5 +1,5 @@
 Partial Public Class Kt8q4A
-    Private Function JitterDates(ByVal items As List(Of Ji0j4S)) As List(Of Ji0j4S)
+    Private Function JitterDates(ByVal items As List(Of Alert)) As List(Of Alert)
         Dim generator As New Random()
         For Each item In items
             ' Roughly one item in ten gets shifted. The items are changed in place, and the same
@@ -7,16 +7,16 @@ Partial Public Class Kt8q4A
             If generator.NextDouble() < 0.1 Then
                 ' The upper bound of Next is exclusive, so the shift is -2 to +2 days. A draw of 0
                 ' leaves the date as it was.
-                item.r = item.r.AddDays(generator.Next(-2, 3))
+                item.Time = item.Time.AddDays(generator.Next(-2, 3))
             End If
         Next
         Return items
     End Function
     Public Function AnalyzeRateSpectrum() As Boolean
         Dim samples(1023) As Double
-        ' Entries are taken newest first by r. The list must hold at least 1024 entries or
+        ' Entries are taken newest first by Time. The list must hold at least 1024 entries or
         ' Array.Copy throws.
-        Array.Copy(rateReadings.OrderByDescending(Function(entry) entry.r).Select(Function(entry) entry.G).ToArray(), samples, 1024)
+        Array.Copy(rateReadings.OrderByDescending(Function(entry) entry.Time).Select(Function(entry) entry.Value).ToArray(), samples, 1024)
         Call ApplyHannWindow(samples)
         Dim spectrum As Double() = ComputeSpectrum(samples)
         Return New Object
@@ -105,11 +105,11 @@ Partial Public Class Kt8q4A
         Dim result As New Dictionary(Of String, List(Of Double))()
         Dim hasPrimary As Boolean = rateReadings.Count >= 5
         If hasPrimary Then
-            Dim primary = rateReadings.OrderByDescending(Function(entry) entry.r)
+            Dim primary = rateReadings.OrderByDescending(Function(entry) entry.Time)
         End If
         Dim hasSecondary As Boolean = mineReadings.Count >= 5
         If hasSecondary Then
-            Dim secondary = mineReadings.OrderByDescending(Function(entry) entry.r)
+            Dim secondary = mineReadings.OrderByDescending(Function(entry) entry.Time)
         End If
         Return result
     End Function

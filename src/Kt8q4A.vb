@@ -4,10 +4,10 @@ Partial Public Class Kt8q4A
 
 #Region "\ Fields /"
 
-    Private mineReadings As List(Of Qa70Pj)
-    Private rateReadings As List(Of Qa70Pj)
-    Private carsReadings As List(Of Qa70Pj)
-    Private alerts As List(Of f5TNo2)
+    Private mineReadings As List(Of Reading)
+    Private rateReadings As List(Of Reading)
+    Private carsReadings As List(Of Reading)
+    Private alerts As List(Of ScheduledAlert)
 
     Private mineThreshold As Double
     Private carsThreshold As Double
@@ -24,10 +24,10 @@ Partial Public Class Kt8q4A
 #Region "\ Methods /"
 
     Public Sub New()
-        Me.mineReadings = New List(Of Qa70Pj)()
-        Me.rateReadings = New List(Of Qa70Pj)()
-        Me.carsReadings = New List(Of Qa70Pj)()
-        Me.alerts = New List(Of f5TNo2)()
+        Me.mineReadings = New List(Of Reading)()
+        Me.rateReadings = New List(Of Reading)()
+        Me.carsReadings = New List(Of Reading)()
+        Me.alerts = New List(Of ScheduledAlert)()
         Me.settings = New c5N3Fd.g9ZWr3.Kn0i3C.AlertSettings()
         Me.settings.RateThreshold = 7.5
         ' Thresholds of mine and cars
@@ -82,32 +82,32 @@ Partial Public Class Kt8q4A
     ''' <summary>
     ''' Readings older than 72 hours, counted from now, are dropped.
     ''' </summary>
-    Private Sub AddReading(ByVal samples As List(Of Qa70Pj), ByVal time As DateTime, ByVal value As Double, ByVal label As String)
-        samples.Add(New Qa70Pj() With {.r = time, .G = value, .L = label})
+    Private Sub AddReading(ByVal samples As List(Of Reading), ByVal time As DateTime, ByVal value As Double, ByVal label As String)
+        samples.Add(New Reading() With {.Time = time, .Value = value, .Label = label})
         Dim cutoff As DateTime = DateTime.Now.AddHours(-72)
-        samples.RemoveAll(Function(sample) sample.r < cutoff)
+        samples.RemoveAll(Function(sample) sample.Time < cutoff)
     End Sub
 
     ''' <summary>
-    ''' Least-squares line through (hours since the first sample, value), so r is the change per
+    ''' Least-squares line through (hours since the first sample, value), so Slope is the change per
     ''' hour. Values are measured from the first sample's value, so a steady series sums to exactly
     ''' 0 and has no slope. Fewer than two samples give no trend.
     ''' </summary>
-    Private Function FitTrend(ByVal samples As List(Of Qa70Pj)) As f4THg3
+    Private Function FitTrend(ByVal samples As List(Of Reading)) As Trend
         If samples.Count < 2 Then
             Return Nothing
         End If
-        Dim start As DateTime = samples(0).r
-        Dim first As Double = samples(0).G
-        Dim xs As Double() = samples.Select(Function(sample) (sample.r - start).TotalHours).ToArray()
-        Dim ys As Double() = samples.Select(Function(sample) sample.G - first).ToArray()
+        Dim start As DateTime = samples(0).Time
+        Dim first As Double = samples(0).Value
+        Dim xs As Double() = samples.Select(Function(sample) (sample.Time - start).TotalHours).ToArray()
+        Dim ys As Double() = samples.Select(Function(sample) sample.Value - first).ToArray()
         Dim count As Integer = xs.Length
         Dim sumX As Double = xs.Sum()
         Dim sumY As Double = ys.Sum()
         Dim sumXY As Double = xs.Zip(ys, Function(left, right) left * right).Sum()
         Dim sumXX As Double = xs.Sum(Function(value) value * value)
         Dim slope As Double = (count * sumXY - sumX * sumY) / (count * sumXX - sumX * sumX)
-        Return New f4THg3() With {.r = slope, .I = first + (sumY - slope * sumX) / count}
+        Return New Trend() With {.Slope = slope, .Intercept = first + (sumY - slope * sumX) / count}
     End Function
 
     Private Function EstimateThresholdTime(ByVal name As String) As DateTime?
@@ -121,18 +121,18 @@ Partial Public Class Kt8q4A
         End If
 
         Dim ordered = From sample In Me.rateReadings
-                      Order By sample.r
+                      Order By sample.Time
                       Select sample
 
-        Dim trend As f4THg3 = FitTrend(ordered.ToList())
+        Dim trend As Trend = FitTrend(ordered.ToList())
 
-        If trend Is Nothing OrElse trend.r <= 0 Then
+        If trend Is Nothing OrElse trend.Slope <= 0 Then
 
             Return Nothing
 
         End If
 
-        Return DateTime.Now.AddHours((Me.settings.RateThreshold - ordered.Last().G) / trend.r)
+        Return DateTime.Now.AddHours((Me.settings.RateThreshold - ordered.Last().Value) / trend.Slope)
 
     End Function
 
@@ -160,12 +160,12 @@ Partial Public Class Kt8q4A
         deviation = Math.Sqrt(values.Sum(Function(value) (value - average) * (value - average)) / values.Count)
     End Sub
 
-    Public Function ScheduleAlert() As Ji0j4S
-        Dim alert As Ji0j4S = New Ji0j4S() With {
-            .r = DateTime.Now.AddDays(7),
-            .G = 1,
-            .L = New List(Of String),
-            .h = New Dictionary(Of String, Integer),
+    Public Function ScheduleAlert() As Alert
+        Dim alert As Alert = New Alert() With {
+            .Time = DateTime.Now.AddDays(7),
+            .Level = 1,
+            .Messages = New List(Of String),
+            .Limits = New Dictionary(Of String, Integer),
             .Tags = New List(Of String)
         }
 
@@ -192,48 +192,48 @@ Partial Public Class Kt8q4A
         If daysLeft < 3.0 Then
 
             ' Less than 3 days remain
-            alert.r = DateTime.Now.AddHours(12)
-            alert.G = 3
+            alert.Time = DateTime.Now.AddHours(12)
+            alert.Level = 3
 
         ElseIf daysLeft < 7.0 Then
 
             ' Less than 7 days remain
-            alert.r = earliest.AddDays(-1)
-            alert.G = 2
+            alert.Time = earliest.AddDays(-1)
+            alert.Level = 2
 
         Else
 
             ' 7 days or more remain
-            alert.r = earliest.AddDays(-3)
-            alert.G = 1
+            alert.Time = earliest.AddDays(-3)
+            alert.Level = 1
 
         End If
 
         ' Only categories expected within listingDays days are listed, each with its matching command.
         If ratesEstimate.HasValue AndAlso (ratesEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
-            alert.L.Add(vbLf & "Rates")
+            alert.Messages.Add(vbLf & "Rates")
             alert.Tags.Add(String.Concat("/lr", vbLf))
 
         End If
 
         If mineEstimate.HasValue AndAlso (mineEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
-            alert.L.Add(vbTab & "Mine")
+            alert.Messages.Add(vbTab & "Mine")
             alert.Tags.Add(String.Concat("/lm", vbTab))
 
         End If
 
         If carsEstimate.HasValue AndAlso (carsEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
-            alert.L.Add(vbFormFeed + "Cars")
+            alert.Messages.Add(vbFormFeed + "Cars")
             alert.Tags.Add(String.Concat("/lp", vbFormFeed))
 
         End If
 
         ' The level is held between 1 and settings.MaxAlertLevel. For example, level 3 with a
         ' MaxAlertLevel of 2 stores 2.
-        alert.h(vbTab & vbCr) = Math.Min(Math.Max(alert.G, 1), Me.settings.MaxAlertLevel)
+        alert.Limits(vbTab & vbCr) = Math.Min(Math.Max(alert.Level, 1), Me.settings.MaxAlertLevel)
 
         Return alert
 
@@ -249,23 +249,23 @@ Partial Public Class Kt8q4A
         End If
 
         Dim ordered = From sample In Me.mineReadings
-                      Order By sample.r
+                      Order By sample.Time
                       Select sample
 
-        Dim trend As f4THg3 = FitTrend(ordered.ToList())
+        Dim trend As Trend = FitTrend(ordered.ToList())
 
         ' A missing, flat or falling trend never reaches the threshold, so there is no estimate
         ' and no division by zero.
-        If trend Is Nothing OrElse trend.r <= 0 Then
+        If trend Is Nothing OrElse trend.Slope <= 0 Then
 
             Return Nothing
 
         End If
 
-        Dim lastValue As Double = ordered.Last().G
+        Dim lastValue As Double = ordered.Last().Value
         ' Hours until the threshold at the trend's rate. For example, threshold 100, last value 80
         ' and rate 4 give 5 hours.
-        Dim hoursLeft As Double = (Me.mineThreshold - lastValue) / trend.r
+        Dim hoursLeft As Double = (Me.mineThreshold - lastValue) / trend.Slope
 
         Return DateTime.Now.AddHours(hoursLeft)
 
@@ -280,19 +280,19 @@ Partial Public Class Kt8q4A
         End If
 
         Dim ordered = From sample In Me.carsReadings
-                      Order By sample.r
+                      Order By sample.Time
                       Select sample
 
-        Dim trend As f4THg3 = FitTrend(ordered.ToList())
+        Dim trend As Trend = FitTrend(ordered.ToList())
 
-        If trend Is Nothing OrElse trend.r <= 0 Then
+        If trend Is Nothing OrElse trend.Slope <= 0 Then
 
             Return Nothing
 
         End If
 
-        Dim lastValue As Double = ordered.Last().G
-        Dim hoursLeft As Double = (Me.carsThreshold - lastValue) / trend.r
+        Dim lastValue As Double = ordered.Last().Value
+        Dim hoursLeft As Double = (Me.carsThreshold - lastValue) / trend.Slope
 
         Return DateTime.Now.AddHours(hoursLeft)
 
@@ -369,7 +369,7 @@ Partial Public Class Kt8q4A
 
         If key = "rates" Then
 
-            lastValue = Me.rateReadings.Last().G
+            lastValue = Me.rateReadings.Last().Value
             threshold = Me.settings.RateThreshold
             label = "Rate"
             ' Stamping the query time restarts the QueryIntervalHours wait in IsQueryDue, so each
@@ -378,14 +378,14 @@ Partial Public Class Kt8q4A
 
         ElseIf key = "mine" Then
 
-            lastValue = Me.mineReadings.Last().G
+            lastValue = Me.mineReadings.Last().Value
             threshold = Me.mineThreshold
             label = "Mine"
             Me.settings.MineLastQuery = New DateTime?(DateTime.Now)
 
         ElseIf key = "cars" Then
 
-            lastValue = Me.carsReadings.Last().G
+            lastValue = Me.carsReadings.Last().Value
             threshold = Me.carsThreshold
             label = "Cars"
             Me.carsLastQuery = New DateTime?(DateTime.Now)
@@ -428,12 +428,12 @@ Partial Public Class Kt8q4A
     End Function
 
     Public Sub AddAlert(
-        ByVal alert As f5TNo2
+        ByVal alert As ScheduledAlert
     )
 
         If alert Is Nothing Then
             Throw New ArgumentNullException("alert")
-        ElseIf alert.r > DateTime.Now Then
+        ElseIf alert.Time > DateTime.Now Then
             Throw New ArgumentException("Scheduled Time Must not be a Future Date")
         End If
 
@@ -442,15 +442,15 @@ Partial Public Class Kt8q4A
     End Sub
 
     Public Function IsWithinLimits(
-        ByVal command As Ji0j4S
+        ByVal command As Alert
     ) As Boolean
 
         ' An alert with no limits passes.
-        If command.h Is Nothing OrElse Not command.h.Any() Then
+        If command.Limits Is Nothing OrElse Not command.Limits.Any() Then
             Return True
         End If
 
-        For Each entry In command.h
+        For Each entry In command.Limits
 
             Dim entryKey As String = entry.Key.ToLower()
 

@@ -47,41 +47,41 @@ Partial Public Class Kt8q4A
     End Class
 End Class
 
-Public Class Qa70Pj
-    Private values As New c5N3Fd.g9ZWr3.w8XEi6.Lp2g9N
+Public Class Reading
+    Private values As New c5N3Fd.g9ZWr3.w8XEi6.ReadingValues
 
-    Public Property r As DateTime
+    Public Property Time As DateTime
 
-    Public Property G As Double
+    Public Property Value As Double
         Get
-            Return values.h
+            Return values.Value
         End Get
         Set
-            values.h = Value
+            values.Value = Value
         End Set
     End Property
 
-    Public Property L As String
+    Public Property Label As String
         Get
-            Return values.G
+            Return values.Label
         End Get
         Set
-            values.G = Value
+            values.Label = Value
         End Set
     End Property
 End Class
 
-Public Class f5TNo2
-    Private details As c5N3Fd.g9ZWr3.b4G9Xr
+Public Class ScheduledAlert
+    Private details As c5N3Fd.g9ZWr3.ScheduledAlertDetails
 
-    Public Property r As DateTime
+    Public Property Time As DateTime
 
-    Public Property G As List(Of String)
+    Public Property Chapters As List(Of String)
         Get
-            Return details.r
+            Return details.Chapters
         End Get
         Set
-            details.r = Value
+            details.Chapters = Value
         End Set
     End Property
 
@@ -90,17 +90,17 @@ Public Class f5TNo2
     Public Property h As Decimal
 End Class
 
-Public Class f4THg3
-    Private values As New c5N3Fd.g9ZWr3.w8XEi6.n1YAg9
+Public Class Trend
+    Private values As New c5N3Fd.g9ZWr3.w8XEi6.TrendValues
 
-    Public Property r As Double
+    Public Property Slope As Double
         Get
-            Return values.G
+            Return values.Slope
         End Get
         Set
-            values.G = Value
+            values.Slope = Value
         End Set
     End Property
 
-    Public Property I As Double
+    Public Property Intercept As Double
 End Class

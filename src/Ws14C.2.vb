@@ -176,7 +176,7 @@ Partial Public Class Ws14C
             heatTransferArea = savedArea
             RecordError(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "i"c, 72482663))
         Else
-            eventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 6, Nothing, 1371688238), DateTime.Now))
+            eventLog.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 6, Nothing, 1371688238), DateTime.Now))
         End If
 
     End Sub

@@ -27,7 +27,7 @@ Partial Public Class Ws14C
                 Return Sqrt(total / length)
             End Function)
 
-        result.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f4THg3), 7, Nothing, 1371686324), metric.Invoke(observed, baseline))
+        result.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Trend), 7, Nothing, 1371686324), metric.Invoke(observed, baseline))
         result.Add(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(11, 6, 440079708), metric.Invoke(observed, target))
         Return result
     End Function
@@ -109,7 +109,7 @@ Partial Public Class Ws14C
         ' 0.6.
         Dim lowerBound As Double = Max(b, mean - 2 * stdDev)
         If lowerBound > exchanger.DesignEfficiency * 0.95 Then
-            LogError(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 4, Nothing, 1371685466), lowerBound))
+            LogError(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 4, Nothing, 1371685466), lowerBound))
         Else
             LogEvent(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(t8DZs6), 4, Nothing, 1371685490), lowerBound))
         End If

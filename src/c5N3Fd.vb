@@ -34,8 +34,8 @@ Namespace Global.c5N3Fd
 
     Public Class g9ZWr3
 
-        Public Structure b4G9Xr
-            Public r As List(Of String)
+        Public Structure ScheduledAlertDetails
+            Public Chapters As List(Of String)
         End Structure
 
         ''' <summary>
@@ -52,9 +52,9 @@ Namespace Global.c5N3Fd
                 Return Placeholder.Make(first, second, last)
             End Function
 
-            Public Structure m0H6Jk
-                Public G As Date
-                Public X, u As List(Of String)
+            Public Structure AlertDetails
+                Public Time As Date
+                Public Messages, Tags As List(Of String)
                 Public i As Date?
             End Structure
 
@@ -66,13 +66,13 @@ Namespace Global.c5N3Fd
                 Public DesignEfficiency, Efficiency, HotPrandtl, ColdPrandtl, ColdHeatCapacity, HotVelocity, HotMassFlow, TubeDiameter, ColdVelocity, HotViscosity, HotFilmCoefficient, ColdFilmCoefficient, LogMeanTemperatureDifference, CorrectionFactor, Duty, OverallCoefficient, HotInlet, ColdOutlet, HotPressureLoss, ColdPressureLoss, TubeLength, ShellDiameter, EfficiencyTrendSlope As Double
             End Class
 
-            Public Class Lp2g9N
-                Public h As Double
-                Public G As String
+            Public Class ReadingValues
+                Public Value As Double
+                Public Label As String
             End Class
 
-            Public Class n1YAg9
-                Public G As Double
+            Public Class TrendValues
+                Public Slope As Double
             End Class
         End Class
 

@@ -101,7 +101,7 @@ Partial Public Class r6A0Xc
 		Dim amount As Double = CDbl(state.L(index) * 0.3)
 		Dim order As New Pn23Hy
 		order.G = index
-		order.L = t9P6My.Wt2m8S.n2P9Yf(GetType(f5TNo2), 1, Nothing, 1371687518)
+		order.L = t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 1, Nothing, 1371687518)
 		order.h = amount
 		order.a = Date.Now.AddMinutes(30)
 		CallByName(state.g, w8XEi6.t9PJr6(10L, 658951011, 2), CallType.Method, order)

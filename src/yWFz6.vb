@@ -1,13 +1,12 @@
-Public Class c5HRq8
+Public Class Selection
     Private flags As DataModels.ModelTypes.SelectionState
 
     Public Property r As DateTime
 
     ''' <summary>
-    ''' G, u and L are stored in flags under different member names: G maps to flags.Selected, u
-    ''' to flags.Applied, L to flags.Names.
+    ''' Selected, Applied and Names are stored in flags.
     ''' </summary>
-    Public Property G As Boolean
+    Public Property Selected As Boolean
         Get
             Return flags.Selected
         End Get
@@ -21,7 +20,7 @@ Public Class c5HRq8
     ''' </summary>
     Public Property X As Boolean
 
-    Public Property u As Boolean
+    Public Property Applied As Boolean
         Get
             Return flags.Applied
         End Get
@@ -30,7 +29,7 @@ Public Class c5HRq8
         End Set
     End Property
 
-    Public Property L As List(Of String)
+    Public Property Names As List(Of String)
         Get
             Return flags.Names
         End Get
@@ -40,43 +39,40 @@ Public Class c5HRq8
     End Property
 End Class
 
-Public Class Ji0j4S
-    Private details As c5N3Fd.g9ZWr3.w8XEi6.m0H6Jk
+Public Class Alert
+    Private details As c5N3Fd.g9ZWr3.w8XEi6.AlertDetails
 
-    ''' <summary>
-    ''' r is stored as details.G; the G property below is a separate value.
-    ''' </summary>
-    Public Property r As DateTime
+    Public Property Time As DateTime
         Get
-            Return details.G
+            Return details.Time
         End Get
         Set
-            details.G = Value
+            details.Time = Value
         End Set
     End Property
 
-    Public Property G As Integer
+    Public Property Level As Integer
 
     ''' <summary>
     ''' Getters return the stored list itself, so edits through it change details.
     ''' </summary>
-    Public Property L As List(Of String)
+    Public Property Messages As List(Of String)
         Get
-            Return details.X
+            Return details.Messages
         End Get
         Set
-            details.X = Value
+            details.Messages = Value
         End Set
     End Property
 
-    Public Property h As Dictionary(Of String, Integer)
+    Public Property Limits As Dictionary(Of String, Integer)
 
     Public Property Tags As List(Of String)
         Get
-            Return details.u
+            Return details.Tags
         End Get
         Set
-            details.u = Value
+            details.Tags = Value
         End Set
     End Property
 

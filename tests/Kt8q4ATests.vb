@@ -14,22 +14,22 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Schedule_is_urgent_when_rates_trend_crosses_threshold_soon()
         ' 30 readings rising from 5 by 0.05 an hour reach 7.5 within days: level 3 in 12 hours.
-        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).ScheduleAlert()
-        Assert.Equal(3, alert.G)
-        Assert.InRange(alert.r, Date.Now.AddHours(11.9), Date.Now.AddHours(12.1))
-        Assert.Equal(vbLf & "Rates", Assert.Single(alert.L))
+        Dim alert As Alert = WithRisingRates(30, 5, 0.05).ScheduleAlert()
+        Assert.Equal(3, alert.Level)
+        Assert.InRange(alert.Time, Date.Now.AddHours(11.9), Date.Now.AddHours(12.1))
+        Assert.Equal(vbLf & "Rates", Assert.Single(alert.Messages))
         Assert.Equal("/lr" & vbLf, Assert.Single(alert.Tags))
-        Assert.Equal(3, alert.h(vbTab & vbCr))
+        Assert.Equal(3, alert.Limits(vbTab & vbCr))
 
         ' A slow rise is weeks away: level 1, three days before the estimate, and not listed.
-        Dim slow As Ji0j4S = WithRisingRates(30, 5, 0.002).ScheduleAlert()
-        Assert.Equal(1, slow.G)
-        Assert.Empty(slow.L)
+        Dim slow As Alert = WithRisingRates(30, 5, 0.002).ScheduleAlert()
+        Assert.Equal(1, slow.Level)
+        Assert.Empty(slow.Messages)
 
         ' Fewer readings than a trend needs keep the default: level 1 in a week.
-        Dim none As Ji0j4S = WithRisingRates(10, 5, 0.05).ScheduleAlert()
-        Assert.Equal(1, none.G)
-        Assert.InRange(none.r, Date.Now.AddDays(6.9), Date.Now.AddDays(7))
+        Dim none As Alert = WithRisingRates(10, 5, 0.05).ScheduleAlert()
+        Assert.Equal(1, none.Level)
+        Assert.InRange(none.Time, Date.Now.AddDays(6.9), Date.Now.AddDays(7))
     End Sub
 
     <Fact>
@@ -47,10 +47,10 @@ Public Class Kt8q4ATests
                 all.AddMineReading(time, 60)
                 all.AddCarsReading(time, 800)
             Next
-            Dim expected As Ji0j4S = rates.ScheduleAlert()
-            Dim actual As Ji0j4S = all.ScheduleAlert()
-            Assert.Equal(expected.G, actual.G)
-            Assert.Equal(expected.r, actual.r, TimeSpan.FromMinutes(1))
+            Dim expected As Alert = rates.ScheduleAlert()
+            Dim actual As Alert = all.ScheduleAlert()
+            Assert.Equal(expected.Level, actual.Level)
+            Assert.Equal(expected.Time, actual.Time, TimeSpan.FromMinutes(1))
         Next
     End Sub
 
@@ -90,22 +90,22 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Validation_checks_limits_and_guards_the_revert()
         Dim alerts As New Kt8q4A()
-        Dim withinLimit As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"rates", 15}, {"minalrt", 3}}}
-        Dim overLimit As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"mine", 26}}}
-        Dim unknownName As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"Cars", 1}}}
-        Dim overLevel As New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"minalrt", 4}}}
+        Dim withinLimit As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"rates", 15}, {"minalrt", 3}}}
+        Dim overLimit As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"mine", 26}}}
+        Dim unknownName As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"Cars", 1}}}
+        Dim overLevel As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"minalrt", 4}}}
         Assert.True(alerts.IsWithinLimits(withinLimit))
         Assert.False(alerts.IsWithinLimits(overLimit))
         Assert.False(alerts.IsWithinLimits(unknownName))
         Assert.False(alerts.IsWithinLimits(overLevel))
         Assert.Throws(Of InvalidOperationException)(Sub() alerts.RevertCommand(overLimit))
         alerts.RevertCommand(withinLimit)
-        Assert.Throws(Of KeyNotFoundException)(Sub() alerts.ApplyCommand(New Ji0j4S With {.h = New Dictionary(Of String, Integer) From {{"sold", 1}}}))
+        Assert.Throws(Of KeyNotFoundException)(Sub() alerts.ApplyCommand(New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"sold", 1}}}))
     End Sub
 
     <Fact>
     Public Sub Reports_show_cover_chapters_and_events()
-        Dim alert As Ji0j4S = WithRisingRates(30, 5, 0.05).ScheduleAlert()
+        Dim alert As Alert = WithRisingRates(30, 5, 0.05).ScheduleAlert()
         Dim plain As String = New Kt8q4A().FormatReport(alert)
         Dim framed As String = New Kt8q4A().FormatFramedReport(alert)
         Assert.Contains("Cover: 3", plain)
@@ -119,7 +119,7 @@ Public Class Kt8q4ATests
     Public Sub Generated_items_must_lie_in_the_past()
         Dim alerts As New Kt8q4A()
         alerts.AddRandomAlerts(5)
-        Assert.Throws(Of ArgumentException)(Sub() alerts.AddAlert(New f5TNo2 With {.r = Date.Now.AddDays(1)}))
+        Assert.Throws(Of ArgumentException)(Sub() alerts.AddAlert(New ScheduledAlert With {.Time = Date.Now.AddDays(1)}))
         Assert.True(alerts.IsWithinLastFiveYears(Date.Now.AddYears(-5).AddMinutes(1)))
         Assert.False(alerts.IsWithinLastFiveYears(Date.Now.AddYears(-5).AddMinutes(-1)))
     End Sub
@@ -185,7 +185,7 @@ Public Class Kt8q4ATests
             For index As Integer = 0 To 29
                 add(alerts, Date.Now.AddHours(-index), 0.012 * (29 - index))
             Next
-            Assert.Equal(3, alerts.ScheduleAlert().G)
+            Assert.Equal(3, alerts.ScheduleAlert().Level)
         Next
     End Sub
 
