@@ -39,12 +39,12 @@ Namespace Global.c5N3Fd
         End Structure
 
         ''' <summary>
-        ''' The tank state of r6A0Xc: level j and capacity L per tank, a rate n, and the orders g.
+        ''' The tank state of r6A0Xc: level and capacity per tank, a rate, and the orders.
         ''' </summary>
-        Friend Class o0WCn9
-            Friend j, L As Double()
-            Friend n As Double
-            Friend g As List(Of Global.o5Z9Bj.r6A0Xc.Pn23Hy)
+        Friend Class TankState
+            Friend Levels, Capacities As Double()
+            Friend Rate As Double
+            Friend Orders As List(Of Global.o5Z9Bj.r6A0Xc.Pn23Hy)
         End Class
 
         Public Class w8XEi6

@@ -2,7 +2,7 @@ Partial Public Class r6A0Xc
     Private L As Integer
     Private I As Double
 
-    Private v As c5N3Fd.g9ZWr3.o0WCn9
+    Private v As c5N3Fd.g9ZWr3.TankState
 
     Private Sub Ko97Pf()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(4, 8, 440081951)
@@ -24,7 +24,7 @@ Partial Public Class r6A0Xc
                 entry.a = DateTime.Now.AddDays(1)
                 ' The handler is bound late by name, so a missing or mismatched method only
                 ' fails at run time.
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -54,7 +54,7 @@ Partial Public Class r6A0Xc
                 entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Á"c, 72481549)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(3)
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951010, 3), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951010, 3), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -82,7 +82,7 @@ Partial Public Class r6A0Xc
                 entry.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951728, 3)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(5)
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951012, 5), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951012, 5), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -105,10 +105,10 @@ Partial Public Class r6A0Xc
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.t9P6My.Gx29Rn(1716671635, Nothing, 7)
-                ' The handler target v.L must hold an entry for each index below L.
-                entry.h = Me.v.L(index) * 0.2
+                ' The handler target v.Capacities must hold an entry for each index below L.
+                entry.h = Me.v.Capacities(index) * 0.2
                 entry.a = DateTime.Now.AddDays(2)
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951015, 6), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951015, 6), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -137,7 +137,7 @@ Partial Public Class r6A0Xc
                 entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ì"c, 72481606)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(4)
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951009, 0), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951009, 0), CallType.Method, entry)
             Next
         End If
     End Sub
@@ -166,9 +166,9 @@ Partial Public Class r6A0Xc
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.k4L3Wj), 4, Nothing, 1371686999)
-                entry.h = Me.v.L(index) * 0.25
+                entry.h = Me.v.Capacities(index) * 0.25
                 entry.a = DateTime.Now.AddDays(3)
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951015, 6), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951015, 6), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -202,7 +202,7 @@ Partial Public Class r6A0Xc
                 entry.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951845, 0)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(5)
-                CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6, 658951010, 3), CallType.Method, entry)
+                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6, 658951010, 3), CallType.Method, entry)
             End If
         Next
     End Sub

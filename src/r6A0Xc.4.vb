@@ -43,7 +43,7 @@ Partial Public Class r6A0Xc
 		Dim lastIndex As Integer = L - 1
 		For index = 0 To lastIndex Step 1
 			Dim share As Double = GetTopUpAmount(index) / I
-			Dim usage As Double = ForecastUsage(index, 1) / v.L(index)
+			Dim usage As Double = ForecastUsage(index, 1) / v.Capacities(index)
 			If share < 0.5 AndAlso usage > 0.7 Then
 				warnings.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 4, 440078638), index + 1, share * 100, usage * 100))
 			End If
@@ -58,7 +58,7 @@ Partial Public Class r6A0Xc
 				' Each move is 10% of a Math method applied to the source's load and the target's
 				' free capacity. All moves are computed before any are applied, so every move sees
 				' loads from before this pass.
-				If source <> target Then transfers(source, target) = GetType(Math).InvokeMember(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.g6Z1Xj), 7, Nothing, 1371687364), BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Static, Nothing, Nothing, New Object() {v.j(source), v.L(target) - v.j(target)}) * 0.1
+				If source <> target Then transfers(source, target) = GetType(Math).InvokeMember(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.g6Z1Xj), 7, Nothing, 1371687364), BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Static, Nothing, Nothing, New Object() {v.Levels(source), v.Capacities(target) - v.Levels(target)}) * 0.1
 			Next
 		Next
 		Dim lastRow As Integer = L - 1
@@ -67,10 +67,10 @@ Partial Public Class r6A0Xc
 			Dim lastCol As Integer = L - 1
 			For col = 0 To lastCol Step 1
 				total += transfers(row, col)
-				v.j(col) += transfers(row, col)
+				v.Levels(col) += transfers(row, col)
 			Next
-			v.j(row) -= total
-			v.j(row) = GetType(Math).InvokeMember(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10L, 658951503, 8), BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Static, Nothing, Nothing, New Object() {0, v.j(row)})
+			v.Levels(row) -= total
+			v.Levels(row) = GetType(Math).InvokeMember(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10L, 658951503, 8), BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Static, Nothing, Nothing, New Object() {0, v.Levels(row)})
 		Next
 	End Sub
 	Private Function Forecast(index As Integer) As Double
@@ -106,7 +106,7 @@ Partial Public Class r6A0Xc
 		Dim weights As New Dictionary(Of Integer, Double)()
 		Dim lastIndex As Integer = L - 1
 		For index = 0 To lastIndex Step 1
-			Dim ratio As Double = Forecast(index) / v.L(index)
+			Dim ratio As Double = Forecast(index) / v.Capacities(index)
 			Dim efficiency As Double = GetEfficiency(index) / 100
 			weights(index) = ratio / efficiency
 		Next
@@ -115,8 +115,8 @@ Partial Public Class r6A0Xc
 		For target = 0 To lastTarget Step 1
 			' The scheduled change is this unit's weighted share of its capacity minus its current
 			' load.
-			Dim desired As Double = v.L(target) * (weights(target) / total)
-			CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658951017, 8), CallType.Method, New Pn23Hy With {.G = target, .L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.n4TDf0), 8, Nothing, 1371687377), .h = desired - v.j(target), .a = Date.Now.AddHours(3)})
+			Dim desired As Double = v.Capacities(target) * (weights(target) / total)
+			CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658951017, 8), CallType.Method, New Pn23Hy With {.G = target, .L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.n4TDf0), 8, Nothing, 1371687377), .h = desired - v.Levels(target), .a = Date.Now.AddHours(3)})
 		Next
 	End Sub
 	Private Function ComputeScore(index As Integer) As Double
@@ -124,7 +124,7 @@ Partial Public Class r6A0Xc
 		Dim penalty As Double = 5.09
 		' Forecast 80, actual 70 and capacity 100 give accuracy 0.9. With 80% efficiency, the
 		' score is (0.45 + 0.24 - 0.00509) * 100 = 68.491.
-		Dim accuracy As Double = 1 - Math.Abs(Forecast(index) - ForecastUsage(index, 1)) / v.L(index)
+		Dim accuracy As Double = 1 - Math.Abs(Forecast(index) - ForecastUsage(index, 1)) / v.Capacities(index)
 		Dim efficiency As Double = GetEfficiency(index) / 100
 		score = ((accuracy * 0.5 + efficiency * 0.3 - penalty / 1000) * 100)
 		Return score
@@ -157,17 +157,17 @@ Partial Public Class r6A0Xc
 		Dim ratios As Double() = New Double(L - 1) {}
 		Dim lastIndex As Integer = L - 1
 		For index = 0 To lastIndex Step 1
-			ratios(index) = v.j(index) / v.L(index)
+			ratios(index) = v.Levels(index) / v.Capacities(index)
 		Next
 		Dim mean As Double = ratios.Average()
 		Dim lastTarget As Integer = L - 1
 		For target = 0 To lastTarget Step 1
 			' Capacity 200, mean 0.6 and ratio 0.5 give delta 20. That exceeds the 5% threshold of
 			' 10, so the change is scheduled.
-			Dim delta As Double = v.L(target) * (mean - ratios(target))
-			Dim needed As Boolean = Math.Abs(delta) > v.L(target) * 0.05
+			Dim delta As Double = v.Capacities(target) * (mean - ratios(target))
+			Dim needed As Boolean = Math.Abs(delta) > v.Capacities(target) * 0.05
 			If needed Then
-				CallByName(v.g, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658951014, 7), CallType.Method, New Pn23Hy With {.G = target, .L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "£"c, 72480043), .h = delta, .a = Date.Now.AddHours(1)})
+				CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658951014, 7), CallType.Method, New Pn23Hy With {.G = target, .L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "£"c, 72480043), .h = delta, .a = Date.Now.AddHours(1)})
 			End If
 		Next
 	End Sub

@@ -9,7 +9,7 @@ Partial Public Class r6A0Xc
 	Private readings As Object
 	Private ReadOnly statusDisplay As Object
 	Private ReadOnly historyDisplay As Object
-	Private state As o0WCn9
+	Private state As TankState
 	Private ReadOnly monitor As New AssetMonitor()
 
 	Public Sub New()
@@ -29,7 +29,7 @@ Partial Public Class r6A0Xc
 		Dim tanks As Double()() = rows.Skip(1).ToArray()
 		tankCount = tanks.Length
 		L = tankCount
-		state = New o0WCn9 With {.j = tanks.Select(Function(tank) tank(0)).ToArray(), .L = tanks.Select(Function(tank) tank(1)).ToArray(), .n = rows(0)(2), .g = New List(Of Pn23Hy)()}
+		state = New TankState With {.Levels = tanks.Select(Function(tank) tank(0)).ToArray(), .Capacities = tanks.Select(Function(tank) tank(1)).ToArray(), .Rate = rows(0)(2), .Orders = New List(Of Pn23Hy)()}
 		v = state
 		baseUsage = tanks.Select(Function(tank) tank(2)).ToArray()
 		Dim history As New List(Of n2GFk3)()
@@ -46,7 +46,7 @@ Partial Public Class r6A0Xc
 	Private Sub ShowLevels()
 		Dim report As String = Kn0i3C.Pt5s1R(4, Chr(38), 72482021)
 		For i As Integer = 0 To tankCount - 1
-			report &= String.Format(t9P6My.Gx29Rn(1716670473, Nothing, 8), i + 1, state.j(i), state.L(i), state.j(i) / state.L(i) * 100)
+			report &= String.Format(t9P6My.Gx29Rn(1716670473, Nothing, 8), i + 1, state.Levels(i), state.Capacities(i), state.Levels(i) / state.Capacities(i) * 100)
 		Next
 		CallByName(statusDisplay, w8XEi6.t9PJr6(1L, 658950723, 6), CallType.Let, report)
 	End Sub
@@ -55,7 +55,7 @@ Partial Public Class r6A0Xc
 		If index < 0 OrElse index >= tankCount Then
 			Return 0
 		End If
-		Return CDbl(state.j(index) / state.L(index) * 100)
+		Return CDbl(state.Levels(index) / state.Capacities(index) * 100)
 	End Function
 
 	Private Function ForecastUsage(index As Integer, days As Integer) As Double
@@ -78,37 +78,37 @@ Partial Public Class r6A0Xc
 		reading.a = level
 		reading.d = Date.Now
 		CallByName(readings, w8XEi6.t9PJr6(6L, 658951011, 2), CallType.Method, reading)
-		state.j(index) = level
+		state.Levels(index) = level
 		ShowLevels()
 	End Sub
 
 	Private Function GetTopUpAmount(index As Integer) As Double
 		Dim forecast As Double = ForecastUsage(index, 1)
-		Dim level As Double = CDbl(state.j(index))
+		Dim level As Double = CDbl(state.Levels(index))
 		' Hours until empty at the forecast daily rate. Example: level 120 with forecast 48
 		' per day gives 2 per hour, so 60 hours.
 		Dim hoursLeft As Double = level / (forecast / 24)
 		If hoursLeft < 24 Then
 			' Under a day of stock left, top up half the free room, capped at maxTopUp.
 			' Example: capacity 1000, level 400 gives 300.
-			Return Math.Min(maxTopUp, CDbl((state.L(index) - level) / 2))
+			Return Math.Min(maxTopUp, CDbl((state.Capacities(index) - level) / 2))
 		End If
 		Return forecast / 24
 	End Function
 
 	Private Sub ScheduleRefill(index As Integer)
 		' The order is always 30% of capacity and is due 30 minutes from now.
-		Dim amount As Double = CDbl(state.L(index) * 0.3)
+		Dim amount As Double = CDbl(state.Capacities(index) * 0.3)
 		Dim order As New Pn23Hy
 		order.G = index
 		order.L = t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 1, Nothing, 1371687518)
 		order.h = amount
 		order.a = Date.Now.AddMinutes(30)
-		CallByName(state.g, w8XEi6.t9PJr6(10L, 658951011, 2), CallType.Method, order)
+		CallByName(state.Orders, w8XEi6.t9PJr6(10L, 658951011, 2), CallType.Method, order)
 	End Sub
 
 	Private Function EstimateLoss(index As Integer) As Double
-		Return CDbl(state.L(index) * 0.02 * (1 + Rnd() * 0.2))
+		Return CDbl(state.Capacities(index) * 0.02 * (1 + Rnd() * 0.2))
 	End Function
 
 	Private Function GetSafetyStock(index As Integer) As Double
@@ -121,7 +121,7 @@ Partial Public Class r6A0Xc
 	Private Sub CheckRefills()
 		For i As Integer = 0 To tankCount - 1
 			' Every call schedules a new order for each tank still below its safety stock.
-			If state.j(i) < GetSafetyStock(i) Then
+			If state.Levels(i) < GetSafetyStock(i) Then
 				ScheduleRefill(i)
 			End If
 		Next
@@ -130,7 +130,7 @@ Partial Public Class r6A0Xc
 	Private Function BuildReport() As String
 		Dim report As String = String.Format(Kn0i3C.a9ZNq1(7, 3, 440081732), Date.Now)
 		For i As Integer = 0 To tankCount - 1
-			report &= String.Format(Kn0i3C.Pt5s1R(8, ChrW(237), 72480997), i + 1) & String.Format(w8XEi6.t9PJr6(0L, 658951056, 2), state.j(i), state.L(i)) & String.Format(Kn0i3C.Pt5s1R(2, ChrW(228), 72481009), ForecastUsage(i, 1)) & String.Format(t9P6My.Gx29Rn(1716670853, Nothing, 6), GetSafetyStock(i))
+			report &= String.Format(Kn0i3C.Pt5s1R(8, ChrW(237), 72480997), i + 1) & String.Format(w8XEi6.t9PJr6(0L, 658951056, 2), state.Levels(i), state.Capacities(i)) & String.Format(Kn0i3C.Pt5s1R(2, ChrW(228), 72481009), ForecastUsage(i, 1)) & String.Format(t9P6My.Gx29Rn(1716670853, Nothing, 6), GetSafetyStock(i))
 		Next
 		Return report
 	End Function
@@ -173,7 +173,7 @@ Partial Public Class r6A0Xc
 		Dim total As Double = CDbl(CallByName(tankReadings, Kn0i3C.Pt5s1R(4, "`"c, 72481195), CallType.Get, Function(r) r.a))
 		' The sum of readings over capacity times reading count is the average fill percent.
 		' Example: capacity 500 with readings 250 and 350 gives 60.
-		Return CDbl(total / (state.L(index) * CallByName(tankReadings, Kn0i3C.Pt5s1R(5, ChrW(242), 72480938), CallType.Get)) * 100)
+		Return CDbl(total / (state.Capacities(index) * CallByName(tankReadings, Kn0i3C.Pt5s1R(5, ChrW(242), 72480938), CallType.Get)) * 100)
 	End Function
 
 	Private Sub BuildEfficiencyReport()
@@ -200,7 +200,7 @@ Partial Public Class r6A0Xc
 	Private Sub Jc9p6Z()
 		' Each tank gets a service order due on its next service date.
 		For i As Integer = 0 To tankCount - 1
-			state.g.Add(New Pn23Hy With {.G = i, .h = 0, .a = GetNextServiceDate(i)})
+			state.Orders.Add(New Pn23Hy With {.G = i, .h = 0, .a = GetNextServiceDate(i)})
 		Next
 	End Sub
 End Class

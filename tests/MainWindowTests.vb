@@ -38,7 +38,7 @@ Public Class MainWindowTests
         Using window As New r6A0Xc()
             window.Show()
             Dim state As Object = Field(window, "state")
-            Dim levels As Double() = state.GetType().GetField("j", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(state)
+            Dim levels As Double() = state.GetType().GetField("Levels", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(state)
             Dim before As Double() = levels.Clone()
             Rnd(-1) : Randomize(1)
             GetType(r6A0Xc).GetMethod("Ac20Nf", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window, Nothing)
