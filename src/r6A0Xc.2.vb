@@ -1,19 +1,16 @@
 Partial Public Class r6A0Xc
-    Private L As Integer
     Private I As Double
-
-    Private v As c5N3Fd.g9ZWr3.TankState
 
     Private Sub Ko97Pf()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(4, 8, 440081951)
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             ' Reports number items from 1, while entry.G keeps the zero-based index.
             report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "·"c, 72481487), index + 1, GetFillPercent(index))
         Next
     End Sub
 
     Private Sub f0CNp9()
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             If GetFillPercent(index) < 80 Then
                 I *= 0.9
                 Dim entry As New Pn23Hy
@@ -24,7 +21,7 @@ Partial Public Class r6A0Xc
                 entry.a = DateTime.Now.AddDays(1)
                 ' The handler is bound late by name, so a missing or mismatched method only
                 ' fails at run time.
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -41,20 +38,20 @@ Partial Public Class r6A0Xc
 
     Private Sub a0AJc2()
         Dim report As String = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt), 7, Nothing, 1371686986)
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             report += String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951691, 0), index + 1, Ti18Nt(index))
         Next
     End Sub
 
     Private Sub s7MFb6()
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             If Ti18Nt(index) < 70 Then
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Á"c, 72481549)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(3)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951010, 3), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951010, 3), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -69,20 +66,20 @@ Partial Public Class r6A0Xc
 
     Private Sub Km94Cq()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, ChrW(127), 72481565)
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             report += String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671615, Nothing, 2), index + 1, f2G9Wi(index))
         Next
     End Sub
 
     Private Sub e2R8Bs()
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             If f2G9Wi(index) < 75 Then
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951728, 3)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(5)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951012, 5), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951012, 5), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -94,33 +91,33 @@ Partial Public Class r6A0Xc
 
     Private Sub So6c7D()
         Dim report As String = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12, 658951767, 3)
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, ChrW(19), 72481204), index + 1, g2T3Wr(index))
         Next
     End Sub
 
     Private Sub Yy2a0E()
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             If g2T3Wr(index) < 80 Then
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.t9P6My.Gx29Rn(1716671635, Nothing, 7)
-                ' The handler target v.Capacities must hold an entry for each index below L.
-                entry.h = Me.v.Capacities(index) * 0.2
+                ' The handler target state.Capacities must hold an entry for each index below tankCount.
+                entry.h = Me.state.Capacities(index) * 0.2
                 entry.a = DateTime.Now.AddDays(2)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951015, 6), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951015, 6), CallType.Method, entry)
             End If
         Next
     End Sub
 
     Private Function o7L1Ma() As Double
         Dim total = 0.0
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             total += g2T3Wr(index)
         Next
-        ' When L is 0 this is 0/0 in Double, which gives NaN rather than an exception. NaN <
+        ' When tankCount is 0 this is 0/0 in Double, which gives NaN rather than an exception. NaN <
         ' 85 is False, so Qb04Jo then creates no entries.
-        Return total / L
+        Return total / tankCount
     End Function
 
     Private Sub Ny1o5M()
@@ -131,13 +128,13 @@ Partial Public Class r6A0Xc
         ' This is a check on the whole set. When the average is below 85, every item gets an
         ' entry, not only the low ones.
         If o7L1Ma() < 85 Then
-            For index = 0 To L - 1
+            For index = 0 To tankCount - 1
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ì"c, 72481606)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(4)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951009, 0), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951009, 0), CallType.Method, entry)
             Next
         End If
     End Sub
@@ -147,7 +144,7 @@ Partial Public Class r6A0Xc
             Dim first = .GetEfficiency(index),
           second = .g2T3Wr(index),
           average = .o7L1Ma()
-            ' The set average is recomputed for every index, so each call walks all L items.
+            ' The set average is recomputed for every index, so each call walks all tankCount items.
             ' It weighs the same as each per-item score: 90, 60 and 75 give 75.
             Return (first + second + average) / 3
         End With
@@ -155,20 +152,20 @@ Partial Public Class r6A0Xc
 
     Private Sub b4J9Qd()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082153)
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, ChrW(25), 72481707), index + 1, z4ZXc6(index))
         Next
     End Sub
 
     Private Sub p9MEo2()
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             If z4ZXc6(index) < 80 Then
                 Dim entry As New Pn23Hy
                 entry.G = index
                 entry.L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.k4L3Wj), 4, Nothing, 1371686999)
-                entry.h = Me.v.Capacities(index) * 0.25
+                entry.h = Me.state.Capacities(index) * 0.25
                 entry.a = DateTime.Now.AddDays(3)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951015, 6), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951015, 6), CallType.Method, entry)
             End If
         Next
     End Sub
@@ -186,13 +183,13 @@ Partial Public Class r6A0Xc
 
     Private Sub a3F8Py()
         Dim report As String = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ge89Bg.Hs01Ax.De24S), 3, Nothing, 1371686922)
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             report += String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951793, 0), index + 1, Gt10Lm(index))
         Next
     End Sub
 
     Private Sub c4D1Bb()
-        For index = 0 To L - 1
+        For index = 0 To tankCount - 1
             If Gt10Lm(index) < 70 Then
                 ' This compounds with the 0.9 step in f0CNp9 when both checks run for the same
                 ' item.
@@ -202,7 +199,7 @@ Partial Public Class r6A0Xc
                 entry.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951845, 0)
                 entry.h = 0
                 entry.a = DateTime.Now.AddDays(5)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6, 658951010, 3), CallType.Method, entry)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6, 658951010, 3), CallType.Method, entry)
             End If
         Next
     End Sub

@@ -3,31 +3,31 @@ Imports System.Math
 Partial Public Class r6A0Xc
     Private Sub r9X0Fs()
         Dim report As IConvertible = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "ü"c, 72481687)
-        For i As Integer = 0 To L - 1
+        For i As Integer = 0 To tankCount - 1
             report = CStr(report) & String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671699, Nothing, 5), i + 1, c3KMg2(i))
         Next
     End Sub
     Private Sub p9ECc6()
-        For i As Integer = 0 To L - 1
+        For i As Integer = 0 To tankCount - 1
             If c3KMg2(i) < 50 Then
                 Dim program As New Pn23Hy()
                 program.G = i
                 program.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11, 658951859, 8)
-                program.h = v.Capacities(i) * 0.3
+                program.h = state.Capacities(i) * 0.3
                 program.a = DateTime.Now.AddDays(2)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951011, 2), CallType.Method, program)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951011, 2), CallType.Method, program)
             End If
         Next
     End Sub
     Private Function f4QPq5() As Double
         Dim total As Double = 0
-        For i As Integer = 0 To L - 1
+        For i As Integer = 0 To tankCount - 1
             total += c3KMg2(i) + Gt10Lm(i) + z4ZXc6(i)
         Next
-        ' Each item contributes three scores, so dividing by L * 3 gives the mean of all of them.
-        ' For example, L = 2 with a total of 240 gives 40. With L = 0 this is 0 / 0, which gives
+        ' Each item contributes three scores, so dividing by tankCount * 3 gives the mean of all of them.
+        ' For example, tankCount = 2 with a total of 240 gives 40. With tankCount = 0 this is 0 / 0, which gives
         ' NaN.
-        Return total / (L * 3.0)
+        Return total / (tankCount * 3.0)
     End Function
     Private Sub Sw6j7A()
         Dim average = f4QPq5()
@@ -36,13 +36,13 @@ Partial Public Class r6A0Xc
         ' Below an average of 80, every item is ordered, so items under 50 also get a second order
         ' from p9ECc6.
         If f4QPq5() < 80 Then
-            For i As Integer = 0 To L - 1
+            For i As Integer = 0 To tankCount - 1
                 Dim program As New Pn23Hy()
                 program.G = i
                 program.L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Rz3y2D), 0, Nothing, 1371686956)
-                program.h = v.Capacities(i) * 0.2
+                program.h = state.Capacities(i) * 0.2
                 program.a = DateTime.Now.AddDays(3)
-                CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2, 658951014, 7), CallType.Method, program)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2, 658951014, 7), CallType.Method, program)
             Next
         End If
     End Sub
@@ -93,7 +93,7 @@ Partial Public Class r6A0Xc
         Dim first As Double, second As Double, third As Double
         first = values(0) : second = values(1) : third = values(2)
         ' Ratio is capped at 1. For example, first = 10 and third = 20 give a cost of 1 + 1 = 2.
-        Dim cost As Double = first * 0.1 + third * 0.05, ratio As Double = Min(1, CDbl(third / (v.Capacities(index) - v.Levels(index))))
+        Dim cost As Double = first * 0.1 + third * 0.05, ratio As Double = Min(1, CDbl(third / (state.Capacities(index) - state.Levels(index))))
         ' The 0.001 keeps the divisor above zero when first and third are both 0.
         Return ratio / (cost + 0.001)
     End Function
@@ -106,13 +106,13 @@ Partial Public Class r6A0Xc
     End Function
     Private Sub Ac20Nf()
         Dim log As New List(Of String)
-        For i As Integer = 0 To L - 1
-            Dim oldLevel As Double = v.Levels(i), newLevel As Double = v.Levels(i) * (1 + (Rnd() * 0.02 - 0.01))
+        For i As Integer = 0 To tankCount - 1
+            Dim oldLevel As Double = state.Levels(i), newLevel As Double = state.Levels(i) * (1 + (Rnd() * 0.02 - 0.01))
             ' Drift is at most 1% of the old level. It is stored only when it exceeds 0.1% of
-            ' v.Capacities(i).
-            If Abs(oldLevel - newLevel) > v.Capacities(i) * 0.001 Then
+            ' state.Capacities(i).
+            If Abs(oldLevel - newLevel) > state.Capacities(i) * 0.001 Then
                 log.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.Rb1o5L), 3, Nothing, 1371687130), i + 1, oldLevel, newLevel))
-                v.Levels(i) = newLevel
+                state.Levels(i) = newLevel
             End If
         Next
     End Sub
@@ -124,23 +124,23 @@ Partial Public Class r6A0Xc
         Dim forecast As Double = values.Average() * 0.05 : forecast += Zn39Cr(item) : Return System.Math.Round(forecast, 2)
     End Function
     Private Function Zn39Cr(ByVal item As Integer) As Double
-        Dim baseShare As Double = 0, fillRatio As Double = v.Levels(item) / v.Capacities(item)
+        Dim baseShare As Double = 0, fillRatio As Double = state.Levels(item) / state.Capacities(item)
         ' With baseShare at 0, a fill of 50 out of 100 gives 750.
         Return 500 * (1 + baseShare + fillRatio)
     End Function
     Private Sub n0S8Hk()
         Dim log As New List(Of String)
-        For i As Integer = 0 To L - 1
-            Dim rate As Double = v.Rate * (1 + GetEfficiency(i) / 100)
+        For i As Integer = 0 To tankCount - 1
+            Dim rate As Double = state.Rate * (1 + GetEfficiency(i) / 100)
             ' The rate compounds across items in loop order and is capped at 0.3 after each step.
             ' Each step raises it by GetEfficiency's average fill percent of itself.
-            v.Rate = Math.Min(0.3, rate)
-            log.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951898, 0), i + 1, v.Rate))
+            state.Rate = Math.Min(0.3, rate)
+            log.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951898, 0), i + 1, state.Rate))
         Next
     End Sub
     Private Sub Pn1f2X()
         Dim log As New List(Of String)
-        For i As Integer = 0 To L - 1
+        For i As Integer = 0 To tankCount - 1
             Dim score As Double = GetFillPercent(i)
             If score < 90 Then
                 log.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "Ï"c, 72481775), i + 1, score))
@@ -149,7 +149,7 @@ Partial Public Class r6A0Xc
         Next
     End Sub
     Private Sub k9X6Tx(ByVal item As Integer)
-        CallByName(v.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New Pn23Hy() With {.G = item, .L = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .h = 0, .a = DateTime.Now.AddDays(2)})
+        CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New Pn23Hy() With {.G = item, .L = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .h = 0, .a = DateTime.Now.AddDays(2)})
     End Sub
     Private Function Po3y1H(ByVal price As Double, ByVal item As Integer) As Double
         Dim reference As Double = ForecastUsage(item, 1), fee As Double = price * 0.02, discount As Double
@@ -159,23 +159,23 @@ Partial Public Class r6A0Xc
         Return fee + discount
     End Function
     Private Sub Ri6r8J()
-        Dim spread As Double(,) = New Double(L - 1, L - 1) {}
-        For i As Integer = 0 To L - 1
-            For j As Integer = 0 To L - 1
+        Dim spread As Double(,) = New Double(tankCount - 1, tankCount - 1) {}
+        For i As Integer = 0 To tankCount - 1
+            For j As Integer = 0 To tankCount - 1
                 ' Spread is measured against item i's own capacity, and the diagonal stays 0.
-                If i <> j Then spread(i, j) = System.Math.Abs(v.Levels(i) - v.Levels(j)) / v.Capacities(i)
+                If i <> j Then spread(i, j) = System.Math.Abs(state.Levels(i) - state.Levels(j)) / state.Capacities(i)
             Next : Next
-        Dim levels(L - 1) As Double
-        For i As Integer = 0 To L - 1
-            levels(i) = v.Levels(i)
+        Dim levels(tankCount - 1) As Double
+        For i As Integer = 0 To tankCount - 1
+            levels(i) = state.Levels(i)
         Next
-        For i As Integer = 0 To L - 1
-            For j As Integer = 0 To L - 1
+        For i As Integer = 0 To tankCount - 1
+            For j As Integer = 0 To tankCount - 1
                 ' Spreads are never negative, so this step can only raise levels. The clamp below
-                ' bounds each level to 0 through v.Capacities(i).
+                ' bounds each level to 0 through state.Capacities(i).
                 levels(i) += spread(i, j) * 0.1
             Next
-            levels(i) = Math.Min(v.Capacities(i), Math.Max(0, levels(i)))
-        Next : v.Levels = levels
+            levels(i) = Math.Min(state.Capacities(i), Math.Max(0, levels(i)))
+        Next : state.Levels = levels
     End Sub
 End Class

@@ -28,9 +28,7 @@ Partial Public Class r6A0Xc
 		I = rows(0)(1)
 		Dim tanks As Double()() = rows.Skip(1).ToArray()
 		tankCount = tanks.Length
-		L = tankCount
 		state = New TankState With {.Levels = tanks.Select(Function(tank) tank(0)).ToArray(), .Capacities = tanks.Select(Function(tank) tank(1)).ToArray(), .Rate = rows(0)(2), .Orders = New List(Of Pn23Hy)()}
-		v = state
 		baseUsage = tanks.Select(Function(tank) tank(2)).ToArray()
 		Dim history As New List(Of n2GFk3)()
 		For index As Integer = 0 To tankCount - 1
@@ -39,7 +37,6 @@ Partial Public Class r6A0Xc
 			Next
 		Next
 		readings = history
-		W = history
 		monitor.Start(Me)
 	End Sub
 

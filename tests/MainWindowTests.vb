@@ -18,10 +18,7 @@ Public Class MainWindowTests
 
             ' tanks.txt: maxTopUp 300 and I 120, then four tanks of 11 readings each.
             Assert.Equal(4, Field(window, "tankCount"))
-            Assert.Equal(4, Field(window, "L"))
             Assert.Equal(120.0, Field(window, "I"))
-            Assert.Same(Field(window, "state"), Field(window, "v"))
-            Assert.Same(Field(window, "readings"), Field(window, "W"))
             Assert.Equal(44, Field(window, "readings").Count)
             Dim fill As MethodInfo = GetType(r6A0Xc).GetMethod("GetFillPercent", BindingFlags.NonPublic Or BindingFlags.Instance)
             Assert.Equal(22.5, fill.Invoke(window, {1}))
