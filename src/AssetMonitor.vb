@@ -871,13 +871,13 @@ Public Class AssetMonitor
         scores.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658950397, 7), If(asset.Vibration > 10, 0, 1 - asset.Vibration / 10))
         ' The pH score peaks at 7. Example: pH 4 or 10 gives 0.5, and anything outside that range
         ' scores 0.
-        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.n2GFk3), 4, Nothing, 1371688381), If(asset.PH < 4 OrElse asset.PH > 10, 0, 1 - System.Math.Abs(7 - asset.PH) / 6))
+        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.LevelReading), 4, Nothing, 1371688381), If(asset.PH < 4 OrElse asset.PH > 10, 0, 1 - System.Math.Abs(7 - asset.PH) / 6))
         scores.Add(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "¯"c, 72482186), If(asset.Temperature > 250, 0, 1 - asset.Temperature / 250))
         scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Rc15Lb), 2, Nothing, 1371688858), If(asset.Load > 2000, 0, 1 - asset.Load / 2000))
         scores.Add(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, """"c, 72480951), If((DateTime.Now - asset.LastMaintenance).TotalDays > 90, 0, 1 - (DateTime.Now - asset.LastMaintenance).TotalDays / 90))
         scores.Add(c5N3Fd.t9P6My.Gx29Rn(1716670847, Nothing, 4), If(asset.CorrosionRate > 0.2, 0, 1 - asset.CorrosionRate / 0.2))
         ' The "/" operator gives a Double even between integers. Example: 300 bacteria score 0.7.
-        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.Pn23Hy), 3, Nothing, 1371687531), If(asset.Bacteria > 1000, 0, 1 - asset.Bacteria / 1000))
+        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.TankOrder), 3, Nothing, 1371687531), If(asset.Bacteria > 1000, 0, 1 - asset.Bacteria / 1000))
         Dim total As Double = 0
         ' Every key in weights must also be in scores, or scores(key) throws KeyNotFoundException.
         For Each key As String In weights.Keys

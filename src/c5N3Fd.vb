@@ -44,7 +44,7 @@ Namespace Global.c5N3Fd
         Friend Class TankState
             Friend Levels, Capacities As Double()
             Friend Rate As Double
-            Friend Orders As List(Of Global.o5Z9Bj.r6A0Xc.Pn23Hy)
+            Friend Orders As List(Of Global.o5Z9Bj.r6A0Xc.TankOrder)
         End Class
 
         Public Class w8XEi6

@@ -4,7 +4,7 @@ Partial Public Class r6A0Xc
     Private Sub Ko97Pf()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(4, 8, 440081951)
         For index = 0 To tankCount - 1
-            ' Reports number items from 1, while entry.G keeps the zero-based index.
+            ' Reports number items from 1, while entry.TankIndex keeps the zero-based index.
             report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "·"c, 72481487), index + 1, GetFillPercent(index))
         Next
     End Sub
@@ -13,12 +13,12 @@ Partial Public Class r6A0Xc
         For index = 0 To tankCount - 1
             If GetFillPercent(index) < 80 Then
                 I *= 0.9
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "<"c, 72481590)
-                entry.h = 0
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "<"c, 72481590)
+                entry.Amount = 0
                 ' Due dates come from the local clock at the moment the check runs.
-                entry.a = DateTime.Now.AddDays(1)
+                entry.DueDate = DateTime.Now.AddDays(1)
                 ' The handler is bound late by name, so a missing or mismatched method only
                 ' fails at run time.
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, entry)
@@ -46,11 +46,11 @@ Partial Public Class r6A0Xc
     Private Sub s7MFb6()
         For index = 0 To tankCount - 1
             If Ti18Nt(index) < 70 Then
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Á"c, 72481549)
-                entry.h = 0
-                entry.a = DateTime.Now.AddDays(3)
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Á"c, 72481549)
+                entry.Amount = 0
+                entry.DueDate = DateTime.Now.AddDays(3)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951010, 3), CallType.Method, entry)
             End If
         Next
@@ -74,11 +74,11 @@ Partial Public Class r6A0Xc
     Private Sub e2R8Bs()
         For index = 0 To tankCount - 1
             If f2G9Wi(index) < 75 Then
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951728, 3)
-                entry.h = 0
-                entry.a = DateTime.Now.AddDays(5)
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951728, 3)
+                entry.Amount = 0
+                entry.DueDate = DateTime.Now.AddDays(5)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951012, 5), CallType.Method, entry)
             End If
         Next
@@ -99,12 +99,12 @@ Partial Public Class r6A0Xc
     Private Sub Yy2a0E()
         For index = 0 To tankCount - 1
             If g2T3Wr(index) < 80 Then
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.t9P6My.Gx29Rn(1716671635, Nothing, 7)
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.t9P6My.Gx29Rn(1716671635, Nothing, 7)
                 ' The handler target state.Capacities must hold an entry for each index below tankCount.
-                entry.h = Me.state.Capacities(index) * 0.2
-                entry.a = DateTime.Now.AddDays(2)
+                entry.Amount = Me.state.Capacities(index) * 0.2
+                entry.DueDate = DateTime.Now.AddDays(2)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951015, 6), CallType.Method, entry)
             End If
         Next
@@ -129,11 +129,11 @@ Partial Public Class r6A0Xc
         ' entry, not only the low ones.
         If o7L1Ma() < 85 Then
             For index = 0 To tankCount - 1
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ì"c, 72481606)
-                entry.h = 0
-                entry.a = DateTime.Now.AddDays(4)
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "ì"c, 72481606)
+                entry.Amount = 0
+                entry.DueDate = DateTime.Now.AddDays(4)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951009, 0), CallType.Method, entry)
             Next
         End If
@@ -160,11 +160,11 @@ Partial Public Class r6A0Xc
     Private Sub p9MEo2()
         For index = 0 To tankCount - 1
             If z4ZXc6(index) < 80 Then
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.k4L3Wj), 4, Nothing, 1371686999)
-                entry.h = Me.state.Capacities(index) * 0.25
-                entry.a = DateTime.Now.AddDays(3)
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.k4L3Wj), 4, Nothing, 1371686999)
+                entry.Amount = Me.state.Capacities(index) * 0.25
+                entry.DueDate = DateTime.Now.AddDays(3)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951015, 6), CallType.Method, entry)
             End If
         Next
@@ -194,11 +194,11 @@ Partial Public Class r6A0Xc
                 ' This compounds with the 0.9 step in f0CNp9 when both checks run for the same
                 ' item.
                 I *= 0.95
-                Dim entry As New Pn23Hy
-                entry.G = index
-                entry.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951845, 0)
-                entry.h = 0
-                entry.a = DateTime.Now.AddDays(5)
+                Dim entry As New TankOrder
+                entry.TankIndex = index
+                entry.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951845, 0)
+                entry.Amount = 0
+                entry.DueDate = DateTime.Now.AddDays(5)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6, 658951010, 3), CallType.Method, entry)
             End If
         Next

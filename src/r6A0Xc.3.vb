@@ -10,11 +10,11 @@ Partial Public Class r6A0Xc
     Private Sub p9ECc6()
         For i As Integer = 0 To tankCount - 1
             If c3KMg2(i) < 50 Then
-                Dim program As New Pn23Hy()
-                program.G = i
-                program.L = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11, 658951859, 8)
-                program.h = state.Capacities(i) * 0.3
-                program.a = DateTime.Now.AddDays(2)
+                Dim program As New TankOrder()
+                program.TankIndex = i
+                program.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11, 658951859, 8)
+                program.Amount = state.Capacities(i) * 0.3
+                program.DueDate = DateTime.Now.AddDays(2)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951011, 2), CallType.Method, program)
             End If
         Next
@@ -37,11 +37,11 @@ Partial Public Class r6A0Xc
         ' from p9ECc6.
         If f4QPq5() < 80 Then
             For i As Integer = 0 To tankCount - 1
-                Dim program As New Pn23Hy()
-                program.G = i
-                program.L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Rz3y2D), 0, Nothing, 1371686956)
-                program.h = state.Capacities(i) * 0.2
-                program.a = DateTime.Now.AddDays(3)
+                Dim program As New TankOrder()
+                program.TankIndex = i
+                program.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Rz3y2D), 0, Nothing, 1371686956)
+                program.Amount = state.Capacities(i) * 0.2
+                program.DueDate = DateTime.Now.AddDays(3)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2, 658951014, 7), CallType.Method, program)
             Next
         End If
@@ -149,7 +149,7 @@ Partial Public Class r6A0Xc
         Next
     End Sub
     Private Sub k9X6Tx(ByVal item As Integer)
-        CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New Pn23Hy() With {.G = item, .L = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .h = 0, .a = DateTime.Now.AddDays(2)})
+        CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New TankOrder() With {.TankIndex = item, .Kind = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .Amount = 0, .DueDate = DateTime.Now.AddDays(2)})
     End Sub
     Private Function Po3y1H(ByVal price As Double, ByVal item As Integer) As Double
         Dim reference As Double = ForecastUsage(item, 1), fee As Double = price * 0.02, discount As Double

@@ -72,7 +72,7 @@ Partial Public Class r6A0Xc
 		Next
 	End Sub
 	Private Function Forecast(index As Integer) As Double
-		Dim history As Double() = CType(CallByName(readings, c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg), 3, Nothing, 1371688161), CallType.Method, New x8C2W(Of Object, Object)(Function(r) r.L = index)), Double())
+		Dim history As Double() = CType(CallByName(readings, c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg), 3, Nothing, 1371688161), CallType.Method, New x8C2W(Of Object, Object)(Function(r) r.TankIndex = index)), Double())
 		' With fewer than five points, the current load is returned without smoothing.
 		If history.Length < 5 Then
 			Return ForecastUsage(index, 1)
@@ -114,7 +114,7 @@ Partial Public Class r6A0Xc
 			' The scheduled change is this unit's weighted share of its capacity minus its current
 			' load.
 			Dim desired As Double = state.Capacities(target) * (weights(target) / total)
-			CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658951017, 8), CallType.Method, New Pn23Hy With {.G = target, .L = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.n4TDf0), 8, Nothing, 1371687377), .h = desired - state.Levels(target), .a = Date.Now.AddHours(3)})
+			CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658951017, 8), CallType.Method, New TankOrder With {.TankIndex = target, .Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.n4TDf0), 8, Nothing, 1371687377), .Amount = desired - state.Levels(target), .DueDate = Date.Now.AddHours(3)})
 		Next
 	End Sub
 	Private Function ComputeScore(index As Integer) As Double
@@ -165,7 +165,7 @@ Partial Public Class r6A0Xc
 			Dim delta As Double = state.Capacities(target) * (mean - ratios(target))
 			Dim needed As Boolean = Math.Abs(delta) > state.Capacities(target) * 0.05
 			If needed Then
-				CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658951014, 7), CallType.Method, New Pn23Hy With {.G = target, .L = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "£"c, 72480043), .h = delta, .a = Date.Now.AddHours(1)})
+				CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658951014, 7), CallType.Method, New TankOrder With {.TankIndex = target, .Kind = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, "£"c, 72480043), .Amount = delta, .DueDate = Date.Now.AddHours(1)})
 			End If
 		Next
 	End Sub

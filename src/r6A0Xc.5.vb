@@ -6,25 +6,25 @@ Partial Public Class r6A0Xc
     ''' <summary>
     ''' Value type, so assigning or passing it copies every field.
     ''' </summary>
-    Friend Structure Pn23Hy
+    Friend Structure TankOrder
 
-        Public G As Integer
+        Public TankIndex As Integer
 
-        Public L As String
+        Public Kind As String
 
-        Public h As Double
+        Public Amount As Double
 
-        Public a As DateTime
+        Public DueDate As DateTime
 
     End Structure
 
-    Friend Structure n2GFk3
+    Friend Structure LevelReading
 
-        Public L As Integer
+        Public TankIndex As Integer
 
-        Public a As Double
+        Public Value As Double
 
-        Public d As DateTime
+        Public ReadAt As DateTime
 
     End Structure
 

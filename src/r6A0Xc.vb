@@ -28,12 +28,12 @@ Partial Public Class r6A0Xc
 		I = rows(0)(1)
 		Dim tanks As Double()() = rows.Skip(1).ToArray()
 		tankCount = tanks.Length
-		state = New TankState With {.Levels = tanks.Select(Function(tank) tank(0)).ToArray(), .Capacities = tanks.Select(Function(tank) tank(1)).ToArray(), .Rate = rows(0)(2), .Orders = New List(Of Pn23Hy)()}
+		state = New TankState With {.Levels = tanks.Select(Function(tank) tank(0)).ToArray(), .Capacities = tanks.Select(Function(tank) tank(1)).ToArray(), .Rate = rows(0)(2), .Orders = New List(Of TankOrder)()}
 		baseUsage = tanks.Select(Function(tank) tank(2)).ToArray()
-		Dim history As New List(Of n2GFk3)()
+		Dim history As New List(Of LevelReading)()
 		For index As Integer = 0 To tankCount - 1
 			For column As Integer = 3 To tanks(index).Length - 1
-				history.Add(New n2GFk3 With {.L = index, .a = tanks(index)(column), .d = Date.Today.AddDays(column + 1 - tanks(index).Length)})
+				history.Add(New LevelReading With {.TankIndex = index, .Value = tanks(index)(column), .ReadAt = Date.Today.AddDays(column + 1 - tanks(index).Length)})
 			Next
 		Next
 		readings = history
@@ -56,13 +56,13 @@ Partial Public Class r6A0Xc
 	End Function
 
 	Private Function ForecastUsage(index As Integer, days As Integer) As Double
-		Dim history As Object = CallByName(CallByName(readings, t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.y9RYo2), 2, Nothing, 1371688160), CallType.Get, Function(r) r.L = index), w8XEi6.t9PJr6(12L, 658950999, 1), CallType.Get)
+		Dim history As Object = CallByName(CallByName(readings, t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.y9RYo2), 2, Nothing, 1371688160), CallType.Get, Function(r) r.TankIndex = index), w8XEi6.t9PJr6(12L, 658950999, 1), CallType.Get)
 		' With fewer than 10 readings, base usage is used instead, raised by a random 0 to
 		' 10%.
 		If CallByName(history, Kn0i3C.Pt5s1R(4, Chr(4), 72480939), CallType.Get) < 10 Then
 			Return CDbl(baseUsage(index) * (1 + Rnd() * 0.1))
 		End If
-		Dim average As Double = CDbl(CallByName(history, w8XEi6.t9PJr6(8L, 658951006, 1), CallType.Get, Function(r) r.a))
+		Dim average As Double = CDbl(CallByName(history, w8XEi6.t9PJr6(8L, 658951006, 1), CallType.Get, Function(r) r.Value))
 		Dim margin As Double = 0.2
 		' Average reading times days plus a 20% margin. Example: average 10 over 7 days gives
 		' 84.
@@ -70,10 +70,10 @@ Partial Public Class r6A0Xc
 	End Function
 
 	Private Sub RecordLevel(index As Integer, level As Double)
-		Dim reading As New n2GFk3
-		reading.L = index
-		reading.a = level
-		reading.d = Date.Now
+		Dim reading As New LevelReading
+		reading.TankIndex = index
+		reading.Value = level
+		reading.ReadAt = Date.Now
 		CallByName(readings, w8XEi6.t9PJr6(6L, 658951011, 2), CallType.Method, reading)
 		state.Levels(index) = level
 		ShowLevels()
@@ -96,11 +96,11 @@ Partial Public Class r6A0Xc
 	Private Sub ScheduleRefill(index As Integer)
 		' The order is always 30% of capacity and is due 30 minutes from now.
 		Dim amount As Double = CDbl(state.Capacities(index) * 0.3)
-		Dim order As New Pn23Hy
-		order.G = index
-		order.L = t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 1, Nothing, 1371687518)
-		order.h = amount
-		order.a = Date.Now.AddMinutes(30)
+		Dim order As New TankOrder
+		order.TankIndex = index
+		order.Kind = t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 1, Nothing, 1371687518)
+		order.Amount = amount
+		order.DueDate = Date.Now.AddMinutes(30)
 		CallByName(state.Orders, w8XEi6.t9PJr6(10L, 658951011, 2), CallType.Method, order)
 	End Sub
 
@@ -144,10 +144,10 @@ Partial Public Class r6A0Xc
 	Private Sub ShowAverages()
 		Dim report As String = t9P6My.Gx29Rn(1716670890, Nothing, 4)
 		For i As Integer = 0 To tankCount - 1
-			Dim tankReadings As Object = CallByName(CallByName(readings, t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 6, Nothing, 1371688164), CallType.Get, Function(r) r.L = i), w8XEi6.t9PJr6(9L, 658950995, 5), CallType.Get)
+			Dim tankReadings As Object = CallByName(CallByName(readings, t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Yk24Tm), 6, Nothing, 1371688164), CallType.Get, Function(r) r.TankIndex = i), w8XEi6.t9PJr6(9L, 658950995, 5), CallType.Get)
 			' Tanks without readings are left out of the averages.
 			If CallByName(tankReadings, Kn0i3C.Pt5s1R(8, "u"c, 72480935), CallType.Get) > 0 Then
-				Dim average As Double = CDbl(CallByName(tankReadings, w8XEi6.t9PJr6(4L, 658951006, 1), CallType.Get, Function(r) r.a))
+				Dim average As Double = CDbl(CallByName(tankReadings, w8XEi6.t9PJr6(4L, 658951006, 1), CallType.Get, Function(r) r.Value))
 				report &= String.Format(Kn0i3C.Pt5s1R(1, ChrW(171), 72481030), i + 1, average)
 			End If
 		Next
@@ -163,11 +163,11 @@ Partial Public Class r6A0Xc
 	End Function
 
 	Private Function GetEfficiency(index As Integer) As Double
-		Dim tankReadings As Object = CallByName(CallByName(readings, t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.Qo4e2X), 4, Nothing, 1371688166), CallType.Get, Function(r) r.L = index), w8XEi6.t9PJr6(2L, 658950996, 2), CallType.Get)
+		Dim tankReadings As Object = CallByName(CallByName(readings, t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt.Qo4e2X), 4, Nothing, 1371688166), CallType.Get, Function(r) r.TankIndex = index), w8XEi6.t9PJr6(2L, 658950996, 2), CallType.Get)
 		If CallByName(tankReadings, Kn0i3C.Pt5s1R(5, "g"c, 72480938), CallType.Get) = 0 Then
 			Return 0
 		End If
-		Dim total As Double = CDbl(CallByName(tankReadings, Kn0i3C.Pt5s1R(4, "`"c, 72481195), CallType.Get, Function(r) r.a))
+		Dim total As Double = CDbl(CallByName(tankReadings, Kn0i3C.Pt5s1R(4, "`"c, 72481195), CallType.Get, Function(r) r.Value))
 		' The sum of readings over capacity times reading count is the average fill percent.
 		' Example: capacity 500 with readings 250 and 350 gives 60.
 		Return CDbl(total / (state.Capacities(index) * CallByName(tankReadings, Kn0i3C.Pt5s1R(5, ChrW(242), 72480938), CallType.Get)) * 100)
@@ -197,7 +197,7 @@ Partial Public Class r6A0Xc
 	Private Sub Jc9p6Z()
 		' Each tank gets a service order due on its next service date.
 		For i As Integer = 0 To tankCount - 1
-			state.Orders.Add(New Pn23Hy With {.G = i, .h = 0, .a = GetNextServiceDate(i)})
+			state.Orders.Add(New TankOrder With {.TankIndex = i, .Amount = 0, .DueDate = GetNextServiceDate(i)})
 		Next
 	End Sub
 End Class
