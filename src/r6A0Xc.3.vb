@@ -46,7 +46,7 @@ Partial Public Class r6A0Xc
             Next
         End If
     End Sub
-    Private Sub Aq86Xi(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AnalysisButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         ShowLevels()
         ShowAverages()
         BuildEfficiencyReport()
@@ -69,7 +69,7 @@ Partial Public Class r6A0Xc
         r9X0Fs()
         Sw6j7A()
     End Sub
-    Private Sub z0TCb3(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OrdersButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         CheckRefills()
         Pn1f2X()
         ScheduleRebalance()
@@ -85,7 +85,7 @@ Partial Public Class r6A0Xc
         p9ECc6()
         Fn58Nf()
     End Sub
-    Private Sub o7M2Xj(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         SaveReport()
         MessageBox.Show(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ee8n9S.Kq8z6S), 2, Nothing, 1371686968))
     End Sub

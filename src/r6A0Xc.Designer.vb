@@ -15,13 +15,13 @@ Partial Class r6A0Xc
         CType(historyDisplay, TextBox).SetBounds(384, 12, 360, 300)
         analysisButton.SetBounds(12, 324, 120, 30)
         analysisButton.Text = "Analysis"
-        AddHandler analysisButton.Click, AddressOf Aq86Xi
+        AddHandler analysisButton.Click, AddressOf AnalysisButton_Click
         ordersButton.SetBounds(144, 324, 120, 30)
         ordersButton.Text = "Orders"
-        AddHandler ordersButton.Click, AddressOf z0TCb3
+        AddHandler ordersButton.Click, AddressOf OrdersButton_Click
         saveButton.SetBounds(276, 324, 120, 30)
         saveButton.Text = "Save report"
-        AddHandler saveButton.Click, AddressOf o7M2Xj
+        AddHandler saveButton.Click, AddressOf SaveButton_Click
         ClientSize = New Size(756, 366)
         Controls.AddRange(New Control() {CType(statusDisplay, Control), CType(historyDisplay, Control), analysisButton, ordersButton, saveButton})
         Text = "Tanks"
