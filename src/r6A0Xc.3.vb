@@ -50,9 +50,9 @@ Partial Public Class r6A0Xc
         ShowLevels()
         ShowAverages()
         BuildEfficiencyReport()
-        Ac20Nf()
-        n0S8Hk()
-        Ri6r8J()
+        ApplyLevelDrift()
+        CompoundRate()
+        RaiseLevelsBySpread()
         FindOverloaded()
         Redistribute()
         ListForecasts()
@@ -71,10 +71,10 @@ Partial Public Class r6A0Xc
     End Sub
     Private Sub OrdersButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         CheckRefills()
-        Pn1f2X()
+        CheckFillPercents()
         ScheduleRebalance()
         BalanceLoads()
-        Jc9p6Z()
+        ScheduleServices()
         f0CNp9()
         s7MFb6()
         e2R8Bs()
@@ -97,14 +97,14 @@ Partial Public Class r6A0Xc
         ' The 0.001 keeps the divisor above zero when first and third are both 0.
         Return ratio / (cost + 0.001)
     End Function
-    Private Function Pm3r2T(ByVal parentA() As Double, ByVal parentB() As Double) As Double()
+    Private Function Crossover(ByVal parentA() As Double, ByVal parentB() As Double) As Double()
         Dim child(2) As Double
         For k As Integer = 0 To 2
             ' Each value comes from either parent with equal odds, then shifts by up to ±0.05.
             child(k) = If(Rnd() > 0.5, parentA(k), parentB(k)) + (Rnd() * 0.1 - 0.05)
         Next : Return child
     End Function
-    Private Sub Ac20Nf()
+    Private Sub ApplyLevelDrift()
         Dim log As New List(Of String)
         For i As Integer = 0 To tankCount - 1
             Dim oldLevel As Double = state.Levels(i), newLevel As Double = state.Levels(i) * (1 + (Rnd() * 0.02 - 0.01))
@@ -128,7 +128,7 @@ Partial Public Class r6A0Xc
         ' With baseShare at 0, a fill of 50 out of 100 gives 750.
         Return 500 * (1 + baseShare + fillRatio)
     End Function
-    Private Sub n0S8Hk()
+    Private Sub CompoundRate()
         Dim log As New List(Of String)
         For i As Integer = 0 To tankCount - 1
             Dim rate As Double = state.Rate * (1 + GetEfficiency(i) / 100)
@@ -138,27 +138,27 @@ Partial Public Class r6A0Xc
             log.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951898, 0), i + 1, state.Rate))
         Next
     End Sub
-    Private Sub Pn1f2X()
+    Private Sub CheckFillPercents()
         Dim log As New List(Of String)
         For i As Integer = 0 To tankCount - 1
             Dim score As Double = GetFillPercent(i)
             If score < 90 Then
                 log.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(4, "Ï"c, 72481775), i + 1, score))
-                k9X6Tx(i)
+                AddFillOrder(i)
             End If
         Next
     End Sub
-    Private Sub k9X6Tx(ByVal item As Integer)
+    Private Sub AddFillOrder(ByVal item As Integer)
         CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(1, 658951008, 1), CallType.Method, New TankOrder() With {.TankIndex = item, .Kind = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(30, 4, 440082119), .Amount = 0, .DueDate = DateTime.Now.AddDays(2)})
     End Sub
-    Private Function Po3y1H(ByVal price As Double, ByVal item As Integer) As Double
+    Private Function GetFeeAndDiscount(ByVal price As Double, ByVal item As Integer) As Double
         Dim reference As Double = ForecastUsage(item, 1), fee As Double = price * 0.02, discount As Double
         ' For example, price 80 against reference 100 gives a fee of 1.6 plus a discount of 2,
         ' which is 3.6.
         discount = If(price < reference, (reference - price) * 0.1, 0)
         Return fee + discount
     End Function
-    Private Sub Ri6r8J()
+    Private Sub RaiseLevelsBySpread()
         Dim spread As Double(,) = New Double(tankCount - 1, tankCount - 1) {}
         For i As Integer = 0 To tankCount - 1
             For j As Integer = 0 To tankCount - 1

@@ -194,7 +194,7 @@ Partial Public Class r6A0Xc
 		Return today.AddDays(30)
 	End Function
 
-	Private Sub Jc9p6Z()
+	Private Sub ScheduleServices()
 		' Each tank gets a service order due on its next service date.
 		For i As Integer = 0 To tankCount - 1
 			state.Orders.Add(New TankOrder With {.TankIndex = i, .Amount = 0, .DueDate = GetNextServiceDate(i)})

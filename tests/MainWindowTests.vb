@@ -38,7 +38,7 @@ Public Class MainWindowTests
             Dim levels As Double() = state.GetType().GetField("Levels", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(state)
             Dim before As Double() = levels.Clone()
             Rnd(-1) : Randomize(1)
-            GetType(r6A0Xc).GetMethod("Ac20Nf", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window, Nothing)
+            GetType(r6A0Xc).GetMethod("ApplyLevelDrift", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window, Nothing)
             Assert.NotEqual(before, levels)
         End Using
     End Sub
