@@ -1,7 +1,7 @@
 Partial Public Class r6A0Xc
     Private I As Double
 
-    Private Sub Ko97Pf()
+    Private Sub ListFillPercents()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(4, 8, 440081951)
         For index = 0 To tankCount - 1
             ' Reports number items from 1, while entry.TankIndex keeps the zero-based index.
@@ -9,7 +9,7 @@ Partial Public Class r6A0Xc
         Next
     End Sub
 
-    Private Sub f0CNp9()
+    Private Sub CheckLowFill()
         For index = 0 To tankCount - 1
             If GetFillPercent(index) < 80 Then
                 I *= 0.9
@@ -26,7 +26,7 @@ Partial Public Class r6A0Xc
         Next
     End Sub
 
-    Private Function Ti18Nt(ByVal index As Integer) As Double
+    Private Function GetAdjustedFill(ByVal index As Integer) As Double
         With Me
             Dim factor = .PredictScore(index),
                 value = .GetFillPercent(index)
@@ -36,16 +36,16 @@ Partial Public Class r6A0Xc
         End With
     End Function
 
-    Private Sub a0AJc2()
+    Private Sub ListAdjustedFills()
         Dim report As String = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(o5X8Jt), 7, Nothing, 1371686986)
         For index = 0 To tankCount - 1
-            report += String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951691, 0), index + 1, Ti18Nt(index))
+            report += String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(0, 658951691, 0), index + 1, GetAdjustedFill(index))
         Next
     End Sub
 
-    Private Sub s7MFb6()
+    Private Sub CheckAdjustedFill()
         For index = 0 To tankCount - 1
-            If Ti18Nt(index) < 70 Then
+            If GetAdjustedFill(index) < 70 Then
                 Dim entry As New TankOrder
                 entry.TankIndex = index
                 entry.Kind = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(3, "Á"c, 72481549)
@@ -56,7 +56,7 @@ Partial Public Class r6A0Xc
         Next
     End Sub
 
-    Private Function f2G9Wi(ByVal index As Integer) As Double
+    Private Function GetEfficiencyLossMean(ByVal index As Integer) As Double
         With Me
             Dim first = .GetEfficiency(index),
             second = .EstimateLoss(index)
@@ -64,16 +64,16 @@ Partial Public Class r6A0Xc
         End With
     End Function
 
-    Private Sub Km94Cq()
+    Private Sub ListEfficiencyLossMeans()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(5, ChrW(127), 72481565)
         For index = 0 To tankCount - 1
-            report += String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671615, Nothing, 2), index + 1, f2G9Wi(index))
+            report += String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671615, Nothing, 2), index + 1, GetEfficiencyLossMean(index))
         Next
     End Sub
 
-    Private Sub e2R8Bs()
+    Private Sub CheckEfficiencyLossMean()
         For index = 0 To tankCount - 1
-            If f2G9Wi(index) < 75 Then
+            If GetEfficiencyLossMean(index) < 75 Then
                 Dim entry As New TankOrder
                 entry.TankIndex = index
                 entry.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951728, 3)
@@ -139,7 +139,7 @@ Partial Public Class r6A0Xc
         End If
     End Sub
 
-    Private Function z4ZXc6(ByVal index As Integer) As Double
+    Private Function GetCombinedScore(ByVal index As Integer) As Double
         With Me
             Dim first = .GetEfficiency(index),
           second = .g2T3Wr(index),
@@ -150,16 +150,16 @@ Partial Public Class r6A0Xc
         End With
     End Function
 
-    Private Sub b4J9Qd()
+    Private Sub ListCombinedScores()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(5, 8, 440082153)
         For index = 0 To tankCount - 1
-            report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, ChrW(25), 72481707), index + 1, z4ZXc6(index))
+            report += String.Format(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(1, ChrW(25), 72481707), index + 1, GetCombinedScore(index))
         Next
     End Sub
 
-    Private Sub p9MEo2()
+    Private Sub CheckCombinedScore()
         For index = 0 To tankCount - 1
-            If z4ZXc6(index) < 80 Then
+            If GetCombinedScore(index) < 80 Then
                 Dim entry As New TankOrder
                 entry.TankIndex = index
                 entry.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.k4L3Wj), 4, Nothing, 1371686999)
@@ -170,7 +170,7 @@ Partial Public Class r6A0Xc
         Next
     End Sub
 
-    Private Function Gt10Lm(ByVal index As Integer) As Double
+    Private Function GetNetFill(ByVal index As Integer) As Double
         With Me
             Dim hundredths = .GetShortfall(index),
         thousandths = .d0N8Eq(index),
@@ -181,17 +181,17 @@ Partial Public Class r6A0Xc
         End With
     End Function
 
-    Private Sub a3F8Py()
+    Private Sub ListNetFills()
         Dim report As String = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ge89Bg.Hs01Ax.De24S), 3, Nothing, 1371686922)
         For index = 0 To tankCount - 1
-            report += String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951793, 0), index + 1, Gt10Lm(index))
+            report += String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(13, 658951793, 0), index + 1, GetNetFill(index))
         Next
     End Sub
 
-    Private Sub c4D1Bb()
+    Private Sub CheckNetFill()
         For index = 0 To tankCount - 1
-            If Gt10Lm(index) < 70 Then
-                ' This compounds with the 0.9 step in f0CNp9 when both checks run for the same
+            If GetNetFill(index) < 70 Then
+                ' This compounds with the 0.9 step in CheckLowFill when both checks run for the same
                 ' item.
                 I *= 0.95
                 Dim entry As New TankOrder

@@ -19,10 +19,10 @@ Partial Public Class r6A0Xc
             End If
         Next
     End Sub
-    Private Function f4QPq5() As Double
+    Private Function GetMeanScore() As Double
         Dim total As Double = 0
         For i As Integer = 0 To tankCount - 1
-            total += c3KMg2(i) + Gt10Lm(i) + z4ZXc6(i)
+            total += c3KMg2(i) + GetNetFill(i) + GetCombinedScore(i)
         Next
         ' Each item contributes three scores, so dividing by tankCount * 3 gives the mean of all of them.
         ' For example, tankCount = 2 with a total of 240 gives 40. With tankCount = 0 this is 0 / 0, which gives
@@ -30,12 +30,12 @@ Partial Public Class r6A0Xc
         Return total / (tankCount * 3.0)
     End Function
     Private Sub Sw6j7A()
-        Dim average = f4QPq5()
+        Dim average = GetMeanScore()
     End Sub
-    Private Sub Fn58Nf()
+    Private Sub CheckMeanScore()
         ' Below an average of 80, every item is ordered, so items under 50 also get a second order
         ' from p9ECc6.
-        If f4QPq5() < 80 Then
+        If GetMeanScore() < 80 Then
             For i As Integer = 0 To tankCount - 1
                 Dim program As New TankOrder()
                 program.TankIndex = i
@@ -59,13 +59,13 @@ Partial Public Class r6A0Xc
         ListScores()
         ClassifyScores()
         RankByRisk()
-        Ko97Pf()
-        a0AJc2()
-        Km94Cq()
+        ListFillPercents()
+        ListAdjustedFills()
+        ListEfficiencyLossMeans()
         So6c7D()
         Ny1o5M()
-        b4J9Qd()
-        a3F8Py()
+        ListCombinedScores()
+        ListNetFills()
         r9X0Fs()
         Sw6j7A()
     End Sub
@@ -75,15 +75,15 @@ Partial Public Class r6A0Xc
         ScheduleRebalance()
         BalanceLoads()
         ScheduleServices()
-        f0CNp9()
-        s7MFb6()
-        e2R8Bs()
+        CheckLowFill()
+        CheckAdjustedFill()
+        CheckEfficiencyLossMean()
         Yy2a0E()
         Qb04Jo()
-        p9MEo2()
-        c4D1Bb()
+        CheckCombinedScore()
+        CheckNetFill()
         p9ECc6()
-        Fn58Nf()
+        CheckMeanScore()
     End Sub
     Private Sub SaveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         SaveReport()
