@@ -1,5 +1,5 @@
 Partial Public Class r6A0Xc
-    Private I As Double
+    Private topUpSupply As Double
 
     Private Sub ListFillPercents()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(4, 8, 440081951)
@@ -12,7 +12,7 @@ Partial Public Class r6A0Xc
     Private Sub CheckLowFill()
         For index = 0 To tankCount - 1
             If GetFillPercent(index) < 80 Then
-                I *= 0.9
+                topUpSupply *= 0.9
                 Dim entry As New TankOrder
                 entry.TankIndex = index
                 entry.Kind = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, "<"c, 72481590)
@@ -193,7 +193,7 @@ Partial Public Class r6A0Xc
             If GetNetFill(index) < 70 Then
                 ' This compounds with the 0.9 step in CheckLowFill when both checks run for the same
                 ' item.
-                I *= 0.95
+                topUpSupply *= 0.95
                 Dim entry As New TankOrder
                 entry.TankIndex = index
                 entry.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(4, 658951845, 0)

@@ -40,7 +40,7 @@ Partial Public Class r6A0Xc
 		Dim warnings As New List(Of String)()
 		Dim lastIndex As Integer = tankCount - 1
 		For index = 0 To lastIndex Step 1
-			Dim share As Double = GetTopUpAmount(index) / I
+			Dim share As Double = GetTopUpAmount(index) / topUpSupply
 			Dim usage As Double = ForecastUsage(index, 1) / state.Capacities(index)
 			If share < 0.5 AndAlso usage > 0.7 Then
 				warnings.Add(String.Format(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(3, 4, 440078638), index + 1, share * 100, usage * 100))

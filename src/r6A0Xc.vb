@@ -19,13 +19,13 @@ Partial Public Class r6A0Xc
 	End Sub
 
 	''' <summary>
-	''' Reads tanks.txt beside the program: a first line with maxTopUp, I and the starting rate n, then one line a tank
+	''' Reads tanks.txt beside the program: a first line with maxTopUp, topUpSupply and the starting rate, then one line a tank
 	''' with its level, capacity, base usage and readings, the last reading being today's.
 	''' </summary>
 	Private Sub r6A0Xc_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		Dim rows As Double()() = IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tanks.txt")).Select(Function(line) line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(value) Double.Parse(value, Globalization.CultureInfo.InvariantCulture)).ToArray()).ToArray()
 		maxTopUp = rows(0)(0)
-		I = rows(0)(1)
+		topUpSupply = rows(0)(1)
 		Dim tanks As Double()() = rows.Skip(1).ToArray()
 		tankCount = tanks.Length
 		state = New TankState With {.Levels = tanks.Select(Function(tank) tank(0)).ToArray(), .Capacities = tanks.Select(Function(tank) tank(1)).ToArray(), .Rate = rows(0)(2), .Orders = New List(Of TankOrder)()}

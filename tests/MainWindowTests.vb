@@ -16,9 +16,9 @@ Public Class MainWindowTests
             Dim buttons = window.Controls.OfType(Of Button)().ToList()
             Assert.Equal(3, buttons.Count)
 
-            ' tanks.txt: maxTopUp 300 and I 120, then four tanks of 11 readings each.
+            ' tanks.txt: maxTopUp 300 and topUpSupply 120, then four tanks of 11 readings each.
             Assert.Equal(4, Field(window, "tankCount"))
-            Assert.Equal(120.0, Field(window, "I"))
+            Assert.Equal(120.0, Field(window, "topUpSupply"))
             Assert.Equal(44, Field(window, "readings").Count)
             Dim fill As MethodInfo = GetType(r6A0Xc).GetMethod("GetFillPercent", BindingFlags.NonPublic Or BindingFlags.Instance)
             Assert.Equal(22.5, fill.Invoke(window, {1}))
