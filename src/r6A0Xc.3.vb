@@ -2,9 +2,9 @@ Imports System.Math
 
 Partial Public Class r6A0Xc
     Private Sub r9X0Fs()
-        Dim report As IConvertible = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "ü"c, 72481687)
+        Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "ü"c, 72481687)
         For i As Integer = 0 To tankCount - 1
-            report = CStr(report) & String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671699, Nothing, 5), i + 1, c3KMg2(i))
+            report = report & String.Format(c5N3Fd.t9P6My.Gx29Rn(1716671699, Nothing, 5), i + 1, c3KMg2(i))
         Next
     End Sub
     Private Sub p9ECc6()
@@ -93,7 +93,7 @@ Partial Public Class r6A0Xc
         Dim first As Double, second As Double, third As Double
         first = values(0) : second = values(1) : third = values(2)
         ' Ratio is capped at 1. For example, first = 10 and third = 20 give a cost of 1 + 1 = 2.
-        Dim cost As Double = first * 0.1 + third * 0.05, ratio As Double = Min(1, CDbl(third / (state.Capacities(index) - state.Levels(index))))
+        Dim cost As Double = first * 0.1 + third * 0.05, ratio As Double = Min(1, third / (state.Capacities(index) - state.Levels(index)))
         ' The 0.001 keeps the divisor above zero when first and third are both 0.
         Return ratio / (cost + 0.001)
     End Function

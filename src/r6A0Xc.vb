@@ -52,7 +52,7 @@ Partial Public Class r6A0Xc
 		If index < 0 OrElse index >= tankCount Then
 			Return 0
 		End If
-		Return CDbl(state.Levels(index) / state.Capacities(index) * 100)
+		Return state.Levels(index) / state.Capacities(index) * 100
 	End Function
 
 	Private Function ForecastUsage(index As Integer, days As Integer) As Double
@@ -81,21 +81,21 @@ Partial Public Class r6A0Xc
 
 	Private Function GetTopUpAmount(index As Integer) As Double
 		Dim forecast As Double = ForecastUsage(index, 1)
-		Dim level As Double = CDbl(state.Levels(index))
+		Dim level As Double = state.Levels(index)
 		' Hours until empty at the forecast daily rate. Example: level 120 with forecast 48
 		' per day gives 2 per hour, so 60 hours.
 		Dim hoursLeft As Double = level / (forecast / 24)
 		If hoursLeft < 24 Then
 			' Under a day of stock left, top up half the free room, capped at maxTopUp.
 			' Example: capacity 1000, level 400 gives 300.
-			Return Math.Min(maxTopUp, CDbl((state.Capacities(index) - level) / 2))
+			Return Math.Min(maxTopUp, (state.Capacities(index) - level) / 2)
 		End If
 		Return forecast / 24
 	End Function
 
 	Private Sub ScheduleRefill(index As Integer)
 		' The order is always 30% of capacity and is due 30 minutes from now.
-		Dim amount As Double = CDbl(state.Capacities(index) * 0.3)
+		Dim amount As Double = state.Capacities(index) * 0.3
 		Dim order As New TankOrder
 		order.TankIndex = index
 		order.Kind = t9P6My.Wt2m8S.n2P9Yf(GetType(ScheduledAlert), 1, Nothing, 1371687518)
@@ -105,7 +105,7 @@ Partial Public Class r6A0Xc
 	End Sub
 
 	Private Function EstimateLoss(index As Integer) As Double
-		Return CDbl(state.Capacities(index) * 0.02 * (1 + Rnd() * 0.2))
+		Return state.Capacities(index) * 0.02 * (1 + Rnd() * 0.2)
 	End Function
 
 	Private Function GetSafetyStock(index As Integer) As Double
