@@ -29,7 +29,7 @@ Partial Public Class r6A0Xc
         ' NaN.
         Return total / (tankCount * 3.0)
     End Function
-    Private Sub Sw6j7A()
+    Private Sub ComputeMeanScore()
         Dim average = GetMeanScore()
     End Sub
     Private Sub CheckMeanScore()
@@ -67,7 +67,7 @@ Partial Public Class r6A0Xc
         ListCombinedScores()
         ListNetFills()
         r9X0Fs()
-        Sw6j7A()
+        ComputeMeanScore()
     End Sub
     Private Sub OrdersButton_Click(ByVal sender As Object, ByVal e As EventArgs)
         CheckRefills()
