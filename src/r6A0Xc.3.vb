@@ -10,12 +10,12 @@ Partial Public Class r6A0Xc
     Private Sub p9ECc6()
         For i As Integer = 0 To tankCount - 1
             If c3KMg2(i) < 50 Then
-                Dim program As New TankOrder()
-                program.TankIndex = i
-                program.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11, 658951859, 8)
-                program.Amount = state.Capacities(i) * 0.3
-                program.DueDate = DateTime.Now.AddDays(2)
-                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951011, 2), CallType.Method, program)
+                Dim order As New TankOrder()
+                order.TankIndex = i
+                order.Kind = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11, 658951859, 8)
+                order.Amount = state.Capacities(i) * 0.3
+                order.DueDate = DateTime.Now.AddDays(2)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951011, 2), CallType.Method, order)
             End If
         Next
     End Sub
@@ -37,12 +37,12 @@ Partial Public Class r6A0Xc
         ' from p9ECc6.
         If GetMeanScore() < 80 Then
             For i As Integer = 0 To tankCount - 1
-                Dim program As New TankOrder()
-                program.TankIndex = i
-                program.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Rz3y2D), 0, Nothing, 1371686956)
-                program.Amount = state.Capacities(i) * 0.2
-                program.DueDate = DateTime.Now.AddDays(3)
-                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2, 658951014, 7), CallType.Method, program)
+                Dim order As New TankOrder()
+                order.TankIndex = i
+                order.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Rz3y2D), 0, Nothing, 1371686956)
+                order.Amount = state.Capacities(i) * 0.2
+                order.DueDate = DateTime.Now.AddDays(3)
+                CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(2, 658951014, 7), CallType.Method, order)
             Next
         End If
     End Sub
