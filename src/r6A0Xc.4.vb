@@ -72,7 +72,7 @@ Partial Public Class r6A0Xc
 		Next
 	End Sub
 	Private Function Forecast(index As Integer) As Double
-		Dim history As Double() = CType(CallByName(readings, c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg), 3, Nothing, 1371688161), CallType.Method, New x8C2W(Of Object, Object)(Function(r) r.TankIndex = index)), Double())
+		Dim history As Double() = CType(CallByName(readings, c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg), 3, Nothing, 1371688161), CallType.Method, New Func(Of Object, Object)(Function(r) r.TankIndex = index)), Double())
 		' With fewer than five points, the current load is returned without smoothing.
 		If history.Length < 5 Then
 			Return ForecastUsage(index, 1)

@@ -105,5 +105,3 @@ Public Class t5J8Bw
         End Set
     End Property
 End Class
-
-Public Delegate Function x8C2W(Of T, TResult)(item As T) As TResult
