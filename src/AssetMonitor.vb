@@ -194,7 +194,7 @@ Public Class AssetMonitor
     Private Sub CreateAssets()
         ' Keys must be distinct, because assets.Add throws on a repeat. For the same reason Start
         ' can run only once per instance.
-        For Each key As String In New String() {c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.Mo06Gz), 2, Nothing, 1371688723), c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440080768), c5N3Fd.t9P6My.Gx29Rn(1716671248, Nothing, 4), c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950506, 5), c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "S"c, 72482310)}
+        For Each key As String In New String() {c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(MainWindow.Mo06Gz), 2, Nothing, 1371688723), c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(18, 2, 440080768), c5N3Fd.t9P6My.Gx29Rn(1716671248, Nothing, 4), c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950506, 5), c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "S"c, 72482310)}
             assets.Add(key, CreateAsset(key))
             store.Histories.Add(key, New List(Of Double)())
             forecasts.Add(key, Nothing)
@@ -533,7 +533,7 @@ Public Class AssetMonitor
     End Function
 
     Private Sub LogAlert(ByVal key As String, ByVal message As String)
-        Console.WriteLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc), 6, Nothing, 1371688335), key, message))
+        Console.WriteLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(MainWindow), 6, Nothing, 1371688335), key, message))
     End Sub
 
     Private Sub UpdateForecasts()
@@ -861,7 +861,7 @@ Public Class AssetMonitor
             {c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Xk07Wa), 6, Nothing, 1371688862), 0.1},
             {c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(7, "¡"c, 72480944), 0.08},
             {c5N3Fd.t9P6My.Gx29Rn(1716670840, Nothing, 3), 0.12},
-            {c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.Wb26Ac), 6, Nothing, 1371687534), 0.05}
+            {c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(MainWindow.Wb26Ac), 6, Nothing, 1371687534), 0.05}
         }
         Dim scores As New Dictionary(Of String, Double)()
         ' A full thickness score needs 1.5 times the minimum. Example: with a minimum of 2.5, a
@@ -871,13 +871,13 @@ Public Class AssetMonitor
         scores.Add(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(11L, 658950397, 7), If(asset.Vibration > 10, 0, 1 - asset.Vibration / 10))
         ' The pH score peaks at 7. Example: pH 4 or 10 gives 0.5, and anything outside that range
         ' scores 0.
-        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.LevelReading), 4, Nothing, 1371688381), If(asset.PH < 4 OrElse asset.PH > 10, 0, 1 - System.Math.Abs(7 - asset.PH) / 6))
+        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(MainWindow.LevelReading), 4, Nothing, 1371688381), If(asset.PH < 4 OrElse asset.PH > 10, 0, 1 - System.Math.Abs(7 - asset.PH) / 6))
         scores.Add(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "¯"c, 72482186), If(asset.Temperature > 250, 0, 1 - asset.Temperature / 250))
         scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Rc15Lb), 2, Nothing, 1371688858), If(asset.Load > 2000, 0, 1 - asset.Load / 2000))
         scores.Add(c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(0, """"c, 72480951), If((DateTime.Now - asset.LastMaintenance).TotalDays > 90, 0, 1 - (DateTime.Now - asset.LastMaintenance).TotalDays / 90))
         scores.Add(c5N3Fd.t9P6My.Gx29Rn(1716670847, Nothing, 4), If(asset.CorrosionRate > 0.2, 0, 1 - asset.CorrosionRate / 0.2))
         ' The "/" operator gives a Double even between integers. Example: 300 bacteria score 0.7.
-        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(r6A0Xc.TankOrder), 3, Nothing, 1371687531), If(asset.Bacteria > 1000, 0, 1 - asset.Bacteria / 1000))
+        scores.Add(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(MainWindow.TankOrder), 3, Nothing, 1371687531), If(asset.Bacteria > 1000, 0, 1 - asset.Bacteria / 1000))
         Dim total As Double = 0
         ' Every key in weights must also be in scores, or scores(key) throws KeyNotFoundException.
         For Each key As String In weights.Keys

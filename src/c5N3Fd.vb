@@ -39,12 +39,12 @@ Namespace Global.c5N3Fd
         End Structure
 
         ''' <summary>
-        ''' The tank state of r6A0Xc: level and capacity per tank, a rate, and the orders.
+        ''' The tank state of MainWindow: level and capacity per tank, a rate, and the orders.
         ''' </summary>
         Friend Class TankState
             Friend Levels, Capacities As Double()
             Friend Rate As Double
-            Friend Orders As List(Of Global.o5Z9Bj.r6A0Xc.TankOrder)
+            Friend Orders As List(Of Global.o5Z9Bj.MainWindow.TankOrder)
         End Class
 
         Public Class w8XEi6
@@ -147,7 +147,7 @@ Partial Public Class Ws14C
     End Class
 End Class
 
-Partial Public Class r6A0Xc
+Partial Public Class MainWindow
     Public Class Mo06Gz
     End Class
     Public Class Wb26Ac

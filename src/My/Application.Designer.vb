@@ -3,7 +3,7 @@ Namespace My
     Partial Friend Class MyApplication
 
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.o5Z9Bj.r6A0Xc
+            Me.MainForm = Global.o5Z9Bj.MainWindow
         End Sub
 
     End Class

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-Partial Public Class r6A0Xc
+Partial Public Class MainWindow
 
 	''' <summary>
 	''' Each cell is scaled by (1 - decay), so 0.5 with decay 0.1 becomes 0.45. The array needs at

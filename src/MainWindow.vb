@@ -1,7 +1,7 @@
 Imports c5N3Fd
 Imports c5N3Fd.g9ZWr3
 
-Partial Public Class r6A0Xc
+Partial Public Class MainWindow
 	Private tankCount As Integer
 	Private baseUsage As Object
 	Private auxiliaryData As Object
@@ -22,7 +22,7 @@ Partial Public Class r6A0Xc
 	''' Reads tanks.txt beside the program: a first line with maxTopUp, topUpSupply and the starting rate, then one line a tank
 	''' with its level, capacity, base usage and readings, the last reading being today's.
 	''' </summary>
-	Private Sub r6A0Xc_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+	Private Sub MainWindow_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		Dim rows As Double()() = IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tanks.txt")).Select(Function(line) line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(value) Double.Parse(value, Globalization.CultureInfo.InvariantCulture)).ToArray()).ToArray()
 		maxTopUp = rows(0)(0)
 		topUpSupply = rows(0)(1)

@@ -1,6 +1,6 @@
 Imports System.Math
 
-Partial Public Class r6A0Xc
+Partial Public Class MainWindow
     Private Sub r9X0Fs()
         Dim report As String = c5N3Fd.g9ZWr3.Kn0i3C.Pt5s1R(2, "ü"c, 72481687)
         For i As Integer = 0 To tankCount - 1

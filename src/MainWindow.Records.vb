@@ -1,7 +1,7 @@
 Imports c5N3Fd.a0Q6Xc
 Imports c5N3Fd.t9P6My.db3SPi
 
-Partial Public Class r6A0Xc
+Partial Public Class MainWindow
 
     ''' <summary>
     ''' Value type, so assigning or passing it copies every field.

@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-Partial Class r6A0Xc
+Partial Class MainWindow
     Inherits System.Windows.Forms.Form
 
     Private analysisButton As Button

@@ -1,4 +1,4 @@
-Partial Public Class r6A0Xc
+Partial Public Class MainWindow
     Private topUpSupply As Double
 
     Private Sub ListFillPercents()
