@@ -114,7 +114,7 @@ Partial Public Class MainWindow
 			' The scheduled change is this unit's weighted share of its capacity minus its current
 			' load.
 			Dim desired As Double = state.Capacities(target) * (weights(target) / total)
-			CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658951017, 8), CallType.Method, New TankOrder With {.TankIndex = target, .Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.n4TDf0), 8, Nothing, 1371687377), .Amount = desired - state.Levels(target), .DueDate = Date.Now.AddHours(3)})
+			CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(12L, 658951017, 8), CallType.Method, New TankOrder With {.TankIndex = target, .Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(FoulingMonitor.n4TDf0), 8, Nothing, 1371687377), .Amount = desired - state.Levels(target), .DueDate = Date.Now.AddHours(3)})
 		Next
 	End Sub
 	Private Function ComputeScore(index As Integer) As Double

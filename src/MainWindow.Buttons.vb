@@ -111,7 +111,7 @@ Partial Public Class MainWindow
             ' Drift is at most 1% of the old level. It is stored only when it exceeds 0.1% of
             ' state.Capacities(i).
             If Abs(oldLevel - newLevel) > state.Capacities(i) * 0.001 Then
-                log.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Ws14C.Rb1o5L), 3, Nothing, 1371687130), i + 1, oldLevel, newLevel))
+                log.Add(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(FoulingMonitor.Rb1o5L), 3, Nothing, 1371687130), i + 1, oldLevel, newLevel))
                 state.Levels(i) = newLevel
             End If
         Next

@@ -140,7 +140,7 @@ Partial Public Class s9Z5X
     End Class
 End Class
 
-Partial Public Class Ws14C
+Partial Public Class FoulingMonitor
     Public Class Rb1o5L
     End Class
     Public Class n4TDf0

@@ -1,6 +1,6 @@
 Imports System.Math
 
-Partial Public Class Ws14C
+Partial Public Class FoulingMonitor
 
 
     Public Function RootMeanSquareDeviations() As Dictionary(Of String, Double)

@@ -1,6 +1,6 @@
 Imports System.Text
 
-Partial Public Class Ws14C
+Partial Public Class FoulingMonitor
     'Výměník pro kapalinové chlazení - sledování zanášení
 
     Private Const WaterHeatCapacity As Double = 4186 'měrná tepelná kapacita vody [J/kgK]

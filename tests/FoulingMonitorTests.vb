@@ -1,8 +1,8 @@
-Public Class Ws14CTests
+Public Class FoulingMonitorTests
 
     ' Water on both sides, hot 80->60 C, cold 20->30 C, 10 tubes of 0.02 m by 3.5 m, 1 kg/s each.
-    Private Shared Function Configured(Optional hours As Double = 1000) As Ws14C
-        Dim w As New Ws14C()
+    Private Shared Function Configured(Optional hours As Double = 1000) As FoulingMonitor
+        Dim w As New FoulingMonitor()
         w.SetTemperatures(80, 60, 20, 30)
         w.SetFluidProperties(4186, 4186, 998, 998, 0.001, 0.001, 0.6, 0.6)
         w.SetTubeGeometry(10, 0.02, 3.5)

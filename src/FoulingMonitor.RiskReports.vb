@@ -1,4 +1,4 @@
-Partial Public Class Ws14C
+Partial Public Class FoulingMonitor
 
     'Generates comprehensive risk assessment report
     Public Function BuildRiskAssessmentReport() As String

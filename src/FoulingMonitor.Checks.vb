@@ -1,4 +1,4 @@
-Partial Public Class Ws14C
+Partial Public Class FoulingMonitor
 
 
 #Region "Métodos y Funciones"
