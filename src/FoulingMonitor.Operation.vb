@@ -112,7 +112,7 @@ Partial Public Class FoulingMonitor
 
         ' operatingMode must already be set by SetOperatingMode, since ToLower on Nothing throws. The match ignores case
         ' and the first match wins, so the order of these checks matters.
-        If operatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
+        If operatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(ThresholdAlerts.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
         If operatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.i3N9Hz), 0, Nothing, 1371688267)) Then Return 0.8
 
         Return 0.9

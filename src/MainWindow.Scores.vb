@@ -162,7 +162,7 @@ Partial Public Class MainWindow
             If GetCombinedScore(index) < 80 Then
                 Dim entry As New TankOrder
                 entry.TankIndex = index
-                entry.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(Kt8q4A.k4L3Wj), 4, Nothing, 1371686999)
+                entry.Kind = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(ThresholdAlerts.k4L3Wj), 4, Nothing, 1371686999)
                 entry.Amount = Me.state.Capacities(index) * 0.25
                 entry.DueDate = DateTime.Now.AddDays(3)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(10, 658951015, 6), CallType.Method, entry)

@@ -1,4 +1,4 @@
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
     Partial Public Class QLearner
 
         ''' <summary>

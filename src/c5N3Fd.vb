@@ -124,7 +124,7 @@ Namespace Global.c5N3Fd
 End Namespace
 
 ' Types that only name a hidden string's owner in the calls above.
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
     Public Class w1W4Qp
     End Class
     Public Class c7XRb4

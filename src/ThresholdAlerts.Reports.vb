@@ -1,4 +1,4 @@
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
 
     Sub RevertCommand(ByVal entry As Alert)
         ' Validity is checked before any counter changes, so an invalid entry throws and leaves

@@ -1,6 +1,6 @@
 Imports System.Math
 
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
 
 #Region "\ Fields /"
 

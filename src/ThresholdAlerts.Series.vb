@@ -1,7 +1,7 @@
 Imports c5N3Fd.t9P6My
 Imports o5X8Jt
 
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
 
     ''' <summary>
     ''' Returns the candidate with the highest filterFunc score, or Nothing if no score ever beats

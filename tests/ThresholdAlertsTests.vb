@@ -1,10 +1,10 @@
 Imports System.Reflection
 
-Public Class Kt8q4ATests
+Public Class ThresholdAlertsTests
 
     ' Readings an hour apart up to now, rising from `start` by `stepSize` each hour.
-    Private Shared Function WithRisingRates(count As Integer, start As Double, stepSize As Double) As Kt8q4A
-        Dim alerts As New Kt8q4A()
+    Private Shared Function WithRisingRates(count As Integer, start As Double, stepSize As Double) As ThresholdAlerts
+        Dim alerts As New ThresholdAlerts()
         For index As Integer = 0 To count - 1
             alerts.AddRateReading(Date.Now.AddHours(index - count + 1), start + stepSize * index)
         Next
@@ -38,8 +38,8 @@ Public Class Kt8q4ATests
         ' steady mine or cars series must have no trend, whatever the ticks.
         For ticks As Integer = 1 To 12
             Dim ending As Date = Date.Now
-            Dim rates As New Kt8q4A()
-            Dim all As New Kt8q4A()
+            Dim rates As New ThresholdAlerts()
+            Dim all As New ThresholdAlerts()
             For index As Integer = 0 To 29
                 Dim time As Date = ending.AddHours(index - 29).AddTicks(index * ticks * 37)
                 rates.AddRateReading(time, 5 + 0.002 * index)
@@ -56,7 +56,7 @@ Public Class Kt8q4ATests
 
     <Fact>
     Public Sub Due_checks_report_each_series_once_per_interval()
-        Dim alerts As New Kt8q4A()
+        Dim alerts As New ThresholdAlerts()
         alerts.AddRandomReadings(30, 0)
         Dim lines As List(Of String) = alerts.GetDueReports()
         Assert.Equal(3, lines.Count)
@@ -69,14 +69,14 @@ Public Class Kt8q4ATests
         Assert.False(alerts.IsQueryDue("trucks"))
 
         ' A series without readings is not reported.
-        Dim mineOnly As New Kt8q4A()
+        Dim mineOnly As New ThresholdAlerts()
         mineOnly.AddMineReading(Date.Now, 60)
         Assert.StartsWith("mine:60:85:Mine:", Assert.Single(mineOnly.GetDueReports()))
     End Sub
 
     <Fact>
     Public Sub Readings_outside_their_range_are_rejected_and_old_ones_dropped()
-        Dim alerts As New Kt8q4A()
+        Dim alerts As New ThresholdAlerts()
         Assert.Throws(Of ArgumentException)(Sub() alerts.AddRateReading(Date.Now, 0))
         Assert.Throws(Of ArgumentException)(Sub() alerts.AddMineReading(Date.Now, 151))
         Assert.Throws(Of ArgumentException)(Sub() alerts.AddCarsReading(Date.Now, -1))
@@ -89,7 +89,7 @@ Public Class Kt8q4ATests
 
     <Fact>
     Public Sub Validation_checks_limits_and_guards_the_revert()
-        Dim alerts As New Kt8q4A()
+        Dim alerts As New ThresholdAlerts()
         Dim withinLimit As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"rates", 15}, {"minalrt", 3}}}
         Dim overLimit As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"mine", 26}}}
         Dim unknownName As New Alert With {.Limits = New Dictionary(Of String, Integer) From {{"Cars", 1}}}
@@ -106,8 +106,8 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Reports_show_cover_chapters_and_events()
         Dim alert As Alert = WithRisingRates(30, 5, 0.05).ScheduleAlert()
-        Dim plain As String = New Kt8q4A().FormatReport(alert)
-        Dim framed As String = New Kt8q4A().FormatFramedReport(alert)
+        Dim plain As String = New ThresholdAlerts().FormatReport(alert)
+        Dim framed As String = New ThresholdAlerts().FormatFramedReport(alert)
         Assert.Contains("Cover: 3", plain)
         Assert.Contains("* " & vbLf & "Rates", plain)
         Assert.Contains(vbTab & vbCr & New String(" "c, 18) & "|3", plain)
@@ -117,7 +117,7 @@ Public Class Kt8q4ATests
 
     <Fact>
     Public Sub Generated_items_must_lie_in_the_past()
-        Dim alerts As New Kt8q4A()
+        Dim alerts As New ThresholdAlerts()
         alerts.AddRandomAlerts(5)
         Assert.Throws(Of ArgumentException)(Sub() alerts.AddAlert(New ScheduledAlert With {.Time = Date.Now.AddDays(1)}))
         Assert.True(alerts.IsWithinLastFiveYears(Date.Now.AddYears(-5).AddMinutes(1)))
@@ -127,8 +127,8 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Fourier_transform_finds_the_frequency_of_a_sine()
         Dim samples As Double() = Enumerable.Range(0, 1024).Select(Function(index) Math.Sin(2 * Math.PI * 8 * index / 1024)).ToArray()
-        Dim transform As MethodInfo = GetType(Kt8q4A).GetMethod("ComputeSpectrum", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim magnitudes As Double() = transform.Invoke(New Kt8q4A(), {samples})
+        Dim transform As MethodInfo = GetType(ThresholdAlerts).GetMethod("ComputeSpectrum", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim magnitudes As Double() = transform.Invoke(New ThresholdAlerts(), {samples})
         Assert.Equal(512, magnitudes.Length)
         Assert.Equal(512, magnitudes(8), 6)
         Assert.True(magnitudes.Where(Function(value, index) index <> 8).All(Function(value) value < 0.000001))
@@ -136,7 +136,7 @@ Public Class Kt8q4ATests
 
     <Fact>
     Public Sub Numeric_routines_return_what_they_computed()
-        Dim alerts As New Kt8q4A()
+        Dim alerts As New ThresholdAlerts()
         ' Gaps of 1, 2 and 3 hours: mean 2, population deviation sqrt(2/3).
         Dim start As Date = Date.Now
         Dim gaps = alerts.GapMeanAndDeviation({start, start.AddHours(1), start.AddHours(3), start.AddHours(6)}.ToList())
@@ -151,7 +151,7 @@ Public Class Kt8q4ATests
         Dim mask As Boolean() = alerts.SelectBestWindow(Function(candidate) candidate.Length, 4)
         Assert.Equal(4, mask.Length)
 
-        Dim roll As New Kt8q4A.cRoll(3)
+        Dim roll As New ThresholdAlerts.cRoll(3)
         ' A part-filled window averages the values it holds.
         Assert.Equal({4.0, 5.0, 6.0, 8.0}, {4.0, 6.0, 8.0, 10.0}.Select(Function(value)
                                                                       roll.Enqueue(value)
@@ -165,8 +165,8 @@ Public Class Kt8q4ATests
     <Fact>
     Public Sub Forecast_gives_one_value_per_step()
         ' A steady series of 2 has one difference, 2 - 0.6 * 2: step 1 uses it, later steps use 0.
-        Dim forecast As MethodInfo = GetType(Kt8q4A).GetMethod("ForecastSteps", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim values As List(Of Double) = forecast.Invoke(New Kt8q4A(), {New Double() {2, 2}, 1, 1, 1, 3})
+        Dim forecast As MethodInfo = GetType(ThresholdAlerts).GetMethod("ForecastSteps", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim values As List(Of Double) = forecast.Invoke(New ThresholdAlerts(), {New Double() {2, 2}, 1, 1, 1, 3})
         Assert.Equal(3, values.Count)
         Assert.Equal(0.6 * 2 - 0.3 * 0.8, values(0), 9)
         Assert.Equal(0.6 * values(1), values(2), 9)
@@ -176,12 +176,12 @@ Public Class Kt8q4ATests
     Public Sub Estimates_count_from_the_latest_reading()
         ' 30 hourly readings, added newest first, each 1.2% of the way to the threshold above the
         ' one before: the latest is 55 hours short of it (level 3), the oldest 83 hours (level 2).
-        Dim adders As New List(Of Action(Of Kt8q4A, Date, Double)) From {
+        Dim adders As New List(Of Action(Of ThresholdAlerts, Date, Double)) From {
             Sub(alerts, time, part) alerts.AddRateReading(time, 5 + 2.5 * part),
             Sub(alerts, time, part) alerts.AddMineReading(time, 60 + 25 * part),
             Sub(alerts, time, part) alerts.AddCarsReading(time, 800 + 100 * part)}
         For Each add In adders
-            Dim alerts As New Kt8q4A()
+            Dim alerts As New ThresholdAlerts()
             For index As Integer = 0 To 29
                 add(alerts, Date.Now.AddHours(-index), 0.012 * (29 - index))
             Next
@@ -190,18 +190,18 @@ Public Class Kt8q4ATests
     End Sub
 
     Public Class MatchingSeries
-        Public Function Cx0r6T(kind As Kt8q4A.SeriesType) As Boolean
+        Public Function Cx0r6T(kind As ThresholdAlerts.SeriesType) As Boolean
             Return True
         End Function
     End Class
 
     <Fact>
     Public Sub Series_collection_returns_the_matching_series()
-        Dim collection As New Kt8q4A.SeriesCollection()
-        Dim kind As New Kt8q4A.SeriesType()
+        Dim collection As New ThresholdAlerts.SeriesCollection()
+        Dim kind As New ThresholdAlerts.SeriesType()
         Assert.Null(collection.GetSeries(kind))
         Dim series As New MatchingSeries()
-        CType(GetType(Kt8q4A.SeriesCollection).GetField("listSeries", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(collection), List(Of Object)).Add(series)
+        CType(GetType(ThresholdAlerts.SeriesCollection).GetField("listSeries", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(collection), List(Of Object)).Add(series)
         Assert.Same(series, collection.GetSeries(kind))
     End Sub
 

@@ -1,4 +1,4 @@
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
     Private Function JitterDates(ByVal items As List(Of Alert)) As List(Of Alert)
         Dim generator As New Random()
         For Each item In items

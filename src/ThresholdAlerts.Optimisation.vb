@@ -1,4 +1,4 @@
-Partial Public Class Kt8q4A
+Partial Public Class ThresholdAlerts
 
     ''' <summary>
     ''' Newton iteration on lambda starting from 1. It stops once a step is smaller than 0.001, or
