@@ -5,7 +5,7 @@ Partial Public Class FoulingMonitor
     Public Function BuildSummaryReport() As String
 
         Dim builder As New Text.StringBuilder
-        builder.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(s9Z5X.Yq5x9.i9ECz), 1, Nothing, 1371687674))
+        builder.AppendLine(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(SensorReader.Yq5x9.i9ECz), 1, Nothing, 1371687674))
         builder.AppendLine(String.Format(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(ThresholdAlerts.c7XRb4), 1, Nothing, 1371687553), exchanger.IsSwitchedOff))
         builder.AppendLine(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(15L, 658950367, 2), lastMessage))
         builder.AppendLine(String.Format(c5N3Fd.t9P6My.Gx29Rn(1716672184, Nothing, 8), exchanger.Efficiency))

@@ -133,7 +133,7 @@ Partial Public Class ThresholdAlerts
     End Class
 End Class
 
-Partial Public Class s9Z5X
+Partial Public Class SensorReader
     Public Class Yq5x9
         Public Class i9ECz
         End Class

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.ComponentModel
 Imports System.IO.Ports
 
-Public Class s9Z5X
+Public Class SensorReader
     Dim temperature As Double
     Dim soilWaterContent As Double
     Dim f As Double
