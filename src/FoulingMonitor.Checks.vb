@@ -78,8 +78,8 @@ Partial Public Class FoulingMonitor
     End Function
     Public Sub SetFoulingResistance(value As Double)
 
-        ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves foulingResistance unchanged and skips
-        ' UpdateOverallCoefficient.
+        ' Values from 0 to FoulingResistanceLimit inclusive are accepted. A rejected value leaves
+        ' foulingResistance unchanged and skips UpdateOverallCoefficient.
         If value < 0 Or value > FoulingResistanceLimit Then
             RecordError(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(27, 4, 440082279))
         Else
@@ -100,7 +100,8 @@ Partial Public Class FoulingMonitor
     Public Sub RestoreCleanState()
 
 
-        ' Efficiency and foulingResistance are set before UpdateOverallCoefficient runs, so it works with the restored values.
+        ' Efficiency and foulingResistance are set before UpdateOverallCoefficient runs, so it works
+        ' with the restored values.
         exchanger.Efficiency = exchanger.DesignEfficiency
         foulingResistance = 0.0001
         UpdateOverallCoefficient()
@@ -114,7 +115,8 @@ Partial Public Class FoulingMonitor
 
         Dim stability = exchanger.Efficiency / exchanger.DesignEfficiency ' Factor de estabilidad
         Dim radiation = 1 - foulingResistance / FoulingResistanceLimit ' Factor de radiación
-        ' The stress factor reaches 0 when exchanger.HotPressureLoss + exchanger.ColdPressureLoss totals 100000 and goes negative above that.
+        ' The stress factor reaches 0 when exchanger.HotPressureLoss + exchanger.ColdPressureLoss
+        ' totals 100000 and goes negative above that.
         Dim stress = 1 - (exchanger.HotPressureLoss + exchanger.ColdPressureLoss) / 100000.0 ' Factor de estrés
 
         Return (stability * 0.5 + radiation * 0.3 + stress * 0.2) * 100.0 ' Porcentaje
@@ -140,7 +142,8 @@ Partial Public Class FoulingMonitor
     Public Function CheckOperatingLimits() As Boolean
 
         Dim efficiencyOk = exchanger.Efficiency >= b
-        ' Strict comparison, so foulingResistance equal to FoulingResistanceLimit fails this check while EvaluateStatus does not flag it.
+        ' Strict comparison, so foulingResistance equal to FoulingResistanceLimit fails this check
+        ' while EvaluateStatus does not flag it.
         Dim foulingOk = foulingResistance < FoulingResistanceLimit
         Dim pressureLossOk As Boolean = exchanger.HotPressureLoss < 100000 AndAlso exchanger.ColdPressureLoss < 100000
 
@@ -160,7 +163,9 @@ Partial Public Class FoulingMonitor
 
         Dim radiative = 1 / exchanger.HotFilmCoefficient
         Dim convective = 1 / exchanger.ColdFilmCoefficient
-        ' Combines both terms as HotFilmCoefficient*ColdFilmCoefficient/(HotFilmCoefficient+ColdFilmCoefficient). For 2 and 2 the result is 1.
+        ' Combines both terms as
+        ' HotFilmCoefficient*ColdFilmCoefficient/(HotFilmCoefficient+ColdFilmCoefficient). For 2 and
+        ' 2 the result is 1.
         Dim combined = 1 / (radiative + convective)
         Return exchanger.OverallCoefficient / combined
     End Function
@@ -190,7 +195,8 @@ Partial Public Class FoulingMonitor
 
     Public Sub ScaleUpExchanger()
 
-        ' shellHydraulicDiameter and exchanger.TubeDiameter are read only after TryRaiseCoefficientAndArea returns.
+        ' shellHydraulicDiameter and exchanger.TubeDiameter are read only after
+        ' TryRaiseCoefficientAndArea returns.
         TryRaiseCoefficientAndArea()
         SetShellHydraulicDiameter(shellHydraulicDiameter * 1.05)
         SetTubeGeometry(exchanger.TubeCount, exchanger.TubeDiameter * 1.02, exchanger.TubeLength)
@@ -249,7 +255,8 @@ Partial Public Class FoulingMonitor
     End Sub
     Public Function EfficiencyChangePercent() As Double
 
-        ' With no samples, the baseline is DesignEfficiency. For DesignEfficiency = 1 and Efficiency = 0.9 this gives -10.
+        ' With no samples, the baseline is DesignEfficiency. For DesignEfficiency = 1 and Efficiency
+        ' = 0.9 this gives -10.
         Dim previous = If(efficiencyHistory.Count > 0, efficiencyHistory.Last(), exchanger.DesignEfficiency)
         Dim current = exchanger.Efficiency
         Return (current - previous) / exchanger.DesignEfficiency * 100.0
@@ -313,7 +320,8 @@ Partial Public Class FoulingMonitor
     End Function
     Public Function Rd2i0H() As Double
 
-        ' The reference is 110% of DesignEfficiency, so Efficiency equal to DesignEfficiency gives about 90.9.
+        ' The reference is 110% of DesignEfficiency, so Efficiency equal to DesignEfficiency gives
+        ' about 90.9.
         Dim limit = exchanger.DesignEfficiency * 1.1
         Return exchanger.Efficiency / limit * 100.0
     End Function

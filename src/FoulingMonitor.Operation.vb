@@ -9,15 +9,16 @@ Partial Public Class FoulingMonitor
         Dim minCapacityRate As Double
         Dim maximumDuty As Double
 
-        ' The same min-of-two-limits formula appears in CalculateNtu and CalculateMaximumDuty, so a change here must
-        ' be made in all three.
+        ' The same min-of-two-limits formula appears in CalculateNtu and CalculateMaximumDuty, so a
+        ' change here must be made in all three.
         hotCapacityRate = exchanger.HotMassFlow * hotHeatCapacity
         coldCapacityRate = coldMassFlow * exchanger.ColdHeatCapacity
         'minCapacityRate is the minimum between hotCapacityRate and coldCapacityRate
         minCapacityRate = Math.Min(hotCapacityRate, coldCapacityRate)
         maximumDuty = minCapacityRate * (exchanger.HotInlet - coldInlet)
-        ' Only a zero divisor is caught. It is zero when exchanger.HotInlet equals coldInlet or either flow limit is
-        ' zero, for example after StopFlows, and the maximum duty is then 0 instead of infinity.
+        ' Only a zero divisor is caught. It is zero when exchanger.HotInlet equals coldInlet or
+        ' either flow limit is zero, for example after StopFlows, and the maximum duty is then 0
+        ' instead of infinity.
         If maximumDuty <> 0 Then
             Return exchanger.Duty / maximumDuty
         End If
@@ -26,11 +27,13 @@ Partial Public Class FoulingMonitor
     
     Public Sub RecordCleaning()
 
-        ' foulingResistance must be set before the next line, because it is added to the reciprocal sum.
+        ' foulingResistance must be set before the next line, because it is added to the reciprocal
+        ' sum.
         foulingResistance = 0.0001
         exchanger.LastCleaning = Date.Now
-        ' This is a reciprocal sum, so the result stays below 1/foulingResistance. For example, exchanger.HotFilmCoefficient = 2, exchanger.ColdFilmCoefficient = 2
-        ' and foulingResistance = 0.0001 give 1/(0.5 + 0.5 + 0.0001) = 0.9999.
+        ' This is a reciprocal sum, so the result stays below 1/foulingResistance. For example,
+        ' exchanger.HotFilmCoefficient = 2, exchanger.ColdFilmCoefficient = 2 and foulingResistance
+        ' = 0.0001 give 1/(0.5 + 0.5 + 0.0001) = 0.9999.
         exchanger.OverallCoefficient = 1 / (1 / exchanger.HotFilmCoefficient + 1 / exchanger.ColdFilmCoefficient + foulingResistance)
         exchanger.Efficiency = exchanger.DesignEfficiency
         eventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(9L, 658950514, 0), DateTime.Now))
@@ -39,15 +42,15 @@ Partial Public Class FoulingMonitor
     End Sub
     Public Sub AddOperatingHours(ByVal amount As Double)
 
-        ' A negative amount is rejected before it is added, so operatingHours never decreases through this
-        ' method.
+        ' A negative amount is rejected before it is added, so operatingHours never decreases
+        ' through this method.
         If amount < 0 Then
             RecordError(c5N3Fd.g9ZWr3.Kn0i3C.a9ZNq1(8, 1, 440081231))
             Return
         End If
         operatingHours += amount
-        ' lastMessage is only replaced once the total passes 8760, and it is not reset here when the total
-        ' is lower.
+        ' lastMessage is only replaced once the total passes 8760, and it is not reset here when the
+        ' total is lower.
         If operatingHours > 8760 Then
             lastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(6L, 658950573, 7)
         End If
@@ -110,8 +113,8 @@ Partial Public Class FoulingMonitor
     End Sub
     Public Function OperatingModeFactor() As Double
 
-        ' operatingMode must already be set by SetOperatingMode, since ToLower on Nothing throws. The match ignores case
-        ' and the first match wins, so the order of these checks matters.
+        ' operatingMode must already be set by SetOperatingMode, since ToLower on Nothing throws.
+        ' The match ignores case and the first match wins, so the order of these checks matters.
         If operatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(ThresholdAlerts.w1W4Qp), 6, Nothing, 1371688094)) Then Return 1
         If operatingMode.ToLower.Contains(c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.i3N9Hz), 0, Nothing, 1371688267)) Then Return 0.8
 
@@ -210,8 +213,8 @@ Partial Public Class FoulingMonitor
         Dim sandDepth As Double = 1000
         ' With foulingResistance = 0.0001 this is 0.0001 / 0.002 * 500 = 25.
         Dim compactionDepth As Double = foulingResistance / FoulingResistanceLimit * InletTemperatureLimit  'm3/m3 X year
-        ' For exchanger.DesignEfficiency = 0.05 and exchanger.Efficiency = 0.04 this gives 60. exchanger.DesignEfficiency can only be set within (0, 1] through
-        ' SetDesignEfficiency.
+        ' For exchanger.DesignEfficiency = 0.05 and exchanger.Efficiency = 0.04 this gives 60.
+        ' exchanger.DesignEfficiency can only be set within (0, 1] through SetDesignEfficiency.
         Dim ageing As Double = (exchanger.DesignEfficiency - exchanger.Efficiency) / exchanger.DesignEfficiency * 300
 
         Return sandDepth + compactionDepth + ageing
@@ -247,7 +250,8 @@ Partial Public Class FoulingMonitor
     Public Sub StopFlows()
 
         SwitchOn()
-        ' Zeroing both inputs makes both flow limits 0, so CalculateEffectiveness and CalculateMaximumDuty return 0.
+        ' Zeroing both inputs makes both flow limits 0, so CalculateEffectiveness and
+        ' CalculateMaximumDuty return 0.
         exchanger.HotMassFlow = 0
         coldMassFlow = 0
         lastMessage = c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7L, 658950983, 3)
@@ -333,7 +337,8 @@ Partial Public Class FoulingMonitor
     End Function
     Public Sub SetHeatTransferArea(ByVal area As Double)
 
-        ' heatTransferArea keeps its old value on rejection, and FoulingResistancePerArea divides by heatTransferArea.
+        ' heatTransferArea keeps its old value on rejection, and FoulingResistancePerArea divides by
+        ' heatTransferArea.
         If area <= 0 Then
             RecordError(c5N3Fd.t9P6My.Gx29Rn(1716672147, Nothing, 6)) ' Area cannot be equal to or less than zero
             Return
@@ -346,7 +351,8 @@ Partial Public Class FoulingMonitor
     End Sub
     Public Sub UpdateTubeVelocities()
 
-        ' hotDensity and coldDensity come from SetWaterProperties, so that must run first for the temperature to count.
+        ' hotDensity and coldDensity come from SetWaterProperties, so that must run first for the
+        ' temperature to count.
         exchanger.HotVelocity = CalculateTubeVelocity(exchanger.HotMassFlow, hotDensity, exchanger.TubeCount, exchanger.TubeDiameter)
         exchanger.ColdVelocity = CalculateTubeVelocity(coldMassFlow, coldDensity, exchanger.TubeCount, exchanger.TubeDiameter)
         eventLog.Add(String.Format(c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(5L, 658951153, 2), DateTime.Now))

@@ -63,7 +63,8 @@ Partial Public Class FoulingMonitor
     'Calculates combined risk score using weighted factors
     Public Function CalculateCombinedRisk() As Double
         Dim score As Double = EfficiencyChangePercent()
-        ' A larger EvaluateFoulingDegree() lowers certainty. If EvaluateFoulingDegree() is above 1, certainty becomes negative.
+        ' A larger EvaluateFoulingDegree() lowers certainty. If EvaluateFoulingDegree() is above 1,
+        ' certainty becomes negative.
         Dim certainty As Double = 1.0 - EvaluateFoulingDegree()
 
         ' The weights add up to 1, so inputs in 0..1 give a result in 0..1. For example, score 0.5
@@ -102,8 +103,8 @@ Partial Public Class FoulingMonitor
 
         LogEfficiencyBaseline()
         UpdateTemperatureProfile()
-        ' InitializeModel adds its own "Model loaded" entry, so that entry always comes before the baseline
-        ' entry below.
+        ' InitializeModel adds its own "Model loaded" entry, so that entry always comes before the
+        ' baseline entry below.
         InitializeModel()
 
         eventLog.Add($"Detection baseline initialized: {DateTime.Now}")
@@ -188,8 +189,9 @@ Partial Public Class FoulingMonitor
 
     'Combines all metrics into overall risk confidence
     Public Function CalculateOverallConfidence() As Double
-        ' CalculateCombinedRisk also weights EfficiencyChangePercent by 0.6, so the result is 0.84 × score + 0.16 × (1 −
-        ' EvaluateFoulingDegree()). For example, score 0.5 and EvaluateFoulingDegree 0.2 give CalculateCombinedRisk 0.62 and a result of 0.548.
+        ' CalculateCombinedRisk also weights EfficiencyChangePercent by 0.6, so the result is 0.84 ×
+        ' score + 0.16 × (1 − EvaluateFoulingDegree()). For example, score 0.5 and
+        ' EvaluateFoulingDegree 0.2 give CalculateCombinedRisk 0.62 and a result of 0.548.
         Dim score As Double = EfficiencyChangePercent()
         Dim confidence As Double = CalculateCombinedRisk()
 
@@ -326,7 +328,8 @@ Partial Public Class FoulingMonitor
     'Prepares chronology and trend analysis
     Public Sub InitializeChronologyAndTrendAnalysis()
 
-        ' InitializeTrendAnalysis runs LoadModel, so a single call writes four log entries, with this one last.
+        ' InitializeTrendAnalysis runs LoadModel, so a single call writes four log entries, with
+        ' this one last.
         InitializeChronology()
         InitializeTrendAnalysis()
 

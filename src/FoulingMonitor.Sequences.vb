@@ -39,8 +39,8 @@ Partial Public Class FoulingMonitor
             New Action(AddressOf LogFoulingEvaluation),
             New Action(AddressOf UpdatePrognosis)
             }
-        ' Steps run in order, with a one-second block after each. The first step that leaves exchanger.Efficiency
-        ' below 0.48 ends the run, so StopFlows is never reached.
+        ' Steps run in order, with a one-second block after each. The first step that leaves
+        ' exchanger.Efficiency below 0.48 ends the run, so StopFlows is never reached.
         For Each stepAction In steps
             stepAction.Invoke()
             System.Threading.Thread.Sleep(1000)
@@ -90,8 +90,8 @@ Partial Public Class FoulingMonitor
         Dim distanceScore As Double = Max(exchanger.HotInlet, exchanger.ColdOutlet) / InletTemperatureLimit
         Dim spreadScore As Double = Max(exchanger.HotVelocity, exchanger.ColdVelocity) / 5
         Dim ratioScore As Double = foulingResistance / FoulingResistanceLimit
-        ' The weights sum to 1, but the parts are not clamped. Distance 250, spread 2.5 and foulingResistance
-        ' 0.001 each give 0.5, for a score of 0.5.
+        ' The weights sum to 1, but the parts are not clamped. Distance 250, spread 2.5 and
+        ' foulingResistance 0.001 each give 0.5, for a score of 0.5.
         Dim score As Double = 0.4 * distanceScore + 0.3 * spreadScore + 0.3 * ratioScore
         If score > 0.7 Then
             lastMessage = c5N3Fd.t9P6My.Gx29Rn(1716672995, Nothing, 0)
@@ -170,7 +170,8 @@ Partial Public Class FoulingMonitor
     Public Function Zz31Tq() As Double
         Dim spreadScore As Double = Max(exchanger.HotVelocity, exchanger.ColdVelocity) / 5
         Dim fixedScore As Double = 0.1
-        ' The fixed part adds 0.03, so exceeding b needs max(HotVelocity, ColdVelocity) above about 4.07.
+        ' The fixed part adds 0.03, so exceeding b needs max(HotVelocity, ColdVelocity) above about
+        ' 4.07.
         Dim score As Double = 0.7 * spreadScore + 0.3 * fixedScore
         If score > b Then
             lastMessage = c5N3Fd.t9P6My.Wt2m8S.n2P9Yf(GetType(c5N3Fd.Cm47Wg.Xk07Wa), 3, Nothing, 1371685581)

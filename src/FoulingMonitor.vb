@@ -50,7 +50,8 @@ Partial Public Class FoulingMonitor
     ''' </summary>
     Public Sub New()
         efficiencyHistory = New List(Of Double)
-        ' exchanger.TemperatureProfile must exist before BuildTemperatureProfile clears and fills it.
+        ' exchanger.TemperatureProfile must exist before BuildTemperatureProfile clears and fills
+        ' it.
         exchanger.TemperatureProfile = New Dictionary(Of Integer, Double)
         eventLog = New List(Of String)
         errorLog = New List(Of String)
@@ -67,8 +68,9 @@ Partial Public Class FoulingMonitor
 
         Dim stepIndex As Integer = 0
         Do While stepIndex <= 9
-            ' Seeds ten values exchanger.DesignEfficiency, exchanger.DesignEfficiency−0.01 … exchanger.DesignEfficiency−0.09, reusing MinimumFlow as the step, so exchanger.Efficiency ends at
-            ' exchanger.DesignEfficiency−0.09.
+            ' Seeds ten values exchanger.DesignEfficiency, exchanger.DesignEfficiency−0.01 …
+            ' exchanger.DesignEfficiency−0.09, reusing MinimumFlow as the step, so
+            ' exchanger.Efficiency ends at exchanger.DesignEfficiency−0.09.
             efficiencyHistory.Add(exchanger.DesignEfficiency - stepIndex * MinimumFlow)
             stepIndex = stepIndex + 1
         Loop
@@ -82,7 +84,8 @@ Partial Public Class FoulingMonitor
     Private Sub RecalculateHeatTransfer()
         'Prandtlova čísla
         exchanger.HotPrandtl = CalculatePrandtl(hotHeatCapacity, exchanger.HotViscosity, hotConductivity)
-        ' Cold Prandtl uses exchanger.ColdHeatCapacity, which SetFluidProperties stores as the cold heat capacity.
+        ' Cold Prandtl uses exchanger.ColdHeatCapacity, which SetFluidProperties stores as the cold
+        ' heat capacity.
         exchanger.ColdPrandtl = CalculatePrandtl(exchanger.ColdHeatCapacity, coldViscosity, coldConductivity)
         'rychlosti proudění
         exchanger.HotVelocity = CalculateTubeVelocity(exchanger.HotMassFlow, hotDensity, exchanger.TubeCount, exchanger.TubeDiameter)
@@ -171,8 +174,8 @@ Partial Public Class FoulingMonitor
     'opravný faktor teplotního rozdílu
     Private Function CalculateCorrectionFactor() As Double
         Dim result As Double
-        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need exchanger.HotInlet,
-        ' hotOutlet, coldInlet and exchanger.ColdOutlet set beforehand.
+        ' In the same example, ratio = 20/10 = 2 and effectiveness = 10/60 ≈ 0.167; both need
+        ' exchanger.HotInlet, hotOutlet, coldInlet and exchanger.ColdOutlet set beforehand.
         Dim ratio As Double = (exchanger.HotInlet - hotOutlet) / (exchanger.ColdOutlet - coldInlet)
         Dim effectiveness As Double = (exchanger.ColdOutlet - coldInlet) / (exchanger.HotInlet - coldInlet)
         Dim isUnitRatio As Boolean = Math.Abs(ratio - 1) < 0.0001
@@ -200,7 +203,8 @@ Partial Public Class FoulingMonitor
     End Function
 
     Private Sub UpdateOverallCoefficient()
-        ' The film resistances and foulingResistance are summed in series, so raising foulingResistance always lowers exchanger.OverallCoefficient.
+        ' The film resistances and foulingResistance are summed in series, so raising
+        ' foulingResistance always lowers exchanger.OverallCoefficient.
         Dim totalResistance As Double = 1 / exchanger.HotFilmCoefficient + 1 / exchanger.ColdFilmCoefficient + foulingResistance
         exchanger.OverallCoefficient = 1 / totalResistance
     End Sub
@@ -257,8 +261,9 @@ Partial Public Class FoulingMonitor
     Public Function EvaluateFouling() As Boolean
         Dim cleanCoefficient As Double = 1 / (1 / exchanger.HotFilmCoefficient + 1 / exchanger.ColdFilmCoefficient)
 
-        ' 1/exchanger.OverallCoefficient already holds the foulingResistance used in the last UpdateOverallCoefficient call, so this result tracks the foulingResistance in
-        ' force at that recalculation.
+        ' 1/exchanger.OverallCoefficient already holds the foulingResistance used in the last
+        ' UpdateOverallCoefficient call, so this result tracks the foulingResistance in force at
+        ' that recalculation.
         foulingResistance = 1 / exchanger.OverallCoefficient - 1 / cleanCoefficient
 
         ' The limit is checked against the resistance the measured duty shows: exchanger.Duty over
@@ -271,8 +276,9 @@ Partial Public Class FoulingMonitor
     ''' </summary>
     Public Function PredictLimitDate() As DateTime
         Dim decline As Double = exchanger.DesignEfficiency - exchanger.Efficiency
-        ' Days until efficiency reaches EfficiencyLimit (0.75) at the rate implied by decline spread over operatingHours
-        ' days; the date is always 7 to 90 days ahead. A rise counts as no decline.
+        ' Days until efficiency reaches EfficiencyLimit (0.75) at the rate implied by decline spread
+        ' over operatingHours days; the date is always 7 to 90 days ahead. A rise counts as no
+        ' decline.
         Dim days As Double = (exchanger.Efficiency - EfficiencyLimit) / (Math.Max(0, decline) / operatingHours)
         ' No decline over no hours (0/0) gives no rate, so the full 90 days apply.
         If Double.IsNaN(days) Then days = 90
@@ -296,8 +302,8 @@ Partial Public Class FoulingMonitor
         'maximální hodnoty jsou omezeny
         If hotInlet > InletTemperatureLimit Or coldInlet > InletTemperatureLimit Then
 
-            ' Only the two inlets are limited to InletTemperatureLimit; on rejection all four temperatures keep their
-            ' previous values.
+            ' Only the two inlets are limited to InletTemperatureLimit; on rejection all four
+            ' temperatures keep their previous values.
             RecordError("Mimo rozsah!")
 
         Else
@@ -307,7 +313,8 @@ Partial Public Class FoulingMonitor
             Me.coldInlet = coldInlet
             exchanger.ColdOutlet = coldOutlet
 
-            ' Must run before UpdatePressureLosses, which reads the velocities exchanger.HotVelocity and exchanger.ColdVelocity set here.
+            ' Must run before UpdatePressureLosses, which reads the velocities exchanger.HotVelocity
+            ' and exchanger.ColdVelocity set here.
             RecalculateHeatTransfer() 'kalkulace výstupu.
             UpdatePressureLosses() 'tlakové ztráty.
 
@@ -333,7 +340,8 @@ Partial Public Class FoulingMonitor
     ''' vypni systém
     ''' </summary>
     Public Sub SwitchOff()
-        ' Shutdown is refused unless IsReady holds; the error is logged and exchanger.IsSwitchedOff stays unchanged.
+        ' Shutdown is refused unless IsReady holds; the error is logged and exchanger.IsSwitchedOff
+        ' stays unchanged.
         If Not IsReady() Then
             RecordError("Error_0: Kalkulátor nelze vypnout v tomto stavovém bodě.")
             Exit Sub
@@ -359,8 +367,8 @@ Partial Public Class FoulingMonitor
     ''' je připraven k výpočtu
     ''' </summary>
     Private Function IsReady() As Boolean
-        ' Both flows must be at least MinimumFlow, the hot side must cool, the cold side must warm, and area
-        ' and exchanger.OverallCoefficient must be positive.
+        ' Both flows must be at least MinimumFlow, the hot side must cool, the cold side must warm,
+        ' and area and exchanger.OverallCoefficient must be positive.
         Return exchanger.HotMassFlow >= MinimumFlow AndAlso coldMassFlow >= MinimumFlow AndAlso exchanger.HotInlet > hotOutlet AndAlso exchanger.ColdOutlet > coldInlet AndAlso heatTransferArea > 0 AndAlso exchanger.OverallCoefficient > 0
 
     End Function
@@ -491,7 +499,8 @@ Partial Public Class FoulingMonitor
     ''' </summary>
     ''' <param name="value">nová hodnota</param>
     Public Sub SetShellHydraulicDiameter(ByVal value As Double)
-        ' Value must lie in (0, exchanger.ShellDiameter]; otherwise shellHydraulicDiameter is left unchanged.
+        ' Value must lie in (0, exchanger.ShellDiameter]; otherwise shellHydraulicDiameter is left
+        ' unchanged.
         If value <= 0 Or value > exchanger.ShellDiameter Then RecordError(String.Format("Hodnota vnitřní teploty: {0}", value)) : Exit Sub 'hodnota musí být v povoleném rozsahu
 
         shellHydraulicDiameter = value
@@ -505,8 +514,9 @@ Partial Public Class FoulingMonitor
     '//////////////////////////////////////////////////////////////////////////
 
     Private Function CalculateShellFilmCoefficient() As Double
-        ' Flow area is π/4 times (exchanger.ShellDiameter² − exchanger.TubeCount·exchanger.TubeDiameter²), and shellHydraulicDiameter is used as the diameter for Reynolds and
-        ' Nusselt.
+        ' Flow area is π/4 times (exchanger.ShellDiameter² −
+        ' exchanger.TubeCount·exchanger.TubeDiameter²), and shellHydraulicDiameter is used as the
+        ' diameter for Reynolds and Nusselt.
         Dim velocity As Double = coldMassFlow / (coldDensity * (Math.Pow(exchanger.ShellDiameter, 2) - exchanger.TubeCount * Math.Pow(exchanger.TubeDiameter, 2)) * Pi / 4)
         Dim reynolds As Double = CalculateReynolds(coldDensity, velocity, shellHydraulicDiameter, coldViscosity)
         Dim nusselt As Double = CalculateNusselt(reynolds, exchanger.ColdPrandtl)

@@ -24,9 +24,9 @@ Partial Public Class MainWindow
         For i As Integer = 0 To tankCount - 1
             total += c3KMg2(i) + GetNetFill(i) + GetCombinedScore(i)
         Next
-        ' Each item contributes three scores, so dividing by tankCount * 3 gives the mean of all of them.
-        ' For example, tankCount = 2 with a total of 240 gives 40. With tankCount = 0 this is 0 / 0, which gives
-        ' NaN.
+        ' Each item contributes three scores, so dividing by tankCount * 3 gives the mean of all of
+        ' them. For example, tankCount = 2 with a total of 240 gives 40. With tankCount = 0 this is
+        ' 0 / 0, which gives NaN.
         Return total / (tankCount * 3.0)
     End Function
     Private Sub ComputeMeanScore()

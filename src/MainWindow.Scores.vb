@@ -102,7 +102,8 @@ Partial Public Class MainWindow
                 Dim entry As New TankOrder
                 entry.TankIndex = index
                 entry.Kind = c5N3Fd.t9P6My.Gx29Rn(1716671635, Nothing, 7)
-                ' The handler target state.Capacities must hold an entry for each index below tankCount.
+                ' The handler target state.Capacities must hold an entry for each index below
+                ' tankCount.
                 entry.Amount = Me.state.Capacities(index) * 0.2
                 entry.DueDate = DateTime.Now.AddDays(2)
                 CallByName(state.Orders, c5N3Fd.g9ZWr3.w8XEi6.t9PJr6(7, 658951015, 6), CallType.Method, entry)

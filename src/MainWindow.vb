@@ -19,8 +19,9 @@ Partial Public Class MainWindow
 	End Sub
 
 	''' <summary>
-	''' Reads tanks.txt beside the program: a first line with maxTopUp, topUpSupply and the starting rate, then one line a tank
-	''' with its level, capacity, base usage and readings, the last reading being today's.
+	''' Reads tanks.txt beside the program: a first line with maxTopUp, topUpSupply and the starting
+	''' rate, then one line a tank with its level, capacity, base usage and readings, the last reading
+	''' being today's.
 	''' </summary>
 	Private Sub MainWindow_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		Dim rows As Double()() = IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "tanks.txt")).Select(Function(line) line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(value) Double.Parse(value, Globalization.CultureInfo.InvariantCulture)).ToArray()).ToArray()

@@ -7,7 +7,8 @@ Partial Public Class ThresholdAlerts
 
         For Each pair In entry.Limits
             ' Keys are matched case-insensitively, but limitsByName is indexed by the key as
-            ' written, so limitsByName must already hold that exact key. Other event keys are ignored.
+            ' written, so limitsByName must already hold that exact key. Other event keys are
+            ' ignored.
             Select Case pair.Key.ToLower
                 Case "purchase", "sold", "returned"
                     limitsByName(pair.Key) -= pair.Value

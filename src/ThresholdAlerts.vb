@@ -209,7 +209,8 @@ Partial Public Class ThresholdAlerts
 
         End If
 
-        ' Only categories expected within listingDays days are listed, each with its matching command.
+        ' Only categories expected within listingDays days are listed, each with its matching
+        ' command.
         If ratesEstimate.HasValue AndAlso (ratesEstimate.Value - DateTime.Now).TotalDays < Me.listingDays Then
 
             alert.Messages.Add(vbLf & "Rates")
